@@ -1,0 +1,755 @@
+<Global.Microsoft.VisualBasic.CompilerServices.DesignerGenerated()> _
+Partial Class frmStandardMapNoClip
+    Inherits System.Windows.Forms.Form
+
+    'Form 重写 Dispose，以清理组件列表。
+    <System.Diagnostics.DebuggerNonUserCode()> _
+    Protected Overrides Sub Dispose(ByVal disposing As Boolean)
+        If disposing AndAlso components IsNot Nothing Then
+            components.Dispose()
+        End If
+        MyBase.Dispose(disposing)
+    End Sub
+
+    'Windows 窗体设计器所必需的
+    Private components As System.ComponentModel.IContainer
+
+    '注意: 以下过程是 Windows 窗体设计器所必需的
+    '可以使用 Windows 窗体设计器修改它。
+    '不要使用代码编辑器修改它。
+    <System.Diagnostics.DebuggerStepThrough()> _
+    Private Sub InitializeComponent()
+        Me.components = New System.ComponentModel.Container()
+        Dim resources As System.ComponentModel.ComponentResourceManager = New System.ComponentModel.ComponentResourceManager(GetType(frmStandardMapNoClip))
+        Me.lstReport = New System.Windows.Forms.ListBox()
+        Me.WizardControl1 = New WizardBase.WizardControl()
+        Me.IntermediateStep6 = New WizardBase.IntermediateStep()
+        Me.Button10 = New System.Windows.Forms.Button()
+        Me.Button4 = New System.Windows.Forms.Button()
+        Me.Button3 = New System.Windows.Forms.Button()
+        Me.Button2 = New System.Windows.Forms.Button()
+        Me.Button1 = New System.Windows.Forms.Button()
+        Me.lstMapNO = New System.Windows.Forms.ListBox()
+        Me.IntermediateStep1 = New WizardBase.IntermediateStep()
+        Me.cmdAllOut1 = New System.Windows.Forms.Button()
+        Me.cmdOneOut1 = New System.Windows.Forms.Button()
+        Me.cmdAllIn1 = New System.Windows.Forms.Button()
+        Me.cmdOneIn1 = New System.Windows.Forms.Button()
+        Me.ListBox2 = New System.Windows.Forms.ListBox()
+        Me.Label2 = New System.Windows.Forms.Label()
+        Me.Label1 = New System.Windows.Forms.Label()
+        Me.ListBox1 = New System.Windows.Forms.ListBox()
+        Me.IntermediateStep2 = New WizardBase.IntermediateStep()
+        Me.chbFeatureUnion = New System.Windows.Forms.CheckBox()
+        Me.Label4 = New System.Windows.Forms.Label()
+        Me.Label3 = New System.Windows.Forms.Label()
+        Me.IntermediateStep3 = New WizardBase.IntermediateStep()
+        Me.GroupBox2 = New System.Windows.Forms.GroupBox()
+        Me.GBoxDXF = New System.Windows.Forms.GroupBox()
+        Me.optFileDXF = New System.Windows.Forms.RadioButton()
+        Me.optOut = New System.Windows.Forms.RadioButton()
+        Me.optCut = New System.Windows.Forms.RadioButton()
+        Me.optFileGDB = New System.Windows.Forms.RadioButton()
+        Me.optMDB = New System.Windows.Forms.RadioButton()
+        Me.optSHP = New System.Windows.Forms.RadioButton()
+        Me.Button5 = New System.Windows.Forms.Button()
+        Me.TextBox1 = New System.Windows.Forms.TextBox()
+        Me.Label9 = New System.Windows.Forms.Label()
+        Me.GroupBox3 = New System.Windows.Forms.GroupBox()
+        Me.tbUpdateProjectName = New System.Windows.Forms.TextBox()
+        Me.Label11 = New System.Windows.Forms.Label()
+        Me.OptionUpdate = New System.Windows.Forms.RadioButton()
+        Me.OptionOutput = New System.Windows.Forms.RadioButton()
+        Me.IntermediateStep4 = New WizardBase.IntermediateStep()
+        Me.Button6 = New System.Windows.Forms.Button()
+        Me.txtImageFileName = New System.Windows.Forms.TextBox()
+        Me.Label15 = New System.Windows.Forms.Label()
+        Me.GroupBox4 = New System.Windows.Forms.GroupBox()
+        Me.txtXStep = New System.Windows.Forms.TextBox()
+        Me.Label13 = New System.Windows.Forms.Label()
+        Me.ComboBox1 = New System.Windows.Forms.ComboBox()
+        Me.Label10 = New System.Windows.Forms.Label()
+        Me.IntermediateStep5 = New WizardBase.IntermediateStep()
+        Me.ProgressBar2 = New System.Windows.Forms.ProgressBar()
+        Me.lbLayerMessage = New System.Windows.Forms.Label()
+        Me.ProgressBar1 = New System.Windows.Forms.ProgressBar()
+        Me.lbMainMessage = New System.Windows.Forms.Label()
+        Me.FolderBrowserDialog1 = New System.Windows.Forms.FolderBrowserDialog()
+        Me.SaveFileDialog1 = New System.Windows.Forms.SaveFileDialog()
+        Me.OpenFileDialog1 = New System.Windows.Forms.OpenFileDialog()
+        Me.OpenFileDialog2 = New System.Windows.Forms.OpenFileDialog()
+        Me.ToolTip1 = New System.Windows.Forms.ToolTip(Me.components)
+        Me.IntermediateStep6.SuspendLayout()
+        Me.IntermediateStep1.SuspendLayout()
+        Me.IntermediateStep2.SuspendLayout()
+        Me.IntermediateStep3.SuspendLayout()
+        Me.GroupBox2.SuspendLayout()
+        Me.GBoxDXF.SuspendLayout()
+        Me.GroupBox3.SuspendLayout()
+        Me.IntermediateStep4.SuspendLayout()
+        Me.GroupBox4.SuspendLayout()
+        Me.IntermediateStep5.SuspendLayout()
+        Me.SuspendLayout()
+        '
+        'lstReport
+        '
+        Me.lstReport.FormattingEnabled = True
+        Me.lstReport.ItemHeight = 12
+        Me.lstReport.Location = New System.Drawing.Point(265, 153)
+        Me.lstReport.Name = "lstReport"
+        Me.lstReport.Size = New System.Drawing.Size(120, 88)
+        Me.lstReport.TabIndex = 50
+        Me.lstReport.Visible = False
+        '
+        'WizardControl1
+        '
+        Me.WizardControl1.BackButtonEnabled = False
+        Me.WizardControl1.BackButtonText = "< 上一步"
+        Me.WizardControl1.BackButtonVisible = True
+        Me.WizardControl1.CancelButtonEnabled = True
+        Me.WizardControl1.CancelButtonText = "取消"
+        Me.WizardControl1.CancelButtonVisible = True
+        Me.WizardControl1.Dock = System.Windows.Forms.DockStyle.Fill
+        Me.WizardControl1.FinishButtonText = "完成"
+        Me.WizardControl1.HelpButtonEnabled = True
+        Me.WizardControl1.HelpButtonText = "帮助"
+        Me.WizardControl1.HelpButtonVisible = True
+        Me.WizardControl1.Location = New System.Drawing.Point(0, 0)
+        Me.WizardControl1.Name = "WizardControl1"
+        Me.WizardControl1.NextButtonEnabled = True
+        Me.WizardControl1.NextButtonText = "下一步 >"
+        Me.WizardControl1.NextButtonVisible = True
+        Me.WizardControl1.Size = New System.Drawing.Size(472, 359)
+        Me.WizardControl1.WizardSteps.Add(Me.IntermediateStep6)
+        Me.WizardControl1.WizardSteps.Add(Me.IntermediateStep1)
+        Me.WizardControl1.WizardSteps.Add(Me.IntermediateStep2)
+        Me.WizardControl1.WizardSteps.Add(Me.IntermediateStep3)
+        Me.WizardControl1.WizardSteps.Add(Me.IntermediateStep4)
+        Me.WizardControl1.WizardSteps.Add(Me.IntermediateStep5)
+        '
+        'IntermediateStep6
+        '
+        Me.IntermediateStep6.BindingImage = CType(resources.GetObject("IntermediateStep6.BindingImage"), System.Drawing.Image)
+        Me.IntermediateStep6.Controls.Add(Me.Button10)
+        Me.IntermediateStep6.Controls.Add(Me.Button4)
+        Me.IntermediateStep6.Controls.Add(Me.Button3)
+        Me.IntermediateStep6.Controls.Add(Me.Button2)
+        Me.IntermediateStep6.Controls.Add(Me.Button1)
+        Me.IntermediateStep6.Controls.Add(Me.lstMapNO)
+        Me.IntermediateStep6.Name = "IntermediateStep6"
+        Me.IntermediateStep6.Subtitle = vbCrLf & "请添加标准图号，然后单击""下一步""。"
+        Me.IntermediateStep6.SubtitleFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
+        Me.IntermediateStep6.Title = "标准图号设置"
+        Me.IntermediateStep6.TitleFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
+        '
+        'Button10
+        '
+        Me.Button10.Location = New System.Drawing.Point(345, 167)
+        Me.Button10.Name = "Button10"
+        Me.Button10.Size = New System.Drawing.Size(114, 23)
+        Me.Button10.TabIndex = 13
+        Me.Button10.Text = "保存到文件..."
+        Me.Button10.UseVisualStyleBackColor = True
+        '
+        'Button4
+        '
+        Me.Button4.Location = New System.Drawing.Point(345, 196)
+        Me.Button4.Name = "Button4"
+        Me.Button4.Size = New System.Drawing.Size(114, 23)
+        Me.Button4.TabIndex = 5
+        Me.Button4.Text = "删除所有"
+        Me.Button4.UseVisualStyleBackColor = True
+        '
+        'Button3
+        '
+        Me.Button3.Location = New System.Drawing.Point(345, 138)
+        Me.Button3.Name = "Button3"
+        Me.Button3.Size = New System.Drawing.Size(114, 23)
+        Me.Button3.TabIndex = 4
+        Me.Button3.Text = "从文本文件导入"
+        Me.Button3.UseVisualStyleBackColor = True
+        '
+        'Button2
+        '
+        Me.Button2.Location = New System.Drawing.Point(345, 109)
+        Me.Button2.Name = "Button2"
+        Me.Button2.Size = New System.Drawing.Size(114, 23)
+        Me.Button2.TabIndex = 3
+        Me.Button2.Text = "删除"
+        Me.Button2.UseVisualStyleBackColor = True
+        '
+        'Button1
+        '
+        Me.Button1.Location = New System.Drawing.Point(345, 79)
+        Me.Button1.Name = "Button1"
+        Me.Button1.Size = New System.Drawing.Size(114, 23)
+        Me.Button1.TabIndex = 2
+        Me.Button1.Text = "增加"
+        Me.Button1.UseVisualStyleBackColor = True
+        '
+        'lstMapNO
+        '
+        Me.lstMapNO.FormattingEnabled = True
+        Me.lstMapNO.ItemHeight = 12
+        Me.lstMapNO.Location = New System.Drawing.Point(12, 79)
+        Me.lstMapNO.Name = "lstMapNO"
+        Me.lstMapNO.SelectionMode = System.Windows.Forms.SelectionMode.MultiExtended
+        Me.lstMapNO.Size = New System.Drawing.Size(316, 232)
+        Me.lstMapNO.TabIndex = 1
+        '
+        'IntermediateStep1
+        '
+        Me.IntermediateStep1.BindingImage = CType(resources.GetObject("IntermediateStep1.BindingImage"), System.Drawing.Image)
+        Me.IntermediateStep1.Controls.Add(Me.cmdAllOut1)
+        Me.IntermediateStep1.Controls.Add(Me.cmdOneOut1)
+        Me.IntermediateStep1.Controls.Add(Me.cmdAllIn1)
+        Me.IntermediateStep1.Controls.Add(Me.cmdOneIn1)
+        Me.IntermediateStep1.Controls.Add(Me.ListBox2)
+        Me.IntermediateStep1.Controls.Add(Me.Label2)
+        Me.IntermediateStep1.Controls.Add(Me.Label1)
+        Me.IntermediateStep1.Controls.Add(Me.ListBox1)
+        Me.IntermediateStep1.Name = "IntermediateStep1"
+        Me.IntermediateStep1.Subtitle = vbCrLf & "从可选的图层列表中选择要输出的图层，然后单击""下一步""。" & vbCrLf
+        Me.IntermediateStep1.SubtitleFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
+        Me.IntermediateStep1.Title = "输出图层选择"
+        Me.IntermediateStep1.TitleFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
+        '
+        'cmdAllOut1
+        '
+        Me.cmdAllOut1.Enabled = False
+        Me.cmdAllOut1.Location = New System.Drawing.Point(426, 251)
+        Me.cmdAllOut1.Name = "cmdAllOut1"
+        Me.cmdAllOut1.Size = New System.Drawing.Size(28, 23)
+        Me.cmdAllOut1.TabIndex = 15
+        Me.cmdAllOut1.Text = "<<"
+        Me.cmdAllOut1.UseVisualStyleBackColor = True
+        '
+        'cmdOneOut1
+        '
+        Me.cmdOneOut1.Enabled = False
+        Me.cmdOneOut1.Location = New System.Drawing.Point(426, 224)
+        Me.cmdOneOut1.Name = "cmdOneOut1"
+        Me.cmdOneOut1.Size = New System.Drawing.Size(28, 23)
+        Me.cmdOneOut1.TabIndex = 14
+        Me.cmdOneOut1.Text = "<"
+        Me.cmdOneOut1.UseVisualStyleBackColor = True
+        '
+        'cmdAllIn1
+        '
+        Me.cmdAllIn1.Location = New System.Drawing.Point(426, 107)
+        Me.cmdAllIn1.Name = "cmdAllIn1"
+        Me.cmdAllIn1.Size = New System.Drawing.Size(28, 23)
+        Me.cmdAllIn1.TabIndex = 13
+        Me.cmdAllIn1.Text = ">>"
+        Me.cmdAllIn1.UseVisualStyleBackColor = True
+        '
+        'cmdOneIn1
+        '
+        Me.cmdOneIn1.Enabled = False
+        Me.cmdOneIn1.Location = New System.Drawing.Point(426, 82)
+        Me.cmdOneIn1.Name = "cmdOneIn1"
+        Me.cmdOneIn1.Size = New System.Drawing.Size(28, 23)
+        Me.cmdOneIn1.TabIndex = 12
+        Me.cmdOneIn1.Text = ">"
+        Me.cmdOneIn1.UseVisualStyleBackColor = True
+        '
+        'ListBox2
+        '
+        Me.ListBox2.FormattingEnabled = True
+        Me.ListBox2.ItemHeight = 12
+        Me.ListBox2.Location = New System.Drawing.Point(23, 223)
+        Me.ListBox2.Name = "ListBox2"
+        Me.ListBox2.SelectionMode = System.Windows.Forms.SelectionMode.MultiExtended
+        Me.ListBox2.Size = New System.Drawing.Size(390, 88)
+        Me.ListBox2.TabIndex = 11
+        Me.ToolTip1.SetToolTip(Me.ListBox2, "双击一个图层可以进行查询选择")
+        '
+        'Label2
+        '
+        Me.Label2.AutoSize = True
+        Me.Label2.Location = New System.Drawing.Point(21, 208)
+        Me.Label2.Name = "Label2"
+        Me.Label2.Size = New System.Drawing.Size(89, 12)
+        Me.Label2.TabIndex = 10
+        Me.Label2.Text = "输出图层列表："
+        '
+        'Label1
+        '
+        Me.Label1.AutoSize = True
+        Me.Label1.Location = New System.Drawing.Point(21, 68)
+        Me.Label1.Name = "Label1"
+        Me.Label1.Size = New System.Drawing.Size(89, 12)
+        Me.Label1.TabIndex = 9
+        Me.Label1.Text = "可选图层列表："
+        '
+        'ListBox1
+        '
+        Me.ListBox1.FormattingEnabled = True
+        Me.ListBox1.ItemHeight = 12
+        Me.ListBox1.Location = New System.Drawing.Point(23, 88)
+        Me.ListBox1.Name = "ListBox1"
+        Me.ListBox1.SelectionMode = System.Windows.Forms.SelectionMode.MultiExtended
+        Me.ListBox1.Size = New System.Drawing.Size(390, 112)
+        Me.ListBox1.TabIndex = 8
+        '
+        'IntermediateStep2
+        '
+        Me.IntermediateStep2.BindingImage = CType(resources.GetObject("IntermediateStep2.BindingImage"), System.Drawing.Image)
+        Me.IntermediateStep2.Controls.Add(Me.chbFeatureUnion)
+        Me.IntermediateStep2.Controls.Add(Me.Label4)
+        Me.IntermediateStep2.Controls.Add(Me.Label3)
+        Me.IntermediateStep2.Name = "IntermediateStep2"
+        Me.IntermediateStep2.Subtitle = vbCrLf & "显示输出数据的坐标系统等。然后按""下一步""继续。" & vbCrLf
+        Me.IntermediateStep2.SubtitleFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
+        Me.IntermediateStep2.Title = "当前输出范围"
+        Me.IntermediateStep2.TitleFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
+        '
+        'chbFeatureUnion
+        '
+        Me.chbFeatureUnion.AutoSize = True
+        Me.chbFeatureUnion.Location = New System.Drawing.Point(26, 203)
+        Me.chbFeatureUnion.Name = "chbFeatureUnion"
+        Me.chbFeatureUnion.Size = New System.Drawing.Size(348, 16)
+        Me.chbFeatureUnion.TabIndex = 7
+        Me.chbFeatureUnion.Text = "有多个裁切对象，最终数据输出到一个（仅对矢量数据输出）"
+        Me.chbFeatureUnion.UseVisualStyleBackColor = True
+        '
+        'Label4
+        '
+        Me.Label4.AutoSize = True
+        Me.Label4.Location = New System.Drawing.Point(47, 96)
+        Me.Label4.Name = "Label4"
+        Me.Label4.Size = New System.Drawing.Size(41, 12)
+        Me.Label4.TabIndex = 6
+        Me.Label4.Text = "Label4"
+        '
+        'Label3
+        '
+        Me.Label3.AutoSize = True
+        Me.Label3.Location = New System.Drawing.Point(24, 74)
+        Me.Label3.Name = "Label3"
+        Me.Label3.Size = New System.Drawing.Size(101, 12)
+        Me.Label3.TabIndex = 5
+        Me.Label3.Text = "输出的坐标系统："
+        '
+        'IntermediateStep3
+        '
+        Me.IntermediateStep3.BindingImage = CType(resources.GetObject("IntermediateStep3.BindingImage"), System.Drawing.Image)
+        Me.IntermediateStep3.Controls.Add(Me.GroupBox2)
+        Me.IntermediateStep3.Controls.Add(Me.Button5)
+        Me.IntermediateStep3.Controls.Add(Me.TextBox1)
+        Me.IntermediateStep3.Controls.Add(Me.Label9)
+        Me.IntermediateStep3.Controls.Add(Me.GroupBox3)
+        Me.IntermediateStep3.Name = "IntermediateStep3"
+        Me.IntermediateStep3.Subtitle = vbCrLf & "选择输出矢量文件的格式和输出文件名。" & vbCrLf
+        Me.IntermediateStep3.SubtitleFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
+        Me.IntermediateStep3.Title = "矢量数据输出设置"
+        Me.IntermediateStep3.TitleFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
+        '
+        'GroupBox2
+        '
+        Me.GroupBox2.Controls.Add(Me.GBoxDXF)
+        Me.GroupBox2.Controls.Add(Me.optFileGDB)
+        Me.GroupBox2.Controls.Add(Me.optMDB)
+        Me.GroupBox2.Controls.Add(Me.optSHP)
+        Me.GroupBox2.Location = New System.Drawing.Point(13, 73)
+        Me.GroupBox2.Name = "GroupBox2"
+        Me.GroupBox2.Size = New System.Drawing.Size(451, 169)
+        Me.GroupBox2.TabIndex = 11
+        Me.GroupBox2.TabStop = False
+        Me.GroupBox2.Text = "输出文件选项"
+        '
+        'GBoxDXF
+        '
+        Me.GBoxDXF.Controls.Add(Me.optFileDXF)
+        Me.GBoxDXF.Controls.Add(Me.optOut)
+        Me.GBoxDXF.Controls.Add(Me.optCut)
+        Me.GBoxDXF.Enabled = False
+        Me.GBoxDXF.Location = New System.Drawing.Point(183, 137)
+        Me.GBoxDXF.Name = "GBoxDXF"
+        Me.GBoxDXF.Size = New System.Drawing.Size(219, 28)
+        Me.GBoxDXF.TabIndex = 10
+        Me.GBoxDXF.TabStop = False
+        Me.GBoxDXF.Visible = False
+        '
+        'optFileDXF
+        '
+        Me.optFileDXF.AutoSize = True
+        Me.optFileDXF.Location = New System.Drawing.Point(27, 8)
+        Me.optFileDXF.Name = "optFileDXF"
+        Me.optFileDXF.Size = New System.Drawing.Size(107, 16)
+        Me.optFileDXF.TabIndex = 9
+        Me.optFileDXF.Text = "DXF文件(*.dxf)"
+        Me.optFileDXF.UseVisualStyleBackColor = True
+        Me.optFileDXF.Visible = False
+        '
+        'optOut
+        '
+        Me.optOut.AutoSize = True
+        Me.optOut.Location = New System.Drawing.Point(27, 30)
+        Me.optOut.Name = "optOut"
+        Me.optOut.Size = New System.Drawing.Size(71, 16)
+        Me.optOut.TabIndex = 11
+        Me.optOut.Text = "打散输出"
+        Me.optOut.UseVisualStyleBackColor = True
+        '
+        'optCut
+        '
+        Me.optCut.AutoSize = True
+        Me.optCut.Location = New System.Drawing.Point(109, 30)
+        Me.optCut.Name = "optCut"
+        Me.optCut.Size = New System.Drawing.Size(83, 16)
+        Me.optCut.TabIndex = 10
+        Me.optCut.Text = "不打散输出"
+        Me.optCut.UseVisualStyleBackColor = True
+        '
+        'optFileGDB
+        '
+        Me.optFileGDB.AutoSize = True
+        Me.optFileGDB.Location = New System.Drawing.Point(13, 111)
+        Me.optFileGDB.Name = "optFileGDB"
+        Me.optFileGDB.Size = New System.Drawing.Size(161, 16)
+        Me.optFileGDB.TabIndex = 2
+        Me.optFileGDB.Text = "文件型空间数据库(*.gdb)"
+        Me.optFileGDB.UseVisualStyleBackColor = True
+        '
+        'optMDB
+        '
+        Me.optMDB.AutoSize = True
+        Me.optMDB.Checked = True
+        Me.optMDB.Location = New System.Drawing.Point(13, 73)
+        Me.optMDB.Name = "optMDB"
+        Me.optMDB.Size = New System.Drawing.Size(149, 16)
+        Me.optMDB.TabIndex = 1
+        Me.optMDB.TabStop = True
+        Me.optMDB.Text = "个人空间数据库(*.mdb)"
+        Me.optMDB.UseVisualStyleBackColor = True
+        '
+        'optSHP
+        '
+        Me.optSHP.AutoSize = True
+        Me.optSHP.Location = New System.Drawing.Point(13, 43)
+        Me.optSHP.Name = "optSHP"
+        Me.optSHP.Size = New System.Drawing.Size(107, 16)
+        Me.optSHP.TabIndex = 0
+        Me.optSHP.Text = "SHP文件(*.shp)"
+        Me.optSHP.UseVisualStyleBackColor = True
+        '
+        'Button5
+        '
+        Me.Button5.Font = New System.Drawing.Font("Arial", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Button5.Location = New System.Drawing.Point(399, 278)
+        Me.Button5.Name = "Button5"
+        Me.Button5.Size = New System.Drawing.Size(57, 23)
+        Me.Button5.TabIndex = 9
+        Me.Button5.Text = "选择..."
+        Me.Button5.UseVisualStyleBackColor = True
+        '
+        'TextBox1
+        '
+        Me.TextBox1.Location = New System.Drawing.Point(13, 280)
+        Me.TextBox1.Name = "TextBox1"
+        Me.TextBox1.ReadOnly = True
+        Me.TextBox1.Size = New System.Drawing.Size(380, 21)
+        Me.TextBox1.TabIndex = 8
+        '
+        'Label9
+        '
+        Me.Label9.AutoSize = True
+        Me.Label9.Location = New System.Drawing.Point(11, 262)
+        Me.Label9.Name = "Label9"
+        Me.Label9.Size = New System.Drawing.Size(161, 12)
+        Me.Label9.TabIndex = 7
+        Me.Label9.Text = "输入要输出文件的路径名称："
+        '
+        'GroupBox3
+        '
+        Me.GroupBox3.Controls.Add(Me.tbUpdateProjectName)
+        Me.GroupBox3.Controls.Add(Me.Label11)
+        Me.GroupBox3.Controls.Add(Me.OptionUpdate)
+        Me.GroupBox3.Controls.Add(Me.OptionOutput)
+        Me.GroupBox3.Location = New System.Drawing.Point(270, 228)
+        Me.GroupBox3.Name = "GroupBox3"
+        Me.GroupBox3.Size = New System.Drawing.Size(151, 10)
+        Me.GroupBox3.TabIndex = 6
+        Me.GroupBox3.TabStop = False
+        Me.GroupBox3.Text = "输出目标选项"
+        Me.GroupBox3.Visible = False
+        '
+        'tbUpdateProjectName
+        '
+        Me.tbUpdateProjectName.Enabled = False
+        Me.tbUpdateProjectName.Location = New System.Drawing.Point(118, 64)
+        Me.tbUpdateProjectName.Name = "tbUpdateProjectName"
+        Me.tbUpdateProjectName.Size = New System.Drawing.Size(76, 21)
+        Me.tbUpdateProjectName.TabIndex = 5
+        '
+        'Label11
+        '
+        Me.Label11.AutoSize = True
+        Me.Label11.Enabled = False
+        Me.Label11.Location = New System.Drawing.Point(45, 68)
+        Me.Label11.Name = "Label11"
+        Me.Label11.Size = New System.Drawing.Size(77, 12)
+        Me.Label11.TabIndex = 4
+        Me.Label11.Text = "更新工程名："
+        '
+        'OptionUpdate
+        '
+        Me.OptionUpdate.AutoSize = True
+        Me.OptionUpdate.Location = New System.Drawing.Point(23, 42)
+        Me.OptionUpdate.Name = "OptionUpdate"
+        Me.OptionUpdate.Size = New System.Drawing.Size(95, 16)
+        Me.OptionUpdate.TabIndex = 1
+        Me.OptionUpdate.Text = "输出用于更新"
+        Me.OptionUpdate.UseVisualStyleBackColor = True
+        '
+        'OptionOutput
+        '
+        Me.OptionOutput.AutoSize = True
+        Me.OptionOutput.Checked = True
+        Me.OptionOutput.Location = New System.Drawing.Point(23, 20)
+        Me.OptionOutput.Name = "OptionOutput"
+        Me.OptionOutput.Size = New System.Drawing.Size(95, 16)
+        Me.OptionOutput.TabIndex = 0
+        Me.OptionOutput.TabStop = True
+        Me.OptionOutput.Text = "输出用于分发"
+        Me.OptionOutput.UseVisualStyleBackColor = True
+        '
+        'IntermediateStep4
+        '
+        Me.IntermediateStep4.BindingImage = CType(resources.GetObject("IntermediateStep4.BindingImage"), System.Drawing.Image)
+        Me.IntermediateStep4.Controls.Add(Me.Button6)
+        Me.IntermediateStep4.Controls.Add(Me.txtImageFileName)
+        Me.IntermediateStep4.Controls.Add(Me.Label15)
+        Me.IntermediateStep4.Controls.Add(Me.GroupBox4)
+        Me.IntermediateStep4.Controls.Add(Me.ComboBox1)
+        Me.IntermediateStep4.Controls.Add(Me.Label10)
+        Me.IntermediateStep4.Name = "IntermediateStep4"
+        Me.IntermediateStep4.Subtitle = vbCrLf & "选择输出图像的文件格式、分辨率大小和输出文件名等。" & vbCrLf
+        Me.IntermediateStep4.SubtitleFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
+        Me.IntermediateStep4.Title = "栅格图像输出选项"
+        Me.IntermediateStep4.TitleFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
+        '
+        'Button6
+        '
+        Me.Button6.Font = New System.Drawing.Font("Arial", 9.0!, System.Drawing.FontStyle.Regular, System.Drawing.GraphicsUnit.Point, CType(0, Byte))
+        Me.Button6.Location = New System.Drawing.Point(403, 205)
+        Me.Button6.Name = "Button6"
+        Me.Button6.Size = New System.Drawing.Size(57, 23)
+        Me.Button6.TabIndex = 21
+        Me.Button6.Text = "选择..."
+        Me.Button6.UseVisualStyleBackColor = True
+        '
+        'txtImageFileName
+        '
+        Me.txtImageFileName.Location = New System.Drawing.Point(36, 207)
+        Me.txtImageFileName.Name = "txtImageFileName"
+        Me.txtImageFileName.ReadOnly = True
+        Me.txtImageFileName.Size = New System.Drawing.Size(361, 21)
+        Me.txtImageFileName.TabIndex = 20
+        '
+        'Label15
+        '
+        Me.Label15.AutoSize = True
+        Me.Label15.Location = New System.Drawing.Point(35, 189)
+        Me.Label15.Name = "Label15"
+        Me.Label15.Size = New System.Drawing.Size(137, 12)
+        Me.Label15.TabIndex = 19
+        Me.Label15.Text = "输入要输出的图像目录："
+        '
+        'GroupBox4
+        '
+        Me.GroupBox4.Controls.Add(Me.txtXStep)
+        Me.GroupBox4.Controls.Add(Me.Label13)
+        Me.GroupBox4.Location = New System.Drawing.Point(31, 101)
+        Me.GroupBox4.Name = "GroupBox4"
+        Me.GroupBox4.Size = New System.Drawing.Size(391, 72)
+        Me.GroupBox4.TabIndex = 18
+        Me.GroupBox4.TabStop = False
+        Me.GroupBox4.Text = "地面分辨率"
+        '
+        'txtXStep
+        '
+        Me.txtXStep.Location = New System.Drawing.Point(163, 30)
+        Me.txtXStep.Name = "txtXStep"
+        Me.txtXStep.Size = New System.Drawing.Size(73, 21)
+        Me.txtXStep.TabIndex = 7
+        Me.txtXStep.Text = "255"
+        '
+        'Label13
+        '
+        Me.Label13.AutoSize = True
+        Me.Label13.Location = New System.Drawing.Point(12, 35)
+        Me.Label13.Name = "Label13"
+        Me.Label13.Size = New System.Drawing.Size(119, 12)
+        Me.Label13.TabIndex = 6
+        Me.Label13.Text = "新的地面分辨率 　："
+        '
+        'ComboBox1
+        '
+        Me.ComboBox1.FormattingEnabled = True
+        Me.ComboBox1.Items.AddRange(New Object() {"TIFF格式", "GRID格式", "IMAGINE的IMG格式"})
+        Me.ComboBox1.Location = New System.Drawing.Point(121, 73)
+        Me.ComboBox1.Name = "ComboBox1"
+        Me.ComboBox1.Size = New System.Drawing.Size(145, 20)
+        Me.ComboBox1.TabIndex = 12
+        '
+        'Label10
+        '
+        Me.Label10.AutoSize = True
+        Me.Label10.Location = New System.Drawing.Point(29, 76)
+        Me.Label10.Name = "Label10"
+        Me.Label10.Size = New System.Drawing.Size(89, 12)
+        Me.Label10.TabIndex = 11
+        Me.Label10.Text = "输出文件类型："
+        '
+        'IntermediateStep5
+        '
+        Me.IntermediateStep5.BindingImage = CType(resources.GetObject("IntermediateStep5.BindingImage"), System.Drawing.Image)
+        Me.IntermediateStep5.Controls.Add(Me.ProgressBar2)
+        Me.IntermediateStep5.Controls.Add(Me.lbLayerMessage)
+        Me.IntermediateStep5.Controls.Add(Me.ProgressBar1)
+        Me.IntermediateStep5.Controls.Add(Me.lbMainMessage)
+        Me.IntermediateStep5.Name = "IntermediateStep5"
+        Me.IntermediateStep5.Subtitle = vbCrLf & "按""完成""开始按照刚才您设的选项从数据库中提取数据。"
+        Me.IntermediateStep5.SubtitleFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!)
+        Me.IntermediateStep5.Title = "完成设置"
+        Me.IntermediateStep5.TitleFont = New System.Drawing.Font("Microsoft Sans Serif", 8.25!, System.Drawing.FontStyle.Bold)
+        '
+        'ProgressBar2
+        '
+        Me.ProgressBar2.Location = New System.Drawing.Point(31, 157)
+        Me.ProgressBar2.Name = "ProgressBar2"
+        Me.ProgressBar2.Size = New System.Drawing.Size(389, 21)
+        Me.ProgressBar2.TabIndex = 10
+        '
+        'lbLayerMessage
+        '
+        Me.lbLayerMessage.AutoSize = True
+        Me.lbLayerMessage.Location = New System.Drawing.Point(32, 133)
+        Me.lbLayerMessage.Name = "lbLayerMessage"
+        Me.lbLayerMessage.Size = New System.Drawing.Size(65, 12)
+        Me.lbLayerMessage.TabIndex = 9
+        Me.lbLayerMessage.Text = "总的进度："
+        '
+        'ProgressBar1
+        '
+        Me.ProgressBar1.Location = New System.Drawing.Point(31, 97)
+        Me.ProgressBar1.Name = "ProgressBar1"
+        Me.ProgressBar1.Size = New System.Drawing.Size(389, 21)
+        Me.ProgressBar1.TabIndex = 8
+        '
+        'lbMainMessage
+        '
+        Me.lbMainMessage.AutoSize = True
+        Me.lbMainMessage.Location = New System.Drawing.Point(30, 82)
+        Me.lbMainMessage.Name = "lbMainMessage"
+        Me.lbMainMessage.Size = New System.Drawing.Size(65, 12)
+        Me.lbMainMessage.TabIndex = 7
+        Me.lbMainMessage.Text = "总的进度："
+        '
+        'OpenFileDialog1
+        '
+        Me.OpenFileDialog1.Filter = "文本文件(*.txt)|*.txt|所有文件(*.*)|*.*"
+        Me.OpenFileDialog1.Title = "选择记载Coverage存放数据的文本文件"
+        '
+        'OpenFileDialog2
+        '
+        Me.OpenFileDialog2.Filter = "ACCESS数据库文件(*.MDB)|*.mdb"
+        Me.OpenFileDialog2.Title = "选择输出DXF的模版文件"
+        '
+        'frmStandardMapNoClip
+        '
+        Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 12.0!)
+        Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
+        Me.ClientSize = New System.Drawing.Size(472, 359)
+        Me.Controls.Add(Me.WizardControl1)
+        Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedDialog
+        Me.MaximizeBox = False
+        Me.MinimizeBox = False
+        Me.Name = "frmStandardMapNoClip"
+        Me.StartPosition = System.Windows.Forms.FormStartPosition.CenterScreen
+        Me.Text = "空间数据提取 "
+        Me.IntermediateStep6.ResumeLayout(False)
+        Me.IntermediateStep1.ResumeLayout(False)
+        Me.IntermediateStep1.PerformLayout()
+        Me.IntermediateStep2.ResumeLayout(False)
+        Me.IntermediateStep2.PerformLayout()
+        Me.IntermediateStep3.ResumeLayout(False)
+        Me.IntermediateStep3.PerformLayout()
+        Me.GroupBox2.ResumeLayout(False)
+        Me.GroupBox2.PerformLayout()
+        Me.GBoxDXF.ResumeLayout(False)
+        Me.GBoxDXF.PerformLayout()
+        Me.GroupBox3.ResumeLayout(False)
+        Me.GroupBox3.PerformLayout()
+        Me.IntermediateStep4.ResumeLayout(False)
+        Me.IntermediateStep4.PerformLayout()
+        Me.GroupBox4.ResumeLayout(False)
+        Me.GroupBox4.PerformLayout()
+        Me.IntermediateStep5.ResumeLayout(False)
+        Me.IntermediateStep5.PerformLayout()
+        Me.ResumeLayout(False)
+
+    End Sub
+    Friend WithEvents lstReport As System.Windows.Forms.ListBox
+    Friend WithEvents WizardControl1 As WizardBase.WizardControl
+    Friend WithEvents IntermediateStep1 As WizardBase.IntermediateStep
+    Friend WithEvents cmdAllOut1 As System.Windows.Forms.Button
+    Friend WithEvents cmdOneOut1 As System.Windows.Forms.Button
+    Friend WithEvents cmdAllIn1 As System.Windows.Forms.Button
+    Friend WithEvents cmdOneIn1 As System.Windows.Forms.Button
+    Friend WithEvents ListBox2 As System.Windows.Forms.ListBox
+    Friend WithEvents Label2 As System.Windows.Forms.Label
+    Friend WithEvents Label1 As System.Windows.Forms.Label
+    Friend WithEvents ListBox1 As System.Windows.Forms.ListBox
+    Friend WithEvents IntermediateStep2 As WizardBase.IntermediateStep
+    Friend WithEvents IntermediateStep3 As WizardBase.IntermediateStep
+    Friend WithEvents IntermediateStep4 As WizardBase.IntermediateStep
+    Friend WithEvents IntermediateStep5 As WizardBase.IntermediateStep
+    Friend WithEvents Label4 As System.Windows.Forms.Label
+    Friend WithEvents Label3 As System.Windows.Forms.Label
+    Friend WithEvents Button5 As System.Windows.Forms.Button
+    Friend WithEvents TextBox1 As System.Windows.Forms.TextBox
+    Friend WithEvents Label9 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox3 As System.Windows.Forms.GroupBox
+    Friend WithEvents OptionUpdate As System.Windows.Forms.RadioButton
+    Friend WithEvents OptionOutput As System.Windows.Forms.RadioButton
+    Friend WithEvents Button6 As System.Windows.Forms.Button
+    Friend WithEvents txtImageFileName As System.Windows.Forms.TextBox
+    Friend WithEvents Label15 As System.Windows.Forms.Label
+    Friend WithEvents GroupBox4 As System.Windows.Forms.GroupBox
+    Friend WithEvents txtXStep As System.Windows.Forms.TextBox
+    Friend WithEvents Label13 As System.Windows.Forms.Label
+    Friend WithEvents ComboBox1 As System.Windows.Forms.ComboBox
+    Friend WithEvents Label10 As System.Windows.Forms.Label
+    Friend WithEvents ProgressBar2 As System.Windows.Forms.ProgressBar
+    Friend WithEvents lbLayerMessage As System.Windows.Forms.Label
+    Friend WithEvents ProgressBar1 As System.Windows.Forms.ProgressBar
+    Friend WithEvents lbMainMessage As System.Windows.Forms.Label
+    Friend WithEvents IntermediateStep6 As WizardBase.IntermediateStep
+    Friend WithEvents Button4 As System.Windows.Forms.Button
+    Friend WithEvents Button3 As System.Windows.Forms.Button
+    Friend WithEvents Button2 As System.Windows.Forms.Button
+    Friend WithEvents Button1 As System.Windows.Forms.Button
+    Friend WithEvents lstMapNO As System.Windows.Forms.ListBox
+    Friend WithEvents FolderBrowserDialog1 As System.Windows.Forms.FolderBrowserDialog
+    Friend WithEvents SaveFileDialog1 As System.Windows.Forms.SaveFileDialog
+    Friend WithEvents Button10 As System.Windows.Forms.Button
+    Friend WithEvents OpenFileDialog1 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents chbFeatureUnion As System.Windows.Forms.CheckBox
+    Friend WithEvents tbUpdateProjectName As System.Windows.Forms.TextBox
+    Friend WithEvents Label11 As System.Windows.Forms.Label
+    Friend WithEvents OpenFileDialog2 As System.Windows.Forms.OpenFileDialog
+    Friend WithEvents GroupBox2 As System.Windows.Forms.GroupBox
+    Friend WithEvents optFileDXF As System.Windows.Forms.RadioButton
+    Friend WithEvents GBoxDXF As System.Windows.Forms.GroupBox
+    Friend WithEvents optOut As System.Windows.Forms.RadioButton
+    Friend WithEvents optCut As System.Windows.Forms.RadioButton
+    Friend WithEvents optFileGDB As System.Windows.Forms.RadioButton
+    Friend WithEvents optMDB As System.Windows.Forms.RadioButton
+    Friend WithEvents optSHP As System.Windows.Forms.RadioButton
+    Friend WithEvents ToolTip1 As System.Windows.Forms.ToolTip
+
+End Class
