@@ -2,9 +2,7 @@
 ''' Button command, not a tool. A click opens frmCustomMapNoClip modally with the map and spatial
 ''' reference given to the constructor.
 ''' </summary>
-<Runtime.InteropServices.Guid("932c0efd-d5f5-4127-99ec-125d53a8a6fb"), _
-  Runtime.InteropServices.ProgId("DataPickup.CustomMapNoClip"), _
-  Runtime.InteropServices.ClassInterface(Runtime.InteropServices.ClassInterfaceType.None), _
+<Runtime.InteropServices.ProgId("DataPickup.CustomMapNoClip"), _
   Microsoft.VisualBasic.ComClass("932c0efd-d5f5-4127-99ec-125d53a8a6fb", "e6a87565-f9bb-49b7-93ad-9e94be64f944", "0ac934c4-3e4e-4f44-b1f6-1f525abbceda")> _
 Public NotInheritable Class CustomMapNoClip
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand

@@ -11,9 +11,7 @@ Imports ESRI.ArcGIS.Geometry
 ''' COM-visible map tool. The user drags a circle on the map, and the circle itself is passed to
 ''' frmDrawObjectClip as the clip shape. The GUID here must equal ClassId below.
 ''' </summary>
-<Runtime.InteropServices.Guid("43611586-6dd3-43b1-b352-83a4f908f0f7"), _
-  ClassInterface(ClassInterfaceType.None), _
-  ProgId("DataPickup.ExportByCircleTool"), _
+<ProgId("DataPickup.ExportByCircleTool"), _
   ComClass(ExportByCircleTool.ClassId, ExportByCircleTool.InterfaceId, ExportByCircleTool.EventsId)> _
 Public NotInheritable Class ExportByCircleTool
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool

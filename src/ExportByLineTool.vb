@@ -12,8 +12,7 @@ Imports ESRI.ArcGIS.Geometry
 ''' COM-visible map tool. The user draws a polyline, which is drawn on the map and handed to
 ''' frmDrawObjectClip with True, as in the point tool.
 ''' </summary>
-<Runtime.InteropServices.Guid("293c74ed-68f0-4f48-b402-d024cc54fbd8"), _
-  ClassInterface(ClassInterfaceType.None), ProgId("DataPickup.ExportByLineTool"), _
+<ProgId("DataPickup.ExportByLineTool"), _
   ComClass(ExportByLineTool.ClassId, ExportByLineTool.InterfaceId, ExportByLineTool.EventsId)> _
 Public NotInheritable Class ExportByLineTool
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool

@@ -12,9 +12,7 @@ Imports ESRI.ArcGIS.Geometry
 ''' COM-visible map tool. A single clicked point is drawn and handed to frmDrawObjectClip with True,
 ''' as in the line tool.
 ''' </summary>
-<Runtime.InteropServices.Guid("118c9102-5091-48b5-b5d1-b3e3fd27e786"), _
-  ClassInterface(ClassInterfaceType.None), _
-  ProgId("DataPickup.ExportByPointTool"), _
+<ProgId("DataPickup.ExportByPointTool"), _
   ComClass(ExportByPointTool.ClassId, ExportByPointTool.InterfaceId, ExportByPointTool.EventsId)> _
 Public NotInheritable Class ExportByPointTool
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseTool

@@ -11,9 +11,7 @@ Imports System
 Imports System.Drawing
 Imports System.Windows.Forms
 
-<ClassInterface(ClassInterfaceType.None)>
 <ComClass(SelectedFeaturesExportCmd.ClassId, SelectedFeaturesExportCmd.InterfaceId, SelectedFeaturesExportCmd.EventsId)>
-<Guid("58d26177-b417-4e13-a86a-039febfb2ebb")>
 <ProgId("DataPickup.SelectedFeaturesExportCmd")>
 Public NotInheritable Class SelectedFeaturesExportCmd
     Inherits BaseCommand

@@ -12,10 +12,8 @@ Imports ESRI.ArcGIS.Carto
 ''' <summary>
 ''' Summary description for StandardMapNoClip.
 ''' </summary>
-<Guid("995c224d-c2ad-479a-8aee-9811dd3896a5")> _
 <ComClass(StandardMapNoClip.ClassId, StandardMapNoClip.InterfaceId, StandardMapNoClip.EventsId)> _
 <ProgId("DataPickup.StandardMapNoClip")> _
-<ClassInterface(ClassInterfaceType.None)> _
 Public NotInheritable Class StandardMapNoClip
     Inherits BaseCommand
 

@@ -5,9 +5,7 @@ Imports System.Windows.Forms
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.ADF.CATIDs
 
-<Guid("ff81ef4c-9c46-45fc-87fd-5f5e42d43e5c"), _
-  ClassInterface(ClassInterfaceType.None), _
-  ComClass(clsOutputRasterBySelectObject.ClassId, clsOutputRasterBySelectObject.InterfaceId, clsOutputRasterBySelectObject.EventsId), _
+<ComClass(clsOutputRasterBySelectObject.ClassId, clsOutputRasterBySelectObject.InterfaceId, clsOutputRasterBySelectObject.EventsId), _
   ProgId("DataPickup.clsOutputRasterBySelectObject")> _
 Public NotInheritable Class clsOutputRasterBySelectObject
     Inherits ESRI.ArcGIS.ADF.BaseClasses.BaseCommand

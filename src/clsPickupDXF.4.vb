@@ -9,7 +9,7 @@ Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.DataSourcesGDB
 Imports ESRI.ArcGIS.DataSourcesFile
 Imports System.Runtime.InteropServices.Marshal
-Imports System.Runtime.InteropServices.ComTypes.ITypeLib
+Imports System.Runtime.InteropServices.ComTypes
 Imports System.Threading.Thread
 Imports ESRI.ArcGIS.Framework
 Imports System.Runtime.CompilerServices

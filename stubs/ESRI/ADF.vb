@@ -1,0 +1,92 @@
+' Stand-in for ESRI.ArcGIS.ADF (ArcObjects .NET ADF): the command and tool base classes and the
+' component-category registration, which has no registry to write to here.
+Imports ESRI.ArcGIS.SystemUI
+
+Namespace ESRI.ArcGIS.ADF.BaseClasses
+
+    Public MustInherit Class BaseCommand
+        Implements ICommand
+
+        Protected m_bitmap As System.Drawing.Bitmap
+        Protected m_caption As String = ""
+        Protected m_category As String = ""
+        Protected m_message As String = ""
+        Protected m_name As String = ""
+        Protected m_toolTip As String = ""
+        Protected m_helpFile As String = ""
+        Protected m_helpID As Integer
+        Protected m_enabled As Boolean = True
+        Protected m_checked As Boolean
+
+        Public MustOverride Sub OnCreate(ByVal hook As Object) Implements ICommand.OnCreate
+        Public MustOverride Sub OnClick() Implements ICommand.OnClick
+
+        Public Overridable ReadOnly Property Enabled As Boolean Implements ICommand.Enabled
+            Get
+                Return m_enabled
+            End Get
+        End Property
+
+        Public Overridable ReadOnly Property Name As String Implements ICommand.Name
+            Get
+                Return m_name
+            End Get
+        End Property
+
+        Public Overridable ReadOnly Property Caption As String Implements ICommand.Caption
+            Get
+                Return m_caption
+            End Get
+        End Property
+
+        Public Overridable ReadOnly Property Checked As Boolean
+            Get
+                Return m_checked
+            End Get
+        End Property
+    End Class
+
+    Public MustInherit Class BaseTool
+        Inherits BaseCommand
+        Implements ITool
+
+        Protected m_cursor As System.Windows.Forms.Cursor
+        Protected m_deactivate As Boolean = True
+
+        Public Overridable Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer) Implements ITool.OnMouseDown
+        End Sub
+
+        Public Overridable Sub OnMouseMove(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer) Implements ITool.OnMouseMove
+        End Sub
+
+        Public Overridable Sub OnMouseUp(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer) Implements ITool.OnMouseUp
+        End Sub
+
+        Public Overridable Sub OnDblClick() Implements ITool.OnDblClick
+        End Sub
+
+        Public Overridable Function Deactivate() As Boolean Implements ITool.Deactivate
+            Return m_deactivate
+        End Function
+    End Class
+
+End Namespace
+
+Namespace ESRI.ArcGIS.ADF.CATIDs
+
+    ''' <summary>Component categories. Registration writes nothing: there is no registry here.</summary>
+    Public NotInheritable Class ControlsCommands
+        Public Shared Sub Register(ByVal regKey As String)
+        End Sub
+        Public Shared Sub Unregister(ByVal regKey As String)
+        End Sub
+    End Class
+
+    Public NotInheritable Class MxCommands
+        Public Shared Sub Register(ByVal regKey As String)
+        End Sub
+        Public Shared Sub Unregister(ByVal regKey As String)
+        End Sub
+    End Class
+
+End Namespace

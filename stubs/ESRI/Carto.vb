@@ -1,0 +1,635 @@
+' Stand-in for ESRI.ArcGIS.Carto (ArcObjects): the map (IMap, IActiveView, IGraphicsContainer),
+' feature and raster layers, selection, and the drawing of the visible layers with
+' System.Drawing into the bitmap that an exporter's device context names.
+Imports System.Drawing
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Display
+
+Namespace ESRI.ArcGIS.Carto
+
+    Public Enum esriViewDrawPhase
+        esriViewNone = 0
+        esriViewBackground = 1
+        esriViewGeography = 2
+        esriViewGeoSelection = 4
+        esriViewGraphics = 8
+        esriViewGraphicSelection = 16
+        esriViewForeground = 32
+        esriViewAll = 255
+    End Enum
+
+    Public Enum esriSelectionResultEnum
+        esriSelectionResultNew = 0
+        esriSelectionResultAdd = 1
+        esriSelectionResultSubtract = 2
+        esriSelectionResultAnd = 3
+        esriSelectionResultXOR = 4
+    End Enum
+
+    Public Interface ILayer
+        Property Name As String
+        Property Visible As Boolean
+        ReadOnly Property Valid As Boolean
+        ReadOnly Property AreaOfInterest As IEnvelope
+        WriteOnly Property SpatialReference As ISpatialReference
+    End Interface
+
+    Public Interface IFeatureLayer
+        Inherits ILayer
+        Property FeatureClass As IFeatureClass
+        Property Selectable As Boolean
+        ReadOnly Property DataSourceType As String
+    End Interface
+
+    Public Interface IGeoFeatureLayer
+        Inherits IFeatureLayer
+        Property DisplayField As String
+    End Interface
+
+    Public Interface IFeatureSelection
+        Property SelectionSet As ISelectionSet
+        Sub SelectFeatures(ByVal Filter As IQueryFilter, ByVal Method As esriSelectionResultEnum, ByVal justOne As Boolean)
+        Sub Clear()
+    End Interface
+
+    Public Interface IRasterLayer
+        Inherits ILayer
+        ReadOnly Property Raster As ESRI.ArcGIS.Geodatabase.IRaster
+        ReadOnly Property FilePath As String
+        Sub CreateFromDataset(ByVal rasterDataset As IRasterDataset)
+        Sub CreateFromFilePath(ByVal path As String)
+    End Interface
+
+    Public Interface IMap
+        Property Name As String
+        ReadOnly Property LayerCount As Integer
+        ReadOnly Property Layer(ByVal Index As Integer) As ILayer
+        Property SpatialReference As ISpatialReference
+        Property ClipGeometry As IGeometry
+        Property MapUnits As esriUnits
+        ReadOnly Property SelectionCount As Integer
+        ReadOnly Property FeatureSelection As ISelection
+        Sub AddLayer(ByVal Layer As ILayer)
+        Sub DeleteLayer(ByVal Layer As ILayer)
+        Sub ClearSelection()
+        Sub SelectFeature(ByVal Layer As ILayer, ByVal Feature As IFeature)
+        Sub SelectByShape(ByVal Shape As IGeometry, ByVal env As Object, ByVal justOne As Boolean)
+    End Interface
+
+    Public Interface ISelection
+    End Interface
+
+    Public Interface IActiveView
+        Property Extent As IEnvelope
+        ReadOnly Property FullExtent As IEnvelope
+        ReadOnly Property ScreenDisplay As IScreenDisplay
+        ReadOnly Property FocusMap As IMap
+        ReadOnly Property GraphicsContainer As IGraphicsContainer
+        Sub Output(ByVal hDC As Integer, ByVal Dpi As Integer, ByRef pixelBounds As tagRECT, ByVal VisibleBounds As IEnvelope, ByVal TrackCancel As ITrackCancel)
+        Sub Refresh()
+        Sub PartialRefresh(ByVal phase As esriViewDrawPhase, ByVal data As Object, ByVal envelope As IEnvelope)
+    End Interface
+
+    Public Interface IElement
+        Property Geometry As IGeometry
+    End Interface
+
+    Public Interface IGraphicsContainer
+        Sub AddElement(ByVal Element As IElement, ByVal zorder As Integer)
+        Sub DeleteElement(ByVal Element As IElement)
+        Sub DeleteAllElements()
+        Sub Reset()
+        Function [Next]() As IElement
+    End Interface
+
+    ''' <summary>The map, which is also its own active view and graphics container.</summary>
+    Public Class Map
+        Implements IMap, IActiveView, IGraphicsContainer, ISelection
+
+        Private ReadOnly m_layers As New List(Of ILayer)
+        Private ReadOnly m_elements As New List(Of IElement)
+        Private m_elementPos As Integer
+        Private ReadOnly m_screen As New ScreenDisplay()
+        Private m_sr As ISpatialReference
+        Private m_extent As IEnvelope
+
+        Public Property Name As String = "图层" Implements IMap.Name
+        Public Property ClipGeometry As IGeometry Implements IMap.ClipGeometry
+        Public Property MapUnits As esriUnits = esriUnits.esriMeters Implements IMap.MapUnits
+
+        Public ReadOnly Property LayerCount As Integer Implements IMap.LayerCount
+            Get
+                Return m_layers.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property Layer(ByVal Index As Integer) As ILayer Implements IMap.Layer
+            Get
+                Return m_layers(Index)
+            End Get
+        End Property
+
+        Public Property SpatialReference As ISpatialReference Implements IMap.SpatialReference
+            Get
+                Return m_sr
+            End Get
+            Set(ByVal value As ISpatialReference)
+                m_sr = value
+                m_screen.DisplayTransformation.SpatialReference = value
+            End Set
+        End Property
+
+        ''' <summary>Layers are added at the top; the first layer sets the spatial reference.</summary>
+        Public Sub AddLayer(ByVal Layer As ILayer) Implements IMap.AddLayer
+            If m_sr Is Nothing Then
+                Dim gd = TryCast(LayerDataset(Layer), IGeoDataset)
+                If gd IsNot Nothing Then SpatialReference = gd.SpatialReference
+            End If
+            m_layers.Insert(0, Layer)
+            If m_extent Is Nothing Then Extent = FullExtent
+        End Sub
+
+        Private Shared Function LayerDataset(ByVal l As ILayer) As Object
+            If TypeOf l Is IFeatureLayer Then Return CType(l, IFeatureLayer).FeatureClass
+            If TypeOf l Is RasterLayer Then Return CType(l, RasterLayer).Dataset
+            Return Nothing
+        End Function
+
+        Public Sub DeleteLayer(ByVal Layer As ILayer) Implements IMap.DeleteLayer
+            m_layers.Remove(Layer)
+        End Sub
+
+        Public ReadOnly Property SelectionCount As Integer Implements IMap.SelectionCount
+            Get
+                Return m_layers.OfType(Of IFeatureSelection)().Sum(Function(l) l.SelectionSet.Count)
+            End Get
+        End Property
+
+        Public ReadOnly Property FeatureSelection As ISelection Implements IMap.FeatureSelection
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Public Sub ClearSelection() Implements IMap.ClearSelection
+            For Each l In m_layers.OfType(Of IFeatureSelection)()
+                l.Clear()
+            Next
+        End Sub
+
+        Public Sub SelectFeature(ByVal Layer As ILayer, ByVal Feature As IFeature) Implements IMap.SelectFeature
+            CType(Layer, IFeatureSelection).SelectionSet.Add(Feature.OID)
+        End Sub
+
+        Public Sub SelectByShape(ByVal Shape As IGeometry, ByVal env As Object, ByVal justOne As Boolean) Implements IMap.SelectByShape
+            Dim f As New SpatialFilter() With {.Geometry = Shape}
+            For Each l In m_layers.OfType(Of IFeatureSelection)()
+                l.SelectFeatures(f, esriSelectionResultEnum.esriSelectionResultNew, justOne)
+            Next
+        End Sub
+
+        ' ---- active view
+        Public Property Extent As IEnvelope Implements IActiveView.Extent
+            Get
+                Return m_screen.DisplayTransformation.VisibleBounds
+            End Get
+            Set(ByVal value As IEnvelope)
+                m_extent = value
+                m_screen.DisplayTransformation.VisibleBounds = value
+            End Set
+        End Property
+
+        Public ReadOnly Property FullExtent As IEnvelope Implements IActiveView.FullExtent
+            Get
+                Dim e As New Envelope()
+                For Each l In m_layers
+                    e.UnionEnvelope(l.AreaOfInterest)
+                Next
+                e.SpatialReference = m_sr
+                Return e
+            End Get
+        End Property
+
+        Public ReadOnly Property ScreenDisplay As IScreenDisplay Implements IActiveView.ScreenDisplay
+            Get
+                Return m_screen
+            End Get
+        End Property
+
+        Public ReadOnly Property FocusMap As IMap Implements IActiveView.FocusMap
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Public ReadOnly Property GraphicsContainer As IGraphicsContainer Implements IActiveView.GraphicsContainer
+            Get
+                Return Me
+            End Get
+        End Property
+
+        Public Sub Refresh() Implements IActiveView.Refresh
+        End Sub
+
+        Public Sub PartialRefresh(ByVal phase As esriViewDrawPhase, ByVal data As Object, ByVal envelope As IEnvelope) Implements IActiveView.PartialRefresh
+        End Sub
+
+        ''' <summary>Draws the visible layers, bottom first, over VisibleBounds into the device's pixel bounds.</summary>
+        Public Sub Output(ByVal hDC As Integer, ByVal Dpi As Integer, ByRef pixelBounds As tagRECT, ByVal VisibleBounds As IEnvelope, ByVal TrackCancel As ITrackCancel) Implements IActiveView.Output
+            Dim bmp = DrawingSurfaces.Lookup(hDC)
+            If bmp Is Nothing Then Throw New ArgumentException("Unknown device context.")
+            Dim ext = If(VisibleBounds, Extent)
+            Dim r = pixelBounds
+            Using g = Graphics.FromImage(bmp)
+                g.SmoothingMode = Drawing2D.SmoothingMode.AntiAlias
+                Dim tr As New MapToPixels(ext, r)
+                If ClipGeometry IsNot Nothing AndAlso Not ClipGeometry.IsEmpty Then
+                    Using path = tr.PathOf(ClipGeometry)
+                        g.SetClip(path)
+                    End Using
+                End If
+                For i = m_layers.Count - 1 To 0 Step -1
+                    Dim l = m_layers(i)
+                    If Not l.Visible Then Continue For
+                    Dim d = TryCast(l, IDrawableLayer)
+                    If d IsNot Nothing Then d.Draw(g, tr, ext, i)
+                Next
+                For Each el In m_elements
+                    If el.Geometry IsNot Nothing Then Renderer.DrawGeometry(g, tr, el.Geometry, Color.Transparent)
+                Next
+            End Using
+        End Sub
+
+        ' ---- graphics container
+        Public Sub AddElement(ByVal Element As IElement, ByVal zorder As Integer) Implements IGraphicsContainer.AddElement
+            m_elements.Add(Element)
+        End Sub
+
+        Public Sub DeleteElement(ByVal Element As IElement) Implements IGraphicsContainer.DeleteElement
+            m_elements.Remove(Element)
+        End Sub
+
+        Public Sub DeleteAllElements() Implements IGraphicsContainer.DeleteAllElements
+            m_elements.Clear()
+        End Sub
+
+        Public Sub Reset() Implements IGraphicsContainer.Reset
+            m_elementPos = 0
+        End Sub
+
+        Public Function NextElement() As IElement Implements IGraphicsContainer.Next
+            If m_elementPos >= m_elements.Count Then Return Nothing
+            m_elementPos += 1
+            Return m_elements(m_elementPos - 1)
+        End Function
+    End Class
+
+    Public Class MapClass
+        Inherits Map
+    End Class
+
+    ''' <summary>Map coordinates to the pixels of a device rectangle.</summary>
+    Public Class MapToPixels
+        Private ReadOnly m_ext As IEnvelope
+        Private ReadOnly m_rect As tagRECT
+
+        Public Sub New(ByVal ext As IEnvelope, ByVal rect As tagRECT)
+            m_ext = ext
+            m_rect = rect
+        End Sub
+
+        Public Function ToPixel(ByVal x As Double, ByVal y As Double) As PointF
+            Dim px = m_rect.left + (x - m_ext.XMin) / m_ext.Width * (m_rect.right - m_rect.left)
+            Dim py = m_rect.top + (m_ext.YMax - y) / m_ext.Height * (m_rect.bottom - m_rect.top)
+            Return New PointF(CSng(px), CSng(py))
+        End Function
+
+        Public Function RectOf(ByVal e As IEnvelope) As RectangleF
+            Dim a = ToPixel(e.XMin, e.YMax), b = ToPixel(e.XMax, e.YMin)
+            Return New RectangleF(a.X, a.Y, b.X - a.X, b.Y - a.Y)
+        End Function
+
+        ''' <summary>A closed path of the geometry's rings (or the envelope).</summary>
+        Public Function PathOf(ByVal geom As IGeometry) As Drawing2D.GraphicsPath
+            Dim path As New Drawing2D.GraphicsPath(Drawing2D.FillMode.Alternate)
+            If TypeOf geom Is IEnvelope Then
+                path.AddRectangle(RectOf(CType(geom, IEnvelope)))
+            Else
+                Dim n = NtsBridge.ToNts(geom)
+                For i = 0 To n.NumGeometries - 1
+                    Dim p = TryCast(n.GetGeometryN(i), NetTopologySuite.Geometries.Polygon)
+                    If p Is Nothing Then Continue For
+                    For Each ring In {p.ExteriorRing}.Concat(p.InteriorRings)
+                        If ring.NumPoints > 2 Then path.AddPolygon(ring.Coordinates.Select(Function(c) ToPixel(c.X, c.Y)).ToArray())
+                    Next
+                Next
+            End If
+            Return path
+        End Function
+    End Class
+
+    ''' <summary>A layer the map can draw.</summary>
+    Public Interface IDrawableLayer
+        Sub Draw(ByVal g As Graphics, ByVal tr As MapToPixels, ByVal ext As IEnvelope, ByVal index As Integer)
+    End Interface
+
+    Public Module Renderer
+        Private ReadOnly Palette As Color() = {Color.FromArgb(120, 190, 120), Color.FromArgb(110, 160, 220), Color.FromArgb(230, 170, 90),
+                                               Color.FromArgb(200, 120, 180), Color.FromArgb(220, 210, 110), Color.FromArgb(140, 200, 200)}
+
+        Public Function ColorOf(ByVal index As Integer) As Color
+            Return Palette(index Mod Palette.Length)
+        End Function
+
+        Public Sub DrawGeometry(ByVal g As Graphics, ByVal tr As MapToPixels, ByVal geom As IGeometry, ByVal fill As Color)
+            If geom.IsEmpty Then Return
+            Using pen As New Pen(Color.Black, 1.5F)
+                Select Case geom.Dimension
+                    Case esriGeometryDimension.esriGeometry2Dimension
+                        Using path = tr.PathOf(geom)
+                            If fill.A > 0 Then
+                                Using b As New SolidBrush(fill)
+                                    g.FillPath(b, path)
+                                End Using
+                            End If
+                            g.DrawPath(pen, path)
+                        End Using
+                    Case esriGeometryDimension.esriGeometry1Dimension
+                        Dim n = NtsBridge.ToNts(geom)
+                        Using lp As New Pen(If(fill.A > 0, Color.FromArgb(fill.R \ 2, fill.G \ 2, fill.B \ 2), Color.Black), 2.0F)
+                            For i = 0 To n.NumGeometries - 1
+                                Dim cs = n.GetGeometryN(i).Coordinates
+                                If cs.Length > 1 Then g.DrawLines(lp, cs.Select(Function(c) tr.ToPixel(c.X, c.Y)).ToArray())
+                            Next
+                        End Using
+                    Case Else
+                        For Each c In NtsBridge.ToNts(geom).Coordinates
+                            Dim p = tr.ToPixel(c.X, c.Y)
+                            Using b As New SolidBrush(If(fill.A > 0, fill, Color.Black))
+                                g.FillRectangle(b, p.X - 3, p.Y - 3, 6, 6)
+                            End Using
+                            g.DrawRectangle(pen, p.X - 3, p.Y - 3, 6, 6)
+                        Next
+                End Select
+            End Using
+        End Sub
+    End Module
+
+    Public Class FeatureLayer
+        Implements IGeoFeatureLayer, IFeatureSelection, IDataset, IGeoDataset, IDrawableLayer
+
+        Private m_class As IFeatureClass
+        Private m_selection As ISelectionSet
+        Private m_name As String
+
+        Public Property Name As String Implements ILayer.Name, IDataset.BrowseName
+            Get
+                If m_name Is Nothing AndAlso m_class IsNot Nothing Then Return CType(m_class, IDataset).Name
+                Return m_name
+            End Get
+            Set(ByVal value As String)
+                m_name = value
+            End Set
+        End Property
+
+        Public Property Visible As Boolean = True Implements ILayer.Visible
+        Public Property Selectable As Boolean = True Implements IFeatureLayer.Selectable
+        Public Property DisplayField As String Implements IGeoFeatureLayer.DisplayField
+
+        Public ReadOnly Property Valid As Boolean Implements ILayer.Valid
+            Get
+                Return m_class IsNot Nothing
+            End Get
+        End Property
+
+        Public ReadOnly Property AreaOfInterest As IEnvelope Implements ILayer.AreaOfInterest
+            Get
+                Return Extent
+            End Get
+        End Property
+
+        Public WriteOnly Property SpatialReference As ISpatialReference Implements ILayer.SpatialReference
+            Set(ByVal value As ISpatialReference)
+            End Set
+        End Property
+
+        Public Property FeatureClass As IFeatureClass Implements IFeatureLayer.FeatureClass
+            Get
+                Return m_class
+            End Get
+            Set(ByVal value As IFeatureClass)
+                m_class = value
+                m_selection = Nothing
+            End Set
+        End Property
+
+        Public ReadOnly Property DataSourceType As String Implements IFeatureLayer.DataSourceType
+            Get
+                Return "Shapefile Feature Class"
+            End Get
+        End Property
+
+        Public Property SelectionSet As ISelectionSet Implements IFeatureSelection.SelectionSet
+            Get
+                If m_selection Is Nothing Then m_selection = m_class.Select(Nothing, esriSelectionType.esriSelectionTypeIDSet, esriSelectionOption.esriSelectionOptionEmpty, Nothing)
+                Return m_selection
+            End Get
+            Set(ByVal value As ISelectionSet)
+                m_selection = value
+            End Set
+        End Property
+
+        Public Sub SelectFeatures(ByVal Filter As IQueryFilter, ByVal Method As esriSelectionResultEnum, ByVal justOne As Boolean) Implements IFeatureSelection.SelectFeatures
+            Dim found = m_class.Select(Filter, esriSelectionType.esriSelectionTypeIDSet, If(justOne, esriSelectionOption.esriSelectionOptionOnlyOne, esriSelectionOption.esriSelectionOptionNormal), Nothing)
+            If Method = esriSelectionResultEnum.esriSelectionResultNew Then SelectionSet = Nothing
+            Dim ids = found.IDs
+            Dim id = ids.Next()
+            Do While id >= 0
+                SelectionSet.Add(id)
+                id = ids.Next()
+            Loop
+        End Sub
+
+        Public Sub Clear() Implements IFeatureSelection.Clear
+            m_selection = Nothing
+        End Sub
+
+        Public Sub Draw(ByVal g As Graphics, ByVal tr As MapToPixels, ByVal ext As IEnvelope, ByVal index As Integer) Implements IDrawableLayer.Draw
+            Dim cur = m_class.Search(New SpatialFilter() With {.Geometry = ext, .SpatialRel = esriSpatialRelEnum.esriSpatialRelEnvelopeIntersects}, False)
+            Dim f = cur.NextFeature()
+            Do While f IsNot Nothing
+                If f.Shape IsNot Nothing Then Renderer.DrawGeometry(g, tr, f.Shape, ColorOf(index))
+                f = cur.NextFeature()
+            Loop
+        End Sub
+
+        ' ---- the layer as its class's dataset
+        Private ReadOnly Property ClassDataset As IDataset
+            Get
+                Return CType(m_class, IDataset)
+            End Get
+        End Property
+
+        Private ReadOnly Property DatasetName As String Implements IDataset.Name
+            Get
+                Return ClassDataset.Name
+            End Get
+        End Property
+
+        Public ReadOnly Property Category As String Implements IDataset.Category
+            Get
+                Return ClassDataset.Category
+            End Get
+        End Property
+
+        Public ReadOnly Property Type As esriDatasetType Implements IDataset.Type
+            Get
+                Return ClassDataset.Type
+            End Get
+        End Property
+
+        Public ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
+            Get
+                Return ClassDataset.Workspace
+            End Get
+        End Property
+
+        Public ReadOnly Property FullName As IName Implements IDataset.FullName
+            Get
+                Return ClassDataset.FullName
+            End Get
+        End Property
+
+        Public ReadOnly Property Subsets As IEnumDataset Implements IDataset.Subsets
+            Get
+                Return ClassDataset.Subsets
+            End Get
+        End Property
+
+        Public ReadOnly Property PropertySet As IPropertySet Implements IDataset.PropertySet
+            Get
+                Return ClassDataset.PropertySet
+            End Get
+        End Property
+
+        Public Function CanDelete() As Boolean Implements IDataset.CanDelete
+            Return False
+        End Function
+
+        Public Sub Delete() Implements IDataset.Delete
+            Throw New NotSupportedException("Delete")
+        End Sub
+
+        Public Function CanRename() As Boolean Implements IDataset.CanRename
+            Return False
+        End Function
+
+        Public Sub Rename(ByVal Name As String) Implements IDataset.Rename
+            Me.Name = Name
+        End Sub
+
+        Public Function CanCopy() As Boolean Implements IDataset.CanCopy
+            Return False
+        End Function
+
+        Public ReadOnly Property Extent As IEnvelope Implements IGeoDataset.Extent
+            Get
+                Return CType(m_class, IGeoDataset).Extent
+            End Get
+        End Property
+
+        Private ReadOnly Property GeoSpatialReference As ISpatialReference Implements IGeoDataset.SpatialReference
+            Get
+                Return CType(m_class, IGeoDataset).SpatialReference
+            End Get
+        End Property
+    End Class
+
+    Public Class FeatureLayerClass
+        Inherits FeatureLayer
+    End Class
+
+    Public Class RasterLayer
+        Implements IRasterLayer, IGeoDataset, IDrawableLayer
+
+        Friend Dataset As IRasterDataset
+        Private m_name As String
+
+        Public Property Name As String Implements ILayer.Name
+            Get
+                If m_name Is Nothing AndAlso Dataset IsNot Nothing Then Return CType(Dataset, IDataset).Name
+                Return m_name
+            End Get
+            Set(ByVal value As String)
+                m_name = value
+            End Set
+        End Property
+
+        Public Property Visible As Boolean = True Implements ILayer.Visible
+
+        Public ReadOnly Property Valid As Boolean Implements ILayer.Valid
+            Get
+                Return Dataset IsNot Nothing
+            End Get
+        End Property
+
+        Public ReadOnly Property AreaOfInterest As IEnvelope Implements ILayer.AreaOfInterest
+            Get
+                Return Extent
+            End Get
+        End Property
+
+        Public WriteOnly Property SpatialReference As ISpatialReference Implements ILayer.SpatialReference
+            Set(ByVal value As ISpatialReference)
+            End Set
+        End Property
+
+        Public ReadOnly Property Raster As IRaster Implements IRasterLayer.Raster
+            Get
+                Return Dataset.CreateDefaultRaster()
+            End Get
+        End Property
+
+        Public ReadOnly Property FilePath As String Implements IRasterLayer.FilePath
+            Get
+                Return CType(Dataset, IRasterDatasetFile).FilePath
+            End Get
+        End Property
+
+        Public Sub CreateFromDataset(ByVal rasterDataset As IRasterDataset) Implements IRasterLayer.CreateFromDataset
+            Dataset = rasterDataset
+        End Sub
+
+        Public Sub CreateFromFilePath(ByVal path As String) Implements IRasterLayer.CreateFromFilePath
+            Dim ws = CType(New DataSourcesRaster.RasterWorkspaceFactory().OpenFromFile(System.IO.Path.GetDirectoryName(path), 0), DataSourcesRaster.IRasterWorkspace)
+            Dataset = ws.OpenRasterDataset(System.IO.Path.GetFileName(path))
+        End Sub
+
+        Public ReadOnly Property Extent As IEnvelope Implements IGeoDataset.Extent
+            Get
+                Return CType(Dataset, IGeoDataset).Extent
+            End Get
+        End Property
+
+        Private ReadOnly Property GeoSpatialReference As ISpatialReference Implements IGeoDataset.SpatialReference
+            Get
+                Return CType(Dataset, IGeoDataset).SpatialReference
+            End Get
+        End Property
+
+        Public Sub Draw(ByVal g As Graphics, ByVal tr As MapToPixels, ByVal ext As IEnvelope, ByVal index As Integer) Implements IDrawableLayer.Draw
+            Dim file = CType(Dataset, IRasterDatasetFile)
+            Using img = file.ToImage()
+                g.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
+                g.DrawImage(img, tr.RectOf(Extent))
+            End Using
+        End Sub
+    End Class
+
+    Public Class RasterLayerClass
+        Inherits RasterLayer
+    End Class
+
+End Namespace

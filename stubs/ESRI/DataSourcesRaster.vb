@@ -1,0 +1,316 @@
+' Stand-in for ESRI.ArcGIS.DataSourcesRaster and the raster part of ESRI.ArcGIS.Geodatabase
+' (ArcObjects): a raster dataset is an image file with a world file, read into pixel values
+' per band.
+Imports System.Drawing
+Imports ESRI.ArcGIS.esriSystem
+Imports ESRI.ArcGIS.Geometry
+Imports ESRI.ArcGIS.Geodatabase
+
+Namespace ESRI.ArcGIS.Geodatabase
+
+    Public Interface IRaster
+    End Interface
+
+    Public Interface IRasterProps
+        Property Extent As IEnvelope
+        Property Width As Integer
+        Property Height As Integer
+        Property SpatialReference As ISpatialReference
+    End Interface
+
+    Public Interface IRasterDataset
+        Function CreateDefaultRaster() As IRaster
+    End Interface
+
+    ''' <summary>The stand-in's access to a raster dataset's file and picture.</summary>
+    Public Interface IRasterDatasetFile
+        ReadOnly Property FilePath As String
+        Function ToImage() As Bitmap
+    End Interface
+
+    ''' <summary>Pixel values per band over an extent; NoData cells hold NaN.</summary>
+    Public Class RasterData
+        Public Bands As New List(Of Single(,))
+        Public Width As Integer
+        Public Height As Integer
+        Public Extent As IEnvelope
+        Public SpatialReference As ISpatialReference
+
+        ''' <summary>One band is drawn grey from its smallest to its largest value, three as RGB.</summary>
+        Public Function ToImage() As Bitmap
+            Dim bmp As New Bitmap(Math.Max(1, Width), Math.Max(1, Height))
+            Dim lo = Single.MaxValue, hi = Single.MinValue
+            For Each v In Bands(0)
+                If Not Single.IsNaN(v) Then lo = Math.Min(lo, v) : hi = Math.Max(hi, v)
+            Next
+            For y = 0 To Height - 1
+                For x = 0 To Width - 1
+                    If Single.IsNaN(Bands(0)(y, x)) Then
+                        bmp.SetPixel(x, y, Color.Transparent)
+                    ElseIf Bands.Count >= 3 Then
+                        bmp.SetPixel(x, y, Color.FromArgb(Clamp(Bands(0)(y, x)), Clamp(Bands(1)(y, x)), Clamp(Bands(2)(y, x))))
+                    Else
+                        Dim gr = If(hi > lo, CInt((Bands(0)(y, x) - lo) / (hi - lo) * 255), 128)
+                        bmp.SetPixel(x, y, Color.FromArgb(gr, gr, gr))
+                    End If
+                Next
+            Next
+            Return bmp
+        End Function
+
+        Private Shared Function Clamp(ByVal v As Single) As Integer
+            Return CInt(Math.Max(0, Math.Min(255, v)))
+        End Function
+
+        ''' <summary>Reads an image and its world file (and .prj).</summary>
+        Public Shared Function ReadImage(ByVal path As String) As RasterData
+            Dim r As New RasterData()
+            Using bmp As New Bitmap(path)
+                r.Width = bmp.Width : r.Height = bmp.Height
+                Dim rgb(2)(,) As Single
+                For b = 0 To 2
+                    rgb(b) = New Single(r.Height - 1, r.Width - 1) {}
+                Next
+                Dim grey = True
+                For y = 0 To r.Height - 1
+                    For x = 0 To r.Width - 1
+                        Dim c = bmp.GetPixel(x, y)
+                        If c.A = 0 Then
+                            For b = 0 To 2
+                                rgb(b)(y, x) = Single.NaN
+                            Next
+                        Else
+                            rgb(0)(y, x) = c.R : rgb(1)(y, x) = c.G : rgb(2)(y, x) = c.B
+                            If c.R <> c.G OrElse c.G <> c.B Then grey = False
+                        End If
+                    Next
+                Next
+                r.Bands.Add(rgb(0))
+                If Not grey Then r.Bands.Add(rgb(1)) : r.Bands.Add(rgb(2))
+            End Using
+            Dim w = WorldFile.Read(path)
+            If w Is Nothing Then w = {1, 0, 0, -1, 0.5, r.Height - 0.5}
+            Dim e As New Envelope()
+            Dim xmin = w(4) - w(0) / 2, ymax = w(5) - w(3) / 2
+            e.PutCoords(xmin, ymax + w(3) * r.Height, xmin + w(0) * r.Width, ymax)
+            r.Extent = e
+            Dim prj = IO.Path.ChangeExtension(path, ".prj")
+            r.SpatialReference = If(IO.File.Exists(prj), SpatialReferenceBase.FromWkt(IO.File.ReadAllText(prj)), New UnknownCoordinateSystem())
+            e.SpatialReference = r.SpatialReference
+            Return r
+        End Function
+    End Class
+
+    ''' <summary>World files: six lines beside an image that place its pixels on the map.</summary>
+    Public Module WorldFile
+        Public Function NameFor(ByVal imagePath As String) As String
+            Dim ext = IO.Path.GetExtension(imagePath).TrimStart("."c).ToLowerInvariant()
+            If ext.Length < 2 Then Return imagePath & "w"
+            Return IO.Path.ChangeExtension(imagePath, "." & ext.Substring(0, 1) & ext.Substring(ext.Length - 1) & "w")
+        End Function
+
+        Public Function Read(ByVal imagePath As String) As Double()
+            For Each candidate In {NameFor(imagePath), imagePath & "w", IO.Path.ChangeExtension(imagePath, ".wld")}
+                If IO.File.Exists(candidate) Then
+                    Return IO.File.ReadAllLines(candidate).Where(Function(l) l.Trim() <> "").Take(6).Select(Function(l) Double.Parse(l.Trim(), Globalization.CultureInfo.InvariantCulture)).ToArray()
+                End If
+            Next
+            Return Nothing
+        End Function
+
+        ''' <summary>Writes the world file of an image of width x height pixels covering the extent.</summary>
+        Public Sub Write(ByVal imagePath As String, ByVal extent As IEnvelope, ByVal width As Integer, ByVal height As Integer)
+            Dim sx = extent.Width / width, sy = extent.Height / height
+            Dim inv = Globalization.CultureInfo.InvariantCulture
+            IO.File.WriteAllLines(NameFor(imagePath), {sx.ToString("R", inv), "0", "0", (-sy).ToString("R", inv),
+                                                      (extent.XMin + sx / 2).ToString("R", inv), (extent.YMax - sy / 2).ToString("R", inv)})
+        End Sub
+    End Module
+
+End Namespace
+
+Namespace ESRI.ArcGIS.DataSourcesRaster
+
+    Public Interface IRasterWorkspace
+        Function OpenRasterDataset(ByVal Name As String) As IRasterDataset
+    End Interface
+
+    Public Class RasterWorkspaceFactory
+        Implements IWorkspaceFactory
+
+        Public Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.OpenFromFile
+            Return New RasterWorkspace(fileName, Me)
+        End Function
+
+        Public Function Open(ByVal ConnectionProperties As IPropertySet, ByVal hWnd As Integer) As IWorkspace Implements IWorkspaceFactory.Open
+            Return OpenFromFile(CStr(ConnectionProperties.GetProperty("DATABASE")), hWnd)
+        End Function
+
+        Public Function Create(ByVal parentDirectory As String, ByVal Name As String, ByVal ConnectionProperties As IPropertySet, ByVal hWnd As Integer) As IWorkspaceName Implements IWorkspaceFactory.Create
+            Dim p = IO.Path.Combine(parentDirectory, Name)
+            IO.Directory.CreateDirectory(p)
+            Return New RasterWorkspace(p, Me)
+        End Function
+
+        Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
+            Return IO.Directory.Exists(fileName)
+        End Function
+    End Class
+
+    Public Class RasterWorkspaceFactoryClass
+        Inherits RasterWorkspaceFactory
+    End Class
+
+    ''' <summary>A folder of images.</summary>
+    Public Class RasterWorkspace
+        Inherits WorkspaceBase
+        Implements IRasterWorkspace
+
+        Public Sub New(ByVal path As String, ByVal factory As IWorkspaceFactory)
+            MyBase.New(path, factory)
+        End Sub
+
+        Public Function OpenRasterDataset(ByVal Name As String) As IRasterDataset Implements IRasterWorkspace.OpenRasterDataset
+            Dim p = IO.Path.Combine(m_path, Name)
+            If Not IO.File.Exists(p) Then Throw New Runtime.InteropServices.COMException("The raster dataset was not found: " & Name)
+            Return New RasterDataset(p, Me)
+        End Function
+
+        Public Overrides ReadOnly Property Type As esriWorkspaceType
+            Get
+                Return esriWorkspaceType.esriFileSystemWorkspace
+            End Get
+        End Property
+
+        Protected Overrides Function Classes() As IEnumerable(Of FeatureClass)
+            Return New FeatureClass() {}
+        End Function
+
+        Protected Overrides Function AddClass(ByVal cls As FeatureClass) As FeatureClass
+            Throw New NotSupportedException("A raster workspace holds no feature classes.")
+        End Function
+
+        Friend Overrides Sub SaveClass(ByVal cls As FeatureClass)
+        End Sub
+
+        Friend Overrides Sub DeleteClass(ByVal cls As FeatureClass)
+        End Sub
+    End Class
+
+    Public Class RasterDataset
+        Implements IRasterDataset, IDataset, IGeoDataset, IRasterDatasetFile
+
+        Private ReadOnly m_path As String
+        Private ReadOnly m_ws As RasterWorkspace
+        Private m_data As RasterData
+
+        Public Sub New(ByVal path As String, ByVal ws As RasterWorkspace)
+            m_path = path
+            m_ws = ws
+        End Sub
+
+        Public ReadOnly Property Data As RasterData
+            Get
+                If m_data Is Nothing Then m_data = RasterData.ReadImage(m_path)
+                Return m_data
+            End Get
+        End Property
+
+        Public Function CreateDefaultRaster() As IRaster Implements IRasterDataset.CreateDefaultRaster
+            Throw New NotSupportedException("CreateDefaultRaster: raster clipping (issue 6).")
+        End Function
+
+        Public ReadOnly Property FilePath As String Implements IRasterDatasetFile.FilePath
+            Get
+                Return m_path
+            End Get
+        End Property
+
+        Public Function ToImage() As Bitmap Implements IRasterDatasetFile.ToImage
+            Return Data.ToImage()
+        End Function
+
+        Public ReadOnly Property Name As String Implements IDataset.Name
+            Get
+                Return IO.Path.GetFileName(m_path)
+            End Get
+        End Property
+
+        Public Property BrowseName As String Implements IDataset.BrowseName
+            Get
+                Return Name
+            End Get
+            Set(ByVal value As String)
+            End Set
+        End Property
+
+        Public ReadOnly Property Category As String Implements IDataset.Category
+            Get
+                Return "Raster Dataset"
+            End Get
+        End Property
+
+        Public ReadOnly Property Type As esriDatasetType Implements IDataset.Type
+            Get
+                Return esriDatasetType.esriDTRasterDataset
+            End Get
+        End Property
+
+        Public ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
+            Get
+                Return m_ws
+            End Get
+        End Property
+
+        Public ReadOnly Property FullName As IName Implements IDataset.FullName
+            Get
+                Return New DatasetName(Me, Name, Type, m_ws)
+            End Get
+        End Property
+
+        Public ReadOnly Property Subsets As IEnumDataset Implements IDataset.Subsets
+            Get
+                Return New EnumDataset(New IDataset() {})
+            End Get
+        End Property
+
+        Public ReadOnly Property PropertySet As IPropertySet Implements IDataset.PropertySet
+            Get
+                Return New PropertySet()
+            End Get
+        End Property
+
+        Public Function CanDelete() As Boolean Implements IDataset.CanDelete
+            Return True
+        End Function
+
+        Public Sub Delete() Implements IDataset.Delete
+            IO.File.Delete(m_path)
+        End Sub
+
+        Public Function CanRename() As Boolean Implements IDataset.CanRename
+            Return False
+        End Function
+
+        Public Sub Rename(ByVal Name As String) Implements IDataset.Rename
+            Throw New NotSupportedException("Rename")
+        End Sub
+
+        Public Function CanCopy() As Boolean Implements IDataset.CanCopy
+            Return False
+        End Function
+
+        Public ReadOnly Property Extent As IEnvelope Implements IGeoDataset.Extent
+            Get
+                Return CType(CType(Data.Extent, IClone).Clone(), IEnvelope)
+            End Get
+        End Property
+
+        Public ReadOnly Property SpatialReference As ISpatialReference Implements IGeoDataset.SpatialReference
+            Get
+                Return Data.SpatialReference
+            End Get
+        End Property
+    End Class
+
+End Namespace

@@ -1,0 +1,116 @@
+' Stand-in for ESRI.ArcGIS.esriSystem (ArcObjects): cloning, property sets, sets and UIDs.
+Namespace ESRI.ArcGIS.esriSystem
+
+    Public Interface IClone
+        Function Clone() As IClone
+    End Interface
+
+    Public Enum esriUnits
+        esriUnknownUnits = 0
+        esriInches = 1
+        esriPoints = 2
+        esriFeet = 3
+        esriYards = 4
+        esriMiles = 5
+        esriNauticalMiles = 6
+        esriMillimeters = 7
+        esriCentimeters = 8
+        esriMeters = 9
+        esriKilometers = 10
+        esriDecimalDegrees = 11
+        esriDecimeters = 12
+    End Enum
+
+    Public Interface IName
+        Function Open() As Object
+        Property NameString As String
+    End Interface
+
+    Public Interface ITrackCancel
+        Function [Continue]() As Boolean
+    End Interface
+
+    Public Interface IPropertySet
+        Sub SetProperty(ByVal Name As String, ByVal Value As Object)
+        Function GetProperty(ByVal Name As String) As Object
+        ReadOnly Property Count As Integer
+    End Interface
+
+    Public Class PropertySet
+        Implements IPropertySet
+
+        Private ReadOnly m_values As New Dictionary(Of String, Object)(StringComparer.OrdinalIgnoreCase)
+
+        Public Sub SetProperty(ByVal Name As String, ByVal Value As Object) Implements IPropertySet.SetProperty
+            m_values(Name) = Value
+        End Sub
+
+        Public Function GetProperty(ByVal Name As String) As Object Implements IPropertySet.GetProperty
+            Dim v As Object = Nothing
+            m_values.TryGetValue(Name, v)
+            Return v
+        End Function
+
+        Public ReadOnly Property Count As Integer Implements IPropertySet.Count
+            Get
+                Return m_values.Count
+            End Get
+        End Property
+    End Class
+
+    Public Class PropertySetClass
+        Inherits PropertySet
+    End Class
+
+    Public Interface ISet
+        Sub Add(ByVal unk As Object)
+        Sub Reset()
+        Function [Next]() As Object
+        ReadOnly Property Count As Integer
+    End Interface
+
+    Public Class [Set]
+        Implements ISet
+
+        Private ReadOnly m_items As New List(Of Object)
+        Private m_pos As Integer
+
+        Public Sub Add(ByVal unk As Object) Implements ISet.Add
+            m_items.Add(unk)
+        End Sub
+
+        Public Sub Reset() Implements ISet.Reset
+            m_pos = 0
+        End Sub
+
+        Public Function NextItem() As Object Implements ISet.Next
+            If m_pos >= m_items.Count Then Return Nothing
+            m_pos += 1
+            Return m_items(m_pos - 1)
+        End Function
+
+        Public ReadOnly Property Count As Integer Implements ISet.Count
+            Get
+                Return m_items.Count
+            End Get
+        End Property
+    End Class
+
+    Public Class SetClass
+        Inherits [Set]
+    End Class
+
+    Public Interface IUID
+        Property Value As Object
+    End Interface
+
+    Public Class UID
+        Implements IUID
+        Public Property Value As Object Implements IUID.Value
+    End Class
+
+    Public Class UIDClass
+        Inherits UID
+    End Class
+
+End Namespace

@@ -1,0 +1,51 @@
+' Fills the project's dialogs as a person would: while a command blocks in ShowDialog, a timer
+' finds each new form, hands it to the test, and answers message boxes, keeping their texts.
+Imports System.Reflection
+
+Public Class FormDriver
+    Public ReadOnly Messages As New List(Of String)
+    Private ReadOnly m_seen As New HashSet(Of Form)
+    Private ReadOnly m_handler As Action(Of Form)
+
+    Public Sub New(ByVal handler As Action(Of Form))
+        m_handler = handler
+    End Sub
+
+    ''' <summary>Runs the action (which shows dialogs) with the driver answering them.</summary>
+    Public Sub Run(ByVal action As Action)
+        Dim t As New Timer() With {.Interval = 150}
+        AddHandler t.Tick, AddressOf Tick
+        t.Start()
+        Try
+            action()
+        Finally
+            t.Stop()
+            t.Dispose()
+        End Try
+    End Sub
+
+    Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs)
+        For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+            If Not f.Visible OrElse m_seen.Contains(f) Then Continue For
+            m_seen.Add(f)
+            If f.GetType().Name = "MessageBoxForm" Then
+                Messages.Add(MessageText(f))
+                f.BeginInvoke(New Action(Sub() f.Close()))
+            Else
+                ' Later, so that this tick returns and the timer goes on answering the dialogs the handler opens.
+                f.BeginInvoke(New Action(Sub() m_handler(f)))
+            End If
+        Next
+    End Sub
+
+    ''' <summary>The message of a message box form.</summary>
+    Private Shared Function MessageText(ByVal f As Form) As String
+        Dim field = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
+        Return If(field Is Nothing, f.Text, CStr(field.GetValue(f)))
+    End Function
+
+    ''' <summary>Sets a private field of a form, where the form's own file dialog would have set it.</summary>
+    Public Shared Sub SetField(ByVal target As Object, ByVal name As String, ByVal value As Object)
+        target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(target, value)
+    End Sub
+End Class

@@ -1,0 +1,51 @@
+' Small data made for the tests: shapefiles (GB2312 attributes, a UTM .prj) and a grey image
+' with a world file.
+Imports System.Drawing
+Imports NetTopologySuite.Features
+Imports NetTopologySuite.Geometries
+Imports NetTopologySuite.IO.Esri
+
+Public Module TestData
+    Public Const UtmWkt As String = "PROJCS[""WGS_1984_UTM_Zone_49N"",GEOGCS[""GCS_WGS_1984"",DATUM[""D_WGS_1984"",SPHEROID[""WGS_1984"",6378137.0,298.257223563]],PRIMEM[""Greenwich"",0.0],UNIT[""Degree"",0.0174532925199433]],PROJECTION[""Transverse_Mercator""],PARAMETER[""False_Easting"",500000.0],PARAMETER[""False_Northing"",0.0],PARAMETER[""Central_Meridian"",111.0],PARAMETER[""Scale_Factor"",0.9996],PARAMETER[""Latitude_Of_Origin"",0.0],UNIT[""Meter"",1.0]]"
+    Public Const X0 As Double = 500000, Y0 As Double = 3000000
+    Private ReadOnly F As New GeometryFactory()
+
+    Public Function NewFolder() As String
+        Dim d = IO.Path.Combine(IO.Path.GetTempPath(), "dp-" & Guid.NewGuid().ToString("N").Substring(0, 8))
+        IO.Directory.CreateDirectory(d)
+        Return d
+    End Function
+
+    Public Function Square(ByVal x As Double, ByVal y As Double, ByVal size As Double) As Polygon
+        Return F.CreatePolygon({New Coordinate(x, y), New Coordinate(x, y + size), New Coordinate(x + size, y + size), New Coordinate(x + size, y), New Coordinate(x, y)})
+    End Function
+
+    Private Function Write(ByVal dir As String, ByVal name As String, ByVal items As IEnumerable(Of Tuple(Of Geometry, Integer, String))) As String
+        Dim feats = items.Select(Function(t) CType(New Feature(t.Item1, New AttributesTable From {{"TYPE", t.Item2}, {"NAME", t.Item3}}), IFeature)).ToList()
+        Dim shp = IO.Path.Combine(dir, name & ".shp")
+        Shapefile.WriteAllFeatures(feats, shp, UtmWkt, System.Text.Encoding.GetEncoding("GB2312"))
+        Return shp
+    End Function
+
+    ''' <summary>Two 1000 m squares 500 m apart: 甲 (TYPE 1) at (X0, Y0) and 乙 (TYPE 2) east of it.</summary>
+    Public Function Polygons(ByVal dir As String) As String
+        Return Write(dir, "parcels", {Tuple.Create(CType(Square(X0, Y0, 1000), Geometry), 1, "甲"),
+                                     Tuple.Create(CType(Square(X0 + 1500, Y0, 1000), Geometry), 2, "乙")})
+    End Function
+
+    ''' <summary>A 50 x 50 grey image of 50 m cells over (X0, Y0)-(X0 + 2500, Y0 + 2500); the value rises eastward.</summary>
+    Public Function Image(ByVal dir As String) As String
+        Dim path = IO.Path.Combine(dir, "dem.tif")
+        Using bmp As New Bitmap(50, 50)
+            For y = 0 To 49
+                For x = 0 To 49
+                    bmp.SetPixel(x, y, Color.FromArgb(x * 5, x * 5, x * 5))
+                Next
+            Next
+            bmp.Save(path, Imaging.ImageFormat.Tiff)
+        End Using
+        IO.File.WriteAllLines(IO.Path.ChangeExtension(path, ".tfw"), {"50", "0", "0", "-50", (X0 + 25).ToString(), (Y0 + 2500 - 25).ToString()})
+        IO.File.WriteAllText(IO.Path.ChangeExtension(path, ".prj"), UtmWkt)
+        Return path
+    End Function
+End Module
