@@ -44,6 +44,17 @@ Public Class FormDriver
         Return If(field Is Nothing, f.Text, CStr(field.GetValue(f)))
     End Function
 
+    ''' <summary>Types a path into a file dialog's name box and presses Open (or Save), as a person would.</summary>
+    Public Shared Sub ChooseFile(ByVal dialog As Form, ByVal path As String)
+        dialog.Controls.OfType(Of ComboBox)().First(Function(c) c.DropDownStyle = ComboBoxStyle.DropDown).Text = path
+        dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open" OrElse b.Text = "Save").PerformClick()
+    End Sub
+
+    ''' <summary>Closes a dialog as its Cancel button would.</summary>
+    Public Shared Sub Cancel(ByVal dialog As Form)
+        dialog.DialogResult = DialogResult.Cancel
+    End Sub
+
     ''' <summary>Sets a private field of a form, where the form's own file dialog would have set it.</summary>
     Public Shared Sub SetField(ByVal target As Object, ByVal name As String, ByVal value As Object)
         target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(target, value)

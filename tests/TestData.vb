@@ -27,10 +27,13 @@ Public Module TestData
         Return shp
     End Function
 
-    ''' <summary>Two 1000 m squares 500 m apart: 甲 (TYPE 1) at (X0, Y0) and 乙 (TYPE 2) east of it.</summary>
+    ''' <summary>Two 1000 m squares 500 m apart, 甲 (TYPE 1) at (X0, Y0) and 乙 (TYPE 2) east of it,
+    ''' and north of 甲 the triangle 丙 (TYPE 3) with its right angle at (X0, Y0 + 1500).</summary>
     Public Function Polygons(ByVal dir As String) As String
+        Dim tri = F.CreatePolygon({New Coordinate(X0, Y0 + 1500), New Coordinate(X0, Y0 + 2500), New Coordinate(X0 + 1000, Y0 + 1500), New Coordinate(X0, Y0 + 1500)})
         Return Write(dir, "parcels", {Tuple.Create(CType(Square(X0, Y0, 1000), Geometry), 1, "甲"),
-                                     Tuple.Create(CType(Square(X0 + 1500, Y0, 1000), Geometry), 2, "乙")})
+                                     Tuple.Create(CType(Square(X0 + 1500, Y0, 1000), Geometry), 2, "乙"),
+                                     Tuple.Create(CType(tri, Geometry), 3, "丙")})
     End Function
 
     ''' <summary>A 50 x 50 grey image of 50 m cells over (X0, Y0)-(X0 + 2500, Y0 + 2500); the value rises eastward.</summary>

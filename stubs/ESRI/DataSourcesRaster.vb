@@ -65,7 +65,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         ''' <summary>Reads an image and its world file (and .prj).</summary>
         Public Shared Function ReadImage(ByVal path As String) As RasterData
             Dim r As New RasterData()
-            Using bmp As New Bitmap(path)
+            Using fs = IO.File.OpenRead(path), bmp As New Bitmap(fs)
                 r.Width = bmp.Width : r.Height = bmp.Height
                 Dim rgb(2)(,) As Single
                 For b = 0 To 2
