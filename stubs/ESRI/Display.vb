@@ -204,6 +204,7 @@ Namespace ESRI.ArcGIS.Display
 
     Public Interface IColor
         Property RGB As Integer
+        Property UseWindowsDithering As Boolean
     End Interface
 
     Public Interface IRgbColor
@@ -218,6 +219,7 @@ Namespace ESRI.ArcGIS.Display
 
         ' ArcObjects keeps the colour as 0x00BBGGRR.
         Public Property RGB As Integer Implements IColor.RGB
+        Public Property UseWindowsDithering As Boolean = True Implements IColor.UseWindowsDithering
 
         Public Property Red As Integer Implements IRgbColor.Red
             Get
@@ -343,5 +345,82 @@ Namespace ESRI.ArcGIS.Display
     Public Interface IOutputRasterSettings
         Property ResampleRatio As Integer
     End Interface
+
+    Public Interface ITextSymbol
+        Inherits ISymbol
+        Property Font As stdole.IFontDisp
+        Property Size As Double
+        Property Color As IColor
+        Property Angle As Double
+        Property Text As String
+    End Interface
+
+    Public Class TextSymbol
+        Implements ITextSymbol, esriSystem.IClone
+        Private m_font As stdole.IFontDisp = New stdole.StdFont()
+
+        Public Property Font As stdole.IFontDisp Implements ITextSymbol.Font
+            Get
+                Return m_font
+            End Get
+            Set(ByVal value As stdole.IFontDisp)
+                m_font = value
+            End Set
+        End Property
+
+        ''' <summary>The symbol's size is its font's size.</summary>
+        Public Property Size As Double Implements ITextSymbol.Size
+            Get
+                Return CDbl(m_font.Size)
+            End Get
+            Set(ByVal value As Double)
+                m_font.Size = CDec(value)
+            End Set
+        End Property
+
+        Public Property Color As IColor = New RgbColor() Implements ITextSymbol.Color
+        Public Property Angle As Double Implements ITextSymbol.Angle
+        Public Property Text As String = "" Implements ITextSymbol.Text
+
+        Public Function Clone() As esriSystem.IClone Implements esriSystem.IClone.Clone
+            Dim t = CType(MemberwiseClone(), TextSymbol)
+            t.m_font = New stdole.StdFont() With {.Name = m_font.Name, .Size = m_font.Size, .Bold = m_font.Bold, .Italic = m_font.Italic}
+            Return t
+        End Function
+    End Class
+
+    Public Class TextSymbolClass
+        Inherits TextSymbol
+    End Class
+
+    Public Interface ISymbolCollection
+        ReadOnly Property Symbol(ByVal ID As Integer) As ISymbol
+        Sub [Set](ByVal ID As Integer, ByVal sym As ISymbol)
+    End Interface
+
+    Public Interface ISymbolCollection2
+        Inherits ISymbolCollection
+    End Interface
+
+    Public Class SymbolCollection
+        Implements ISymbolCollection2
+        Private ReadOnly m_symbols As New Dictionary(Of Integer, ISymbol)
+
+        Public ReadOnly Property Symbol(ByVal ID As Integer) As ISymbol Implements ISymbolCollection.Symbol
+            Get
+                Dim s As ISymbol = Nothing
+                m_symbols.TryGetValue(ID, s)
+                Return s
+            End Get
+        End Property
+
+        Public Sub [Set](ByVal ID As Integer, ByVal sym As ISymbol) Implements ISymbolCollection.Set
+            m_symbols(ID) = sym
+        End Sub
+    End Class
+
+    Public Class SymbolCollectionClass
+        Inherits SymbolCollection
+    End Class
 
 End Namespace
