@@ -87,6 +87,17 @@ Namespace ESRI.ArcGIS.Geometry
         Sub UpdatePoint(ByVal i As Integer, ByVal p As IPoint)
         Sub QueryPoint(ByVal i As Integer, ByVal outPoint As IPoint)
         Sub RemovePoints(ByVal i As Integer, ByVal count As Integer)
+        ReadOnly Property EnumVertices As IEnumVertex
+    End Interface
+
+    Public Interface IEnumVertex
+        Sub Reset()
+        Sub [Next](ByRef outVertex As IPoint, ByRef partIndex As Integer, ByRef vertexIndex As Integer)
+    End Interface
+
+    Public Interface IEnumSplitPoint
+        Inherits IEnumVertex
+        ReadOnly Property SplitHappened As Boolean
     End Interface
 
     Public Interface ISegment
@@ -125,6 +136,7 @@ Namespace ESRI.ArcGIS.Geometry
         Sub AddSegment(ByVal inSegment As ISegment, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
         Sub SetCircle(ByVal cp As IPoint, ByVal circleRadius As Double)
         Sub SetRectangle(ByVal inEnvelope As IEnvelope)
+        Sub AddSegmentCollection(ByVal segments As ISegmentCollection)
     End Interface
 
     Public Interface IGeometryCollection
@@ -133,12 +145,18 @@ Namespace ESRI.ArcGIS.Geometry
         Sub AddGeometry(ByVal inGeometry As IGeometry, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
         Sub RemoveGeometries(ByVal i As Integer, ByVal count As Integer)
         Sub GeometriesChanged()
+        Sub AddGeometries(ByVal Count As Integer, ByRef newGeometries As IGeometry)
     End Interface
 
     Public Interface IPolycurve
         Inherits ICurve
         Sub Generalize(ByVal maxAllowableOffset As Double)
         Sub Densify(ByVal maxSegmentLength As Double, ByVal maxDeviation As Double)
+    End Interface
+
+    Public Interface IPolycurve2
+        Inherits IPolycurve
+        Function SplitAtPoints(ByVal splitPoints As IEnumVertex, ByVal projectOnto As Boolean, ByVal createParts As Boolean, ByVal cutoffDistance As Double) As IEnumSplitPoint
     End Interface
 
     Public Interface IPath
@@ -191,6 +209,7 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface ITopologicalOperator2
         Inherits ITopologicalOperator
         Property IsKnownSimple_2 As Boolean
+        Shadows Property IsKnownSimple As Boolean
     End Interface
 
     Public Interface ITopologicalOperator3
@@ -372,10 +391,12 @@ Namespace ESRI.ArcGIS.Geometry
             Return FromNts(g, dimension, m_sr)
         End Function
 
-        Public ReadOnly Property IsKnownSimple As Boolean Implements ITopologicalOperator.IsKnownSimple
+        Public Property IsKnownSimple As Boolean Implements ITopologicalOperator.IsKnownSimple, ITopologicalOperator2.IsKnownSimple
             Get
                 Return True
             End Get
+            Set(ByVal value As Boolean)
+            End Set
         End Property
 
         Public Property IsKnownSimple_2 As Boolean Implements ITopologicalOperator2.IsKnownSimple_2
@@ -1020,6 +1041,12 @@ Namespace ESRI.ArcGIS.Geometry
             Pts.RemoveRange(i, count)
         End Sub
 
+        Public ReadOnly Property EnumVertices As IEnumVertex Implements IPointCollection.EnumVertices
+            Get
+                Return New VertexEnum(Pts.Select(Function(p, k) Tuple.Create(PointAt(k), 0, k)))
+            End Get
+        End Property
+
         Public Overrides ReadOnly Property IsEmpty As Boolean
             Get
                 Return Pts.Count = 0
@@ -1069,6 +1096,10 @@ Namespace ESRI.ArcGIS.Geometry
 
         Public Sub RemoveGeometries(ByVal i As Integer, ByVal count As Integer) Implements IGeometryCollection.RemoveGeometries
             RemovePoints(i, count)
+        End Sub
+
+        Public Sub AddGeometries(ByVal Count As Integer, ByRef newGeometries As IGeometry) Implements IGeometryCollection.AddGeometries
+            AddGeometry(newGeometries)
         End Sub
 
         Public Sub GeometriesChanged() Implements IGeometryCollection.GeometriesChanged
@@ -1170,6 +1201,12 @@ Namespace ESRI.ArcGIS.Geometry
             End If
             If TypeOf inSegment Is CircularArc Then Arcs(Pts.Count - 1) = CType(CType(inSegment, CircularArc).Clone(), CircularArc)
             Pts.Add(New Point(t.X, t.Y))
+        End Sub
+
+        Public Sub AddSegmentCollection(ByVal segments As ISegmentCollection) Implements ISegmentCollection.AddSegmentCollection
+            For i = 0 To segments.SegmentCount - 1
+                AddSegment(segments.Segment(i))
+            Next
         End Sub
 
         Public Sub SetCircle(ByVal cp As IPoint, ByVal circleRadius As Double) Implements ISegmentCollection.SetCircle
@@ -1374,6 +1411,20 @@ Namespace ESRI.ArcGIS.Geometry
             Parts.RemoveRange(i, count)
         End Sub
 
+        Public Sub AddGeometries(ByVal Count As Integer, ByRef newGeometries As IGeometry) Implements IGeometryCollection.AddGeometries
+            AddGeometry(newGeometries)
+        End Sub
+
+        Public ReadOnly Property EnumVertices As IEnumVertex Implements IPointCollection.EnumVertices
+            Get
+                Return New VertexEnum(Parts.SelectMany(Function(p, i) p.Pts.Select(Function(v, k) Tuple.Create(CType(New Point(v.X, v.Y) With {.SpatialReference = m_sr}, IPoint), i, k))))
+            End Get
+        End Property
+
+        Public Sub AddSegmentCollection(ByVal segments As ISegmentCollection) Implements ISegmentCollection.AddSegmentCollection
+            LastPart().AddSegmentCollection(segments)
+        End Sub
+
         Public Sub GeometriesChanged() Implements IGeometryCollection.GeometriesChanged
         End Sub
 
@@ -1540,7 +1591,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class Polyline
         Inherits PartCollection
-        Implements IPolyline
+        Implements IPolyline, IPolycurve2
 
         Protected Overrides Function NewPart() As PathBase
             Return New Path()
@@ -1566,6 +1617,34 @@ Namespace ESRI.ArcGIS.Geometry
             Parts.RemoveAll(Function(p) p.PointCount < 2)
         End Sub
 
+        ''' <summary>Cuts the paths at the points that lie on them (within the cutoff), into new parts or at new vertices.</summary>
+        Public Function SplitAtPoints(ByVal splitPoints As IEnumVertex, ByVal projectOnto As Boolean, ByVal createParts As Boolean, ByVal cutoffDistance As Double) As IEnumSplitPoint Implements IPolycurve2.SplitAtPoints
+            Dim done As New List(Of Tuple(Of IPoint, Integer, Integer))
+            Dim p As IPoint = Nothing, part = 0, vertex = 0
+            splitPoints.Reset()
+            splitPoints.Next(p, part, vertex)
+            Do While p IsNot Nothing
+                Dim c As New NTS.Coordinate(p.X, p.Y)
+                For k = 0 To Parts.Count - 1
+                    Dim line As New NetTopologySuite.LinearReferencing.LengthIndexedLine(Parts(k).ToNtsGeometry())
+                    Dim at = line.Project(c), len = Parts(k).Length
+                    If at <= 0 OrElse at >= len OrElse Factory.CreatePoint(line.ExtractPoint(at)).Distance(Factory.CreatePoint(c)) > Math.Max(cutoffDistance, 0.000001) Then Continue For
+                    Dim a = CType(Wrap(line.ExtractLine(0, at), Dimension), Polyline).Parts(0), b = CType(Wrap(line.ExtractLine(at, len), Dimension), Polyline).Parts(0)
+                    Parts.RemoveAt(k)
+                    If createParts Then
+                        Parts.InsertRange(k, {a, b})
+                    Else
+                        a.Pts.AddRange(b.Pts.Skip(1))
+                        Parts.Insert(k, a)
+                    End If
+                    done.Add(Tuple.Create(p, k, 0))
+                    Exit For
+                Next
+                splitPoints.Next(p, part, vertex)
+            Loop
+            Return New VertexEnum(done)
+        End Function
+
         Friend Overrides Function ToNtsGeometry() As NTS.Geometry
             Dim lines = Parts.Where(Function(p) p.PointCount > 0).Select(Function(p) CType(p.ToNtsGeometry(), NTS.LineString)).ToArray()
             If lines.Length = 1 Then Return lines(0)
@@ -1579,6 +1658,37 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class PolylineClass
         Inherits Polyline
+    End Class
+
+    ''' <summary>Vertices with their part and vertex indexes; as a split's result, the points cut at.</summary>
+    Public Class VertexEnum
+        Implements IEnumSplitPoint
+
+        Private ReadOnly m_items As List(Of Tuple(Of IPoint, Integer, Integer))
+        Private m_pos As Integer
+
+        Public Sub New(ByVal items As IEnumerable(Of Tuple(Of IPoint, Integer, Integer)))
+            m_items = items.ToList()
+        End Sub
+
+        Public Sub Reset() Implements IEnumVertex.Reset
+            m_pos = 0
+        End Sub
+
+        Public Sub NextVertex(ByRef outVertex As IPoint, ByRef partIndex As Integer, ByRef vertexIndex As Integer) Implements IEnumVertex.Next
+            If m_pos >= m_items.Count Then
+                outVertex = Nothing : partIndex = -1 : vertexIndex = -1
+                Return
+            End If
+            outVertex = m_items(m_pos).Item1 : partIndex = m_items(m_pos).Item2 : vertexIndex = m_items(m_pos).Item3
+            m_pos += 1
+        End Sub
+
+        Public ReadOnly Property SplitHappened As Boolean Implements IEnumSplitPoint.SplitHappened
+            Get
+                Return m_items.Count > 0
+            End Get
+        End Property
     End Class
 
     Public Class Polygon
@@ -1730,6 +1840,10 @@ Namespace ESRI.ArcGIS.Geometry
             m_items.RemoveRange(i, count)
         End Sub
 
+        Public Sub AddGeometries(ByVal Count As Integer, ByRef newGeometries As IGeometry) Implements IGeometryCollection.AddGeometries
+            m_items.Add(newGeometries)
+        End Sub
+
         Public Sub GeometriesChanged() Implements IGeometryCollection.GeometriesChanged
         End Sub
 
@@ -1782,6 +1896,7 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface IProjectedCoordinateSystem
         Inherits ISpatialReference
         ReadOnly Property GeographicCoordinateSystem As IGeographicCoordinateSystem
+        ReadOnly Property CentralMeridian(ByVal inDegrees As Boolean) As Double
     End Interface
 
     Public Interface IUnknownCoordinateSystem
@@ -1914,6 +2029,13 @@ Namespace ESRI.ArcGIS.Geometry
                 Return CType(Wrap(CType(m_cs, ProjNet.CoordinateSystems.ProjectedCoordinateSystem).GeographicCoordinateSystem), IGeographicCoordinateSystem)
             End Get
         End Property
+
+        Public ReadOnly Property CentralMeridian(ByVal inDegrees As Boolean) As Double Implements IProjectedCoordinateSystem.CentralMeridian
+            Get
+                Dim v = CType(m_cs, ProjNet.CoordinateSystems.ProjectedCoordinateSystem).Projection.GetParameter("central_meridian").Value
+                Return If(inDegrees, v, v * Math.PI / 180)
+            End Get
+        End Property
     End Class
 
     Public Class ProjectedCoordinateSystemClass
@@ -1937,6 +2059,27 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class UnknownCoordinateSystemClass
         Inherits UnknownCoordinateSystem
+    End Class
+
+    Public Interface ISpatialReferenceFactory
+        Function CreateGeographicCoordinateSystem(ByVal gcsType As Integer) As IGeographicCoordinateSystem
+    End Interface
+
+    ''' <summary>Systems by factory code, for the codes the code asks for.</summary>
+    Public Class SpatialReferenceEnvironment
+        Implements ISpatialReferenceFactory
+
+        Private Shared ReadOnly Known As New Dictionary(Of Integer, String) From {
+            {4610, "GEOGCS[""GCS_Xian_1980"",DATUM[""D_Xian_1980"",SPHEROID[""Xian_1980"",6378140.0,298.257]],PRIMEM[""Greenwich"",0.0],UNIT[""Degree"",0.0174532925199433],AUTHORITY[""EPSG"",4610]]"}}
+
+        Public Function CreateGeographicCoordinateSystem(ByVal gcsType As Integer) As IGeographicCoordinateSystem Implements ISpatialReferenceFactory.CreateGeographicCoordinateSystem
+            If Not Known.ContainsKey(gcsType) Then Throw New ArgumentException("Unknown geographic coordinate system: " & gcsType)
+            Return CType(SpatialReferenceBase.FromWkt(Known(gcsType)), IGeographicCoordinateSystem)
+        End Function
+    End Class
+
+    Public Class SpatialReferenceEnvironmentClass
+        Inherits SpatialReferenceEnvironment
     End Class
 
 End Namespace
