@@ -98,6 +98,7 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Interface IGraphicsContainer
         Sub AddElement(ByVal Element As IElement, ByVal zorder As Integer)
+        Sub MoveElementToGroup(ByVal Element As IElement, ByVal group As IGroupElement)
         Sub DeleteElement(ByVal Element As IElement)
         Sub DeleteAllElements()
         Sub Reset()
@@ -273,6 +274,11 @@ Namespace ESRI.ArcGIS.Carto
 
         Public Sub DeleteAllElements() Implements IGraphicsContainer.DeleteAllElements
             m_elements.Clear()
+        End Sub
+
+        Public Sub MoveElementToGroup(ByVal Element As IElement, ByVal group As IGroupElement) Implements IGraphicsContainer.MoveElementToGroup
+            m_elements.Remove(Element)
+            group.AddElement(Element)
         End Sub
 
         Public Sub Reset() Implements IGraphicsContainer.Reset
@@ -630,6 +636,380 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Class RasterLayerClass
         Inherits RasterLayer
+    End Class
+
+    ' ---------------------------------------------------------------- graphic elements
+
+    Public Interface ITextElement
+        Property Text As String
+        Property Symbol As ITextSymbol
+    End Interface
+
+    Public Interface IFillShapeElement
+        Property Symbol As IFillSymbol
+    End Interface
+
+    Public Interface ILineElement
+        Property Symbol As ILineSymbol
+    End Interface
+
+    Public Interface IGroupElement
+        ReadOnly Property ElementCount As Integer
+        ReadOnly Property Element(ByVal Index As Integer) As IElement
+        Sub AddElement(ByVal Element As IElement)
+    End Interface
+
+    ''' <summary>A graphic element: a geometry, kept by reference, and a symbol.</summary>
+    Public MustInherit Class ElementBase
+        Implements IElement, IClone
+
+        Public Overridable Property Geometry As IGeometry Implements IElement.Geometry
+
+        Public Function Clone() As IClone Implements IClone.Clone
+            Dim e = CType(MemberwiseClone(), ElementBase)
+            If Geometry IsNot Nothing Then e.Geometry = CType(CType(Geometry, IClone).Clone(), IGeometry)
+            CloneParts(e)
+            Return e
+        End Function
+
+        Protected Overridable Sub CloneParts(ByVal copy As ElementBase)
+        End Sub
+    End Class
+
+    Public Class TextElement
+        Inherits ElementBase
+        Implements ITextElement
+
+        Public Property Text As String = "" Implements ITextElement.Text
+        Public Property Symbol As ITextSymbol = New TextSymbol() Implements ITextElement.Symbol
+
+        Protected Overrides Sub CloneParts(ByVal copy As ElementBase)
+            CType(copy, TextElement).Symbol = CType(CType(Symbol, IClone).Clone(), ITextSymbol)
+        End Sub
+    End Class
+
+    Public Class TextElementClass
+        Inherits TextElement
+    End Class
+
+    Public Class FillShapeElement
+        Inherits ElementBase
+        Implements IFillShapeElement
+        Public Property Symbol As IFillSymbol = New SimpleFillSymbol() Implements IFillShapeElement.Symbol
+    End Class
+
+    Public Class RectangleElement
+        Inherits FillShapeElement
+    End Class
+
+    Public Class RectangleElementClass
+        Inherits RectangleElement
+    End Class
+
+    Public Class PolygonElement
+        Inherits FillShapeElement
+    End Class
+
+    Public Class PolygonElementClass
+        Inherits PolygonElement
+    End Class
+
+    Public Class CircleElement
+        Inherits FillShapeElement
+    End Class
+
+    Public Class CircleElementClass
+        Inherits CircleElement
+    End Class
+
+    Public Class LineElement
+        Inherits ElementBase
+        Implements ILineElement
+        Public Property Symbol As ILineSymbol = New SimpleLineSymbol() Implements ILineElement.Symbol
+    End Class
+
+    Public Class LineElementClass
+        Inherits LineElement
+    End Class
+
+    ''' <summary>Elements drawn as one; its geometry is the bag of theirs.</summary>
+    Public Class GroupElement
+        Inherits ElementBase
+        Implements IGroupElement
+
+        Private ReadOnly m_elements As New List(Of IElement)
+
+        Public ReadOnly Property ElementCount As Integer Implements IGroupElement.ElementCount
+            Get
+                Return m_elements.Count
+            End Get
+        End Property
+
+        Public ReadOnly Property Element(ByVal Index As Integer) As IElement Implements IGroupElement.Element
+            Get
+                Return m_elements(Index)
+            End Get
+        End Property
+
+        Public Sub AddElement(ByVal Element As IElement) Implements IGroupElement.AddElement
+            m_elements.Add(Element)
+        End Sub
+
+        Public Overrides Property Geometry As IGeometry
+            Get
+                Dim bag As New GeometryBag()
+                For Each e In m_elements
+                    If e.Geometry IsNot Nothing Then bag.AddGeometry(e.Geometry)
+                Next
+                Return bag
+            End Get
+            Set(ByVal value As IGeometry)
+            End Set
+        End Property
+    End Class
+
+    Public Class GroupElementClass
+        Inherits GroupElement
+    End Class
+
+    ' ---------------------------------------------------------------- annotation
+
+    Public Interface IAnnotationFeature
+        Property Annotation As IElement
+        Property AnnotationClassID As Integer
+        Property LinkedFeatureID As Integer
+    End Interface
+
+    ''' <summary>A row of an annotation class: its text element sits in the Element field, and its shape is the text's outline.</summary>
+    Public Class AnnotationFeature
+        Inherits Feature
+        Implements IAnnotationFeature
+
+        Friend Sub New(ByVal owner As FeatureClass)
+            MyBase.New(owner)
+        End Sub
+
+        Private Function Index(ByVal name As String) As Integer
+            Return Owner.m_fields.FindField(name)
+        End Function
+
+        Public Property Annotation As IElement Implements IAnnotationFeature.Annotation
+            Get
+                Dim i = Index("Element")
+                If i < 0 OrElse TypeOf Values(i) Is DBNull Then Return Nothing
+                Return CType(Values(i), IElement)
+            End Get
+            Set(ByVal value As IElement)
+                Values(Index("Element")) = value
+                BeforeStore()
+            End Set
+        End Property
+
+        Public Property AnnotationClassID As Integer Implements IAnnotationFeature.AnnotationClassID
+            Get
+                Return CInt(Value(Index("AnnotationClassID")))
+            End Get
+            Set(ByVal v As Integer)
+                Value(Index("AnnotationClassID")) = v
+            End Set
+        End Property
+
+        Public Property LinkedFeatureID As Integer Implements IAnnotationFeature.LinkedFeatureID
+            Get
+                Return CInt(Value(Index("FeatureID")))
+            End Get
+            Set(ByVal v As Integer)
+                Value(Index("FeatureID")) = v
+            End Set
+        End Property
+
+        Friend Overrides Sub BeforeStore()
+            Dim el = Annotation
+            If el Is Nothing OrElse el.Geometry Is Nothing OrElse el.Geometry.IsEmpty Then Return
+            Shape = Outline(el)
+            Dim t = TryCast(el, ITextElement), i = Index("TextString")
+            If t IsNot Nothing AndAlso i >= 0 Then Values(i) = t.Text
+        End Sub
+
+        ''' <summary>A text at a point covers its size (at the class's reference scale) high and its length wide.</summary>
+        Private Function Outline(ByVal el As IElement) As IGeometry
+            Dim g = el.Geometry, box As New Polygon() With {.SpatialReference = g.SpatialReference}
+            Dim t = TryCast(el, ITextElement), p = TryCast(g, IPoint)
+            If p IsNot Nothing AndAlso t IsNot Nothing Then
+                Dim anno = TryCast(Owner.Extension, IAnnoClass)
+                Dim h = t.Symbol.Size / 72 * 0.0254 * If(anno Is Nothing OrElse anno.ReferenceScale <= 0, 1, anno.ReferenceScale)
+                box.SetRectangle(New Envelope() With {.XMin = p.X, .YMin = p.Y, .XMax = p.X + h * Math.Max(1, t.Text.Length), .YMax = p.Y + h})
+            Else
+                box.SetRectangle(g.Envelope)
+            End If
+            Return box
+        End Function
+    End Class
+
+    Public Interface IAnnoClass
+        ReadOnly Property ReferenceScale As Double
+        ReadOnly Property ReferenceScaleUnits As esriUnits
+        ReadOnly Property SymbolCollection As ISymbolCollection
+    End Interface
+
+    ''' <summary>Declared by the SDE writer, which calls none of it.</summary>
+    Public Interface IAnnoClassAdmin
+    End Interface
+
+    ''' <summary>An annotation class's extension: its reference scale, symbols and label properties.</summary>
+    Public Class AnnoClass
+        Implements IAnnoClass, IAnnoClassAdmin
+        Public Property ReferenceScale As Double Implements IAnnoClass.ReferenceScale
+        Public Property ReferenceScaleUnits As esriUnits Implements IAnnoClass.ReferenceScaleUnits
+        Public Property SymbolCollection As ISymbolCollection Implements IAnnoClass.SymbolCollection
+        Public Property AnnoProperties As IAnnotateLayerPropertiesCollection
+    End Class
+
+    ''' <summary>The required fields of an annotation class and its class ids.</summary>
+    Public Class AnnotationFeatureClassDescription
+        Implements IObjectClassDescription, IFeatureClassDescription
+
+        Public ReadOnly Property RequiredFields As IFields Implements IObjectClassDescription.RequiredFields
+            Get
+                Dim fs As New Fields()
+                fs.AddField(New Field() With {.Name = "OBJECTID", .Type = esriFieldType.esriFieldTypeOID})
+                fs.AddField(New Field() With {.Name = "SHAPE", .Type = esriFieldType.esriFieldTypeGeometry, .GeometryDef = New GeometryDef() With {.GeometryType = esriGeometryType.esriGeometryPolygon}})
+                For Each n In {"FeatureID", "ZOrder", "AnnotationClassID", "SymbolID"}
+                    fs.AddField(New Field() With {.Name = n, .Type = esriFieldType.esriFieldTypeInteger})
+                Next
+                fs.AddField(New Field() With {.Name = "Status", .Type = esriFieldType.esriFieldTypeSmallInteger})
+                fs.AddField(New Field() With {.Name = "TextString", .Type = esriFieldType.esriFieldTypeString, .Length_2 = 255})
+                fs.AddField(New Field() With {.Name = "Element", .Type = esriFieldType.esriFieldTypeBlob})
+                Return fs
+            End Get
+        End Property
+
+        Public ReadOnly Property InstanceCLSID As UID Implements IObjectClassDescription.InstanceCLSID
+            Get
+                Return New UID() With {.Value = "esriCarto.AnnotationFeature"}
+            End Get
+        End Property
+
+        Public ReadOnly Property ClassExtensionCLSID As UID Implements IObjectClassDescription.ClassExtensionCLSID
+            Get
+                Return New UID() With {.Value = "esriCarto.AnnotationFeatureClassExtension"}
+            End Get
+        End Property
+
+        Public ReadOnly Property ShapeFieldName As String Implements IFeatureClassDescription.ShapeFieldName
+            Get
+                Return "SHAPE"
+            End Get
+        End Property
+    End Class
+
+    Public Class AnnotationFeatureClassDescriptionClass
+        Inherits AnnotationFeatureClassDescription
+    End Class
+
+    ''' <summary>The layer of an annotation class.</summary>
+    Public Class FDOGraphicsLayer
+        Inherits FeatureLayer
+    End Class
+
+    Public Class FDOGraphicsLayerClass
+        Inherits FDOGraphicsLayer
+    End Class
+
+    Public Interface IGraphicsLayerScale
+        Property ReferenceScale As Double
+        Property Units As esriUnits
+    End Interface
+
+    Public Class GraphicsLayerScale
+        Implements IGraphicsLayerScale
+        Public Property ReferenceScale As Double Implements IGraphicsLayerScale.ReferenceScale
+        Public Property Units As esriUnits Implements IGraphicsLayerScale.Units
+    End Class
+
+    Public Class GraphicsLayerScaleClass
+        Inherits GraphicsLayerScale
+    End Class
+
+    Public Interface IAnnotationExpressionEngine
+    End Interface
+
+    ''' <summary>The VBScript label expression engine; nothing here evaluates expressions.</summary>
+    Public Class AnnotationVBScriptEngine
+        Implements IAnnotationExpressionEngine
+    End Class
+
+    Public Class AnnotationVBScriptEngineClass
+        Inherits AnnotationVBScriptEngine
+    End Class
+
+    Public Interface IAnnotateLayerProperties
+        Property FeatureLinked As Boolean
+        Property AddUnplacedToGraphicsContainer As Boolean
+        Property CreateUnplacedElements As Boolean
+        Property DisplayAnnotation As Boolean
+        Property UseOutput As Boolean
+    End Interface
+
+    Public Interface ILabelEngineLayerProperties
+        Property ExpressionParser As IAnnotationExpressionEngine
+        Property Expression As String
+        Property IsExpressionSimple As Boolean
+        Property Offset As Double
+        Property SymbolID As Integer
+        Property Symbol As ITextSymbol
+    End Interface
+
+    Public Interface IAnnotateLayerTransformationProperties
+        Property ReferenceScale As Double
+        Property Units As esriUnits
+        Property ScaleRatio As Double
+    End Interface
+
+    Public Class LabelEngineLayerProperties
+        Implements IAnnotateLayerProperties, ILabelEngineLayerProperties, IAnnotateLayerTransformationProperties
+        Public Property FeatureLinked As Boolean Implements IAnnotateLayerProperties.FeatureLinked
+        Public Property AddUnplacedToGraphicsContainer As Boolean Implements IAnnotateLayerProperties.AddUnplacedToGraphicsContainer
+        Public Property CreateUnplacedElements As Boolean Implements IAnnotateLayerProperties.CreateUnplacedElements
+        Public Property DisplayAnnotation As Boolean Implements IAnnotateLayerProperties.DisplayAnnotation
+        Public Property UseOutput As Boolean Implements IAnnotateLayerProperties.UseOutput
+        Public Property ExpressionParser As IAnnotationExpressionEngine Implements ILabelEngineLayerProperties.ExpressionParser
+        Public Property Expression As String = "" Implements ILabelEngineLayerProperties.Expression
+        Public Property IsExpressionSimple As Boolean Implements ILabelEngineLayerProperties.IsExpressionSimple
+        Public Property Offset As Double Implements ILabelEngineLayerProperties.Offset
+        Public Property SymbolID As Integer Implements ILabelEngineLayerProperties.SymbolID
+        Public Property Symbol As ITextSymbol Implements ILabelEngineLayerProperties.Symbol
+        Public Property ReferenceScale As Double Implements IAnnotateLayerTransformationProperties.ReferenceScale
+        Public Property Units As esriUnits Implements IAnnotateLayerTransformationProperties.Units
+        Public Property ScaleRatio As Double = 1 Implements IAnnotateLayerTransformationProperties.ScaleRatio
+    End Class
+
+    Public Class LabelEngineLayerPropertiesClass
+        Inherits LabelEngineLayerProperties
+    End Class
+
+    Public Interface IAnnotateLayerPropertiesCollection
+        ReadOnly Property Count As Integer
+        Sub Add(ByVal Item As IAnnotateLayerProperties)
+    End Interface
+
+    Public Class AnnotateLayerPropertiesCollection
+        Implements IAnnotateLayerPropertiesCollection
+        Private ReadOnly m_items As New List(Of IAnnotateLayerProperties)
+
+        Public ReadOnly Property Count As Integer Implements IAnnotateLayerPropertiesCollection.Count
+            Get
+                Return m_items.Count
+            End Get
+        End Property
+
+        Public Sub Add(ByVal Item As IAnnotateLayerProperties) Implements IAnnotateLayerPropertiesCollection.Add
+            m_items.Add(Item)
+        End Sub
+    End Class
+
+    Public Class AnnotateLayerPropertiesCollectionClass
+        Inherits AnnotateLayerPropertiesCollection
     End Class
 
 End Namespace

@@ -101,6 +101,10 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IFieldEdit
         Inherits IField
+        Shadows Property Name As String
+        Shadows Property AliasName As String
+        Shadows Property Type As esriFieldType
+        Shadows Property GeometryDef As IGeometryDef
         WriteOnly Property Name_2 As String
         WriteOnly Property AliasName_2 As String
         WriteOnly Property Type_2 As esriFieldType
@@ -123,22 +127,31 @@ Namespace ESRI.ArcGIS.Geodatabase
         Private m_editable As Boolean = True, m_nullable As Boolean = True, m_required As Boolean
         Private m_geometryDef As IGeometryDef, m_default As Object
 
-        Public ReadOnly Property Name As String Implements IField.Name
+        Public Property Name As String Implements IField.Name, IFieldEdit.Name
             Get
                 Return m_name
             End Get
+            Set(ByVal value As String)
+                m_name = value
+            End Set
         End Property
 
-        Public ReadOnly Property AliasName As String Implements IField.AliasName
+        Public Property AliasName As String Implements IField.AliasName, IFieldEdit.AliasName
             Get
                 Return If(m_alias, m_name)
             End Get
+            Set(ByVal value As String)
+                m_alias = value
+            End Set
         End Property
 
-        Public ReadOnly Property Type As esriFieldType Implements IField.Type
+        Public Property Type As esriFieldType Implements IField.Type, IFieldEdit.Type
             Get
                 Return m_type
             End Get
+            Set(ByVal value As esriFieldType)
+                m_type = value
+            End Set
         End Property
 
         Public ReadOnly Property Length As Integer Implements IField.Length
@@ -179,10 +192,13 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property GeometryDef As IGeometryDef Implements IField.GeometryDef
+        Public Property GeometryDef As IGeometryDef Implements IField.GeometryDef, IFieldEdit.GeometryDef
             Get
                 Return m_geometryDef
             End Get
+            Set(ByVal value As IGeometryDef)
+                m_geometryDef = value
+            End Set
         End Property
 
         Public ReadOnly Property DefaultValue As Object Implements IField.DefaultValue
@@ -362,6 +378,10 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IGeometryDefEdit
         Inherits IGeometryDef
+        Shadows Property GeometryType As esriGeometryType
+        Shadows Property SpatialReference As ISpatialReference
+        Shadows Property HasZ As Boolean
+        Shadows Property HasM As Boolean
         WriteOnly Property GeometryType_2 As esriGeometryType
         WriteOnly Property SpatialReference_2 As ISpatialReference
         WriteOnly Property HasZ_2 As Boolean
@@ -378,28 +398,40 @@ Namespace ESRI.ArcGIS.Geodatabase
         Private m_hasZ As Boolean, m_hasM As Boolean, m_avg As Integer
         Private ReadOnly m_grids As New List(Of Double)
 
-        Public ReadOnly Property GeometryType As esriGeometryType Implements IGeometryDef.GeometryType
+        Public Property GeometryType As esriGeometryType Implements IGeometryDef.GeometryType, IGeometryDefEdit.GeometryType
             Get
                 Return m_type
             End Get
+            Set(ByVal value As esriGeometryType)
+                m_type = value
+            End Set
         End Property
 
-        Public ReadOnly Property SpatialReference As ISpatialReference Implements IGeometryDef.SpatialReference
+        Public Property SpatialReference As ISpatialReference Implements IGeometryDef.SpatialReference, IGeometryDefEdit.SpatialReference
             Get
                 Return m_sr
             End Get
+            Set(ByVal value As ISpatialReference)
+                m_sr = value
+            End Set
         End Property
 
-        Public ReadOnly Property HasZ As Boolean Implements IGeometryDef.HasZ
+        Public Property HasZ As Boolean Implements IGeometryDef.HasZ, IGeometryDefEdit.HasZ
             Get
                 Return m_hasZ
             End Get
+            Set(ByVal value As Boolean)
+                m_hasZ = value
+            End Set
         End Property
 
-        Public ReadOnly Property HasM As Boolean Implements IGeometryDef.HasM
+        Public Property HasM As Boolean Implements IGeometryDef.HasM, IGeometryDefEdit.HasM
             Get
                 Return m_hasM
             End Get
+            Set(ByVal value As Boolean)
+                m_hasM = value
+            End Set
         End Property
 
         Public ReadOnly Property GridCount As Integer Implements IGeometryDef.GridCount
@@ -572,6 +604,10 @@ Namespace ESRI.ArcGIS.Geodatabase
             Owner.DeleteFeature(Me)
         End Sub
 
+        ''' <summary>What a kind of feature derives from its values before it is stored.</summary>
+        Friend Overridable Sub BeforeStore()
+        End Sub
+
         Public Property Shape As IGeometry Implements IFeature.Shape, IFeatureBuffer.Shape
             Get
                 Dim i = Owner.ShapeIndex
@@ -607,7 +643,8 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Property
 
         Friend Function Copy(ByVal owner As FeatureClass) As Feature
-            Dim f As New Feature(owner) With {.m_oid = m_oid}
+            Dim f = owner.NewFeature()
+            f.m_oid = m_oid
             f.Values = CType(Values.Clone(), Object())
             Return f
         End Function
@@ -1022,6 +1059,12 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
+        ''' <summary>A new row: an annotation class's rows are annotation features.</summary>
+        Friend Function NewFeature() As Feature
+            If m_featureType = esriFeatureType.esriFTAnnotation Then Return New ESRI.ArcGIS.Carto.AnnotationFeature(Me)
+            Return New Feature(Me)
+        End Function
+
         Friend Function Coerce(ByVal f As IField, ByVal v As Object) As Object
             If v Is Nothing OrElse TypeOf v Is DBNull Then Return DBNull.Value
             Try
@@ -1218,19 +1261,19 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Function
 
         Public Function CreateFeature() As IFeature Implements IFeatureClass.CreateFeature
-            Return New Feature(Me)
+            Return NewFeature()
         End Function
 
         Public Function CreateRow() As IRow Implements ITable.CreateRow
-            Return New Feature(Me)
+            Return NewFeature()
         End Function
 
         Public Function CreateFeatureBuffer() As IFeatureBuffer Implements IFeatureClass.CreateFeatureBuffer
-            Return New Feature(Me)
+            Return NewFeature()
         End Function
 
         Public Function CreateRowBuffer() As IRowBuffer Implements ITable.CreateRowBuffer
-            Return New Feature(Me)
+            Return NewFeature()
         End Function
 
         Public Function GetFeature(ByVal ID As Integer) As IFeature Implements IFeatureClass.GetFeature
@@ -1255,7 +1298,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         ''' <summary>Adds a row built from a buffer (any class's buffer: values are matched by index).</summary>
         Friend Function InsertFrom(ByVal buffer As IRowBuffer) As Integer
-            Dim f As New Feature(Me)
+            Dim f = NewFeature()
             Dim src = TryCast(buffer, Feature)
             For i = 0 To Math.Min(m_fields.FieldCount, buffer.Fields.FieldCount) - 1
                 If m_fields.Field(i).Type <> esriFieldType.esriFieldTypeOID Then
@@ -1271,6 +1314,7 @@ Namespace ESRI.ArcGIS.Geodatabase
                 InsertFrom(f)
                 Return
             End If
+            f.BeforeStore()
             If f.m_oid < 0 Then
                 f.m_oid = m_nextOID
                 m_nextOID += 1
@@ -1454,6 +1498,24 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function CreateFeatureClass(ByVal Name As String, ByVal Fields As IFields, ByVal CLSID As UID, ByVal EXTCLSID As UID, ByVal FeatureType As esriFeatureType, ByVal ShapeFieldName As String, ByVal ConfigKeyword As String) As IFeatureClass
     End Interface
 
+    Public Interface IFeatureWorkspaceAnno
+        Function CreateAnnotationClass(ByVal Name As String, ByVal Fields As IFields, ByVal CLSID As UID, ByVal EXTCLSID As UID, ByVal shapeFieldName As String, ByVal ConfigKeyword As String, ByVal dstFeatureDataset As IFeatureDataset, ByVal srcFeatureClass As IFeatureClass, ByVal annoProperties As Object, ByVal referenceScale As Object, ByVal symbolCollection As Object, ByVal autoCommit As Boolean) As IFeatureClass
+    End Interface
+
+    Public Interface IScratchWorkspaceFactory
+        Function CreateNewScratchWorkspace() As IWorkspace
+    End Interface
+
+    Public Interface IObjectClassDescription
+        ReadOnly Property RequiredFields As IFields
+        ReadOnly Property InstanceCLSID As UID
+        ReadOnly Property ClassExtensionCLSID As UID
+    End Interface
+
+    Public Interface IFeatureClassDescription
+        ReadOnly Property ShapeFieldName As String
+    End Interface
+
     ''' <summary>What every workspace kind shares: its classes by name, and how it keeps them.</summary>
     Public MustInherit Class WorkspaceBase
         Implements IWorkspace, IFeatureWorkspace, IDataset, IWorkspaceName
@@ -1550,7 +1612,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Friend Function CreateClassIn(ByVal Name As String, ByVal Fields As IFields, ByVal FeatureType As esriFeatureType, ByVal dataset As IFeatureDataset) As FeatureClass
             If FindClass(Name) IsNot Nothing Then Throw New System.Runtime.InteropServices.COMException("The table already exists: " & Name)
-            Dim cls As New FeatureClass(Name, Fields, Me) With {.m_featureType = FeatureType, .m_dataset = dataset}
+            Dim cls As New FeatureClass(Name, CType(CType(Fields, IClone).Clone(), IFields), Me) With {.m_featureType = FeatureType, .m_dataset = dataset}
             Return AddClass(cls)
         End Function
 
