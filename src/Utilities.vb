@@ -308,8 +308,9 @@ ErrorHandler:
         Try
             Try
                 Dim pTable As ESRI.ArcGIS.Geodatabase.ITable = pFeatureWorkspace.OpenTable(strName)
-            Catch ex As Exception
                 bResult = True
+            Catch ex As Exception
+                bResult = False
                 Return bResult
             End Try
         Catch ex1 As Exception
