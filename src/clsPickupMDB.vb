@@ -156,7 +156,7 @@ Public Class clsPickupMDB
             pFieldEdit.GeometryDef = pGeosourceDef
             pFieldsEdit.AddField(pField)
 
-            pCloneOrigF = pInFeatureClass.Fields
+            pCloneOrigF = pFields
             pFields = pCloneOrigF.Clone
             pFeatureClass = pFeatureWS.CreateFeatureClass _
                                  (strName, _
