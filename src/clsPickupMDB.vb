@@ -590,6 +590,7 @@ Public Class clsPickupMDB
                                         Dim pRelOper As ESRI.ArcGIS.Geometry.IRelationalOperator
                                         pRelOper = pTopOper
                                         If pRelOper.Touches(pFeature.Shape) Then
+                                            Utilities.CopyAttributes(pFeature, pFeatureBuffer, pGeom1)
                                             pFeatureBuffer.Shape = pGeom1
                                             pFeatureBuffer.Shape.Project(pNewSpatialReference)
                                             pFeatureCursor1.InsertFeature(pFeatureBuffer)
