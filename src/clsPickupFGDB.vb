@@ -537,6 +537,7 @@ Public Class clsPickupFGDB
                             pClone = CType(pAnnoFeat.Annotation, esriSystem.IClone)
                             pElement = pClone.Clone
                             If pElement Is Nothing Then
+                                pFeature = pFeatureCursor.NextFeature
                                 Continue Do
                             End If
 
@@ -591,6 +592,7 @@ Public Class clsPickupFGDB
                             pClone = CType(pAnnoFeat.Annotation, esriSystem.IClone)
                             pElement = pClone.Clone
                             If pElement Is Nothing Then
+                                pFeature = pFeatureCursor.NextFeature
                                 Continue Do
                             End If
 
@@ -841,6 +843,7 @@ Public Class clsPickupFGDB
                         pClone = CType(pAnnoFeat.Annotation, esriSystem.IClone)
                         pElement = pClone.Clone
                         If pElement Is Nothing Then
+                            pFeature = pFeatureCursor.NextFeature
                             Continue Do
                         End If
 

@@ -451,6 +451,7 @@ Public Class clsPickupMDB
                             ' feature's annotation object.
                             pElement = pCloneOrigF.Clone
                             If pElement Is Nothing Then
+                                pFeature = pFeatureCursor.NextFeature
                                 Continue While
                             End If
                             pFeature1 = pF2FeatureClass.CreateFeature
@@ -497,6 +498,7 @@ Public Class clsPickupMDB
                             pCloneOrigF = pAnnotFeature.Annotation
                             pElement1 = pCloneOrigF.Clone
                             If pElement1 Is Nothing Then
+                                pFeature = pFeatureCursor.NextFeature
                                 Continue While
                             End If
                             pFeature1 = pF2FeatureClass.CreateFeature
@@ -718,6 +720,7 @@ Public Class clsPickupMDB
                         Dim pElement As ESRI.ArcGIS.Carto.IElement
                         pElement = pCloneOrigF.Clone
                         If pElement Is Nothing Then
+                            pFeature = pInFeatureCursor.NextFeature
                             Continue While
                         End If
                         pFeature1 = pF2FeatureClass.CreateFeature

@@ -454,7 +454,7 @@ Public Class clsPickupSDE
                         pInFeatureAnno = pInFClass
                         pCloneAnno = pInFeatureAnno.Annotation
                         pAnnoElement = pCloneAnno.Clone
-                        If pAnnoElement Is Nothing Then Continue Do
+                        If pAnnoElement Is Nothing Then pInFClass = pInFeatureCursor.NextFeature : Continue Do
                         pAnnoFeature = pOutFeatureClass.CreateFeature
                         pAnnoFeat = pAnnoFeature
                         pAnnoFeat.Annotation = pAnnoElement
@@ -662,7 +662,7 @@ Public Class clsPickupSDE
                         pInFeatureAnno = pInFClass
                         pCloneAnno = pInFeatureAnno.Annotation
                         pAnnoElement = pCloneAnno.Clone
-                        If pAnnoElement Is Nothing Then Continue Do
+                        If pAnnoElement Is Nothing Then pInFClass = pInFeatureCursor.NextFeature : Continue Do
                         pAnnoFeature = pOutFeatureClass.CreateFeature
                         pAnnoFeat = pAnnoFeature
                         pAnnoFeat.Annotation = pAnnoElement
