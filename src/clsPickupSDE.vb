@@ -463,6 +463,7 @@ Public Class clsPickupSDE
                         ' source reference is set on it first.
                         pAnnoGeometry.SpatialReference = pSpatialReference
                         pAnnoGeometry.Project(pNewSpatialReference)
+                        pAnnoFeature.Store()
                     Else
                         Select Case pFeatureClass.ShapeType
                             Case esriGeometryType.esriGeometryPoint  '如果是点状要素，在AOI中则提取。
@@ -671,6 +672,7 @@ Public Class clsPickupSDE
                         ' source reference is set on it first.
                         pFeatureGeometry.SpatialReference = pSpatialReference
                         pFeatureGeometry.Project(pNewSpatialReference)
+                        pAnnoFeature.Store()
                     Else
                         If Utilities.CopyAttributes(pInFClass, pFeatureBuffer) = False Then
                             lstReport.Items.Add("          源图层中对象ID为 " & pInFClass.OID & " 的要素属性复制时出现错误，其属性丢失。")
