@@ -617,9 +617,9 @@ Public Class clsPickupSDE
             lstReport.Items.Add("   ==========开始处理图层 " & pInFeatureLayer.Name & " 数据...")
 
             If pInFeatureLayer.FeatureClass.FeatureType = esriFeatureType.esriFTAnnotation Then
-                pOutFeatureClass = CreateAnnoFeatureClassFromFDOAnnoFC(pInFeatureLayer, strPath, strName, pNewSpatialReference, False, lstReport)
+                pOutFeatureClass = CreateAnnoFeatureClassFromFDOAnnoFC(pInFeatureLayer, m_pSDEWorkspace.OpenFeatureDataset(strPath), strName, pNewSpatialReference, False, lstReport)
             Else
-                pOutFeatureClass = CreateFeatureClassFromFC(pInFeatureLayer, strPath, strName, pNewSpatialReference, False, lstReport)
+                pOutFeatureClass = CreateFeatureClassFromFC(pInFeatureLayer, m_pSDEWorkspace.OpenFeatureDataset(strPath), strName, pNewSpatialReference, False, lstReport)
             End If
             ' Jumping to FatalError also skips the trailing blank report line written on the
             ' other exits.
