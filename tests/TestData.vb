@@ -1,5 +1,5 @@
-' Small data made for the tests: shapefiles (GB2312 attributes, a UTM .prj) and a grey image
-' with a world file.
+' Small data made for the tests: shapefiles (GB2312 attributes, a UTM .prj; polygons carry their
+' area in YDMJ) and a grey image with a world file.
 Imports System.Drawing
 Imports NetTopologySuite.Features
 Imports NetTopologySuite.Geometries
@@ -21,7 +21,11 @@ Public Module TestData
     End Function
 
     Private Function Write(ByVal dir As String, ByVal name As String, ByVal items As IEnumerable(Of Tuple(Of Geometry, Integer, String))) As String
-        Dim feats = items.Select(Function(t) CType(New Feature(t.Item1, New AttributesTable From {{"TYPE", t.Item2}, {"NAME", t.Item3}}), IFeature)).ToList()
+        Dim feats = items.Select(Function(t)
+                                     Dim a As New AttributesTable From {{"TYPE", t.Item2}, {"NAME", t.Item3}}
+                                     If t.Item1.Dimension = Dimension.Surface Then a.Add("YDMJ", t.Item1.Area)
+                                     Return CType(New Feature(t.Item1, a), IFeature)
+                                 End Function).ToList()
         Dim shp = IO.Path.Combine(dir, name & ".shp")
         Shapefile.WriteAllFeatures(feats, shp, UtmWkt, System.Text.Encoding.GetEncoding("GB2312"))
         Return shp
@@ -31,6 +35,18 @@ Public Module TestData
     Public Function Polygons(ByVal dir As String) As String
         Return Write(dir, "parcels", {Tuple.Create(CType(Square(X0, Y0, 1000), Geometry), 1, "甲"),
                                      Tuple.Create(CType(Square(X0 + 1500, Y0, 1000), Geometry), 2, "乙")})
+    End Function
+
+    ''' <summary>A road 东路 (TYPE 1) east through both parcels' south half, and 北路 (TYPE 2) north of them.</summary>
+    Public Function Lines(ByVal dir As String) As String
+        Return Write(dir, "roads", {Tuple.Create(CType(F.CreateLineString({New Coordinate(X0, Y0 + 250), New Coordinate(X0 + 3000, Y0 + 250)}), Geometry), 1, "东路"),
+                                    Tuple.Create(CType(F.CreateLineString({New Coordinate(X0, Y0 + 2000), New Coordinate(X0 + 3000, Y0 + 2000)}), Geometry), 2, "北路")})
+    End Function
+
+    ''' <summary>Well 井一 (TYPE 1) in parcel 甲's south-east, 井二 (TYPE 2) in its north-west.</summary>
+    Public Function Points(ByVal dir As String) As String
+        Return Write(dir, "wells", {Tuple.Create(CType(F.CreatePoint(New Coordinate(X0 + 700, Y0 + 100)), Geometry), 1, "井一"),
+                                    Tuple.Create(CType(F.CreatePoint(New Coordinate(X0 + 100, Y0 + 900)), Geometry), 2, "井二")})
     End Function
 
     ''' <summary>A 50 x 50 grey image of 50 m cells over (X0, Y0)-(X0 + 2500, Y0 + 2500); the value rises eastward.</summary>
