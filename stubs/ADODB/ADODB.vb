@@ -4,18 +4,9 @@
 Namespace ADODB
 
     Public Class Connection
-        Public Property ConnectionString As String = ""
-
-        Public Sub Open(Optional ByVal ConnectionString As String = "", Optional ByVal UserID As String = "", Optional ByVal Password As String = "", Optional ByVal Options As Integer = -1)
-            Throw New NotSupportedException("ADODB: no OLE DB provider on this machine")
-        End Sub
-
         Public Function Execute(ByVal CommandText As String) As Recordset
             Throw New NotSupportedException("ADODB: no OLE DB provider on this machine")
         End Function
-
-        Public Sub Close()
-        End Sub
     End Class
 
     Public Class ConnectionClass

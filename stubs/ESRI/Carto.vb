@@ -654,8 +654,6 @@ Namespace ESRI.ArcGIS.Carto
     End Interface
 
     Public Interface IGroupElement
-        ReadOnly Property ElementCount As Integer
-        ReadOnly Property Element(ByVal Index As Integer) As IElement
         Sub AddElement(ByVal Element As IElement)
     End Interface
 
@@ -739,18 +737,6 @@ Namespace ESRI.ArcGIS.Carto
 
         Private ReadOnly m_elements As New List(Of IElement)
 
-        Public ReadOnly Property ElementCount As Integer Implements IGroupElement.ElementCount
-            Get
-                Return m_elements.Count
-            End Get
-        End Property
-
-        Public ReadOnly Property Element(ByVal Index As Integer) As IElement Implements IGroupElement.Element
-            Get
-                Return m_elements(Index)
-            End Get
-        End Property
-
         Public Sub AddElement(ByVal Element As IElement) Implements IGroupElement.AddElement
             m_elements.Add(Element)
         End Sub
@@ -776,8 +762,6 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Interface IAnnotationFeature
         Property Annotation As IElement
-        Property AnnotationClassID As Integer
-        Property LinkedFeatureID As Integer
     End Interface
 
     ''' <summary>A row of an annotation class: its text element sits in the Element field, and its shape is the text's outline.</summary>
@@ -802,24 +786,6 @@ Namespace ESRI.ArcGIS.Carto
             Set(ByVal value As IElement)
                 Values(Index("Element")) = value
                 BeforeStore()
-            End Set
-        End Property
-
-        Public Property AnnotationClassID As Integer Implements IAnnotationFeature.AnnotationClassID
-            Get
-                Return CInt(Value(Index("AnnotationClassID")))
-            End Get
-            Set(ByVal v As Integer)
-                Value(Index("AnnotationClassID")) = v
-            End Set
-        End Property
-
-        Public Property LinkedFeatureID As Integer Implements IAnnotationFeature.LinkedFeatureID
-            Get
-                Return CInt(Value(Index("FeatureID")))
-            End Get
-            Set(ByVal v As Integer)
-                Value(Index("FeatureID")) = v
             End Set
         End Property
 
@@ -856,13 +822,12 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface IAnnoClassAdmin
     End Interface
 
-    ''' <summary>An annotation class's extension: its reference scale, symbols and label properties.</summary>
+    ''' <summary>An annotation class's extension: its reference scale and symbols.</summary>
     Public Class AnnoClass
         Implements IAnnoClass, IAnnoClassAdmin
         Public Property ReferenceScale As Double Implements IAnnoClass.ReferenceScale
         Public Property ReferenceScaleUnits As esriUnits Implements IAnnoClass.ReferenceScaleUnits
         Public Property SymbolCollection As ISymbolCollection Implements IAnnoClass.SymbolCollection
-        Public Property AnnoProperties As IAnnotateLayerPropertiesCollection
     End Class
 
     ''' <summary>The required fields of an annotation class and its class ids.</summary>
@@ -893,12 +858,6 @@ Namespace ESRI.ArcGIS.Carto
         Public ReadOnly Property ClassExtensionCLSID As UID Implements IObjectClassDescription.ClassExtensionCLSID
             Get
                 Return New UID() With {.Value = "esriCarto.AnnotationFeatureClassExtension"}
-            End Get
-        End Property
-
-        Public ReadOnly Property ShapeFieldName As String Implements IFeatureClassDescription.ShapeFieldName
-            Get
-                Return "SHAPE"
             End Get
         End Property
     End Class
@@ -989,19 +948,12 @@ Namespace ESRI.ArcGIS.Carto
     End Class
 
     Public Interface IAnnotateLayerPropertiesCollection
-        ReadOnly Property Count As Integer
         Sub Add(ByVal Item As IAnnotateLayerProperties)
     End Interface
 
     Public Class AnnotateLayerPropertiesCollection
         Implements IAnnotateLayerPropertiesCollection
         Private ReadOnly m_items As New List(Of IAnnotateLayerProperties)
-
-        Public ReadOnly Property Count As Integer Implements IAnnotateLayerPropertiesCollection.Count
-            Get
-                Return m_items.Count
-            End Get
-        End Property
 
         Public Sub Add(ByVal Item As IAnnotateLayerProperties) Implements IAnnotateLayerPropertiesCollection.Add
             m_items.Add(Item)

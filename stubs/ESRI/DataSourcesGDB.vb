@@ -204,7 +204,7 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
             Dim cls = CreateClassIn(Name, Fields, esriFeatureType.esriFTAnnotation, dstFeatureDataset)
             Dim scale = CType(referenceScale, Carto.IGraphicsLayerScale)
             cls.Extension = New Carto.AnnoClass() With {.ReferenceScale = scale.ReferenceScale, .ReferenceScaleUnits = scale.Units,
-                                                        .SymbolCollection = CType(symbolCollection, Display.ISymbolCollection), .AnnoProperties = CType(annoProperties, Carto.IAnnotateLayerPropertiesCollection)}
+                                                        .SymbolCollection = CType(symbolCollection, Display.ISymbolCollection)}
             Store.Save()
             Return cls
         End Function
@@ -446,7 +446,6 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
             Dim g = CType(el, Carto.IElement).Geometry
             Return New XElement("Text", New XAttribute("Text", el.Text), New XAttribute("Font", el.Symbol.Font.Name),
                                 New XAttribute("Size", el.Symbol.Size.ToString("R", Globalization.CultureInfo.InvariantCulture)),
-                                New XAttribute("Angle", el.Symbol.Angle.ToString("R", Globalization.CultureInfo.InvariantCulture)),
                                 If(g Is Nothing, "", writer.Write(NtsBridge.ToNts(g)))).ToString()
         End Function
 
@@ -456,7 +455,6 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
             Dim el As New Carto.TextElement() With {.Text = CStr(x.@Text)}
             el.Symbol.Font.Name = CStr(x.@Font)
             el.Symbol.Size = Double.Parse(x.@Size, inv)
-            el.Symbol.Angle = Double.Parse(x.@Angle, inv)
             If x.Value <> "" Then el.Geometry = GeometryOf(x.Value, sr)
             Return el
         End Function

@@ -351,8 +351,6 @@ Namespace ESRI.ArcGIS.Display
         Property Font As stdole.IFontDisp
         Property Size As Double
         Property Color As IColor
-        Property Angle As Double
-        Property Text As String
     End Interface
 
     Public Class TextSymbol
@@ -379,12 +377,10 @@ Namespace ESRI.ArcGIS.Display
         End Property
 
         Public Property Color As IColor = New RgbColor() Implements ITextSymbol.Color
-        Public Property Angle As Double Implements ITextSymbol.Angle
-        Public Property Text As String = "" Implements ITextSymbol.Text
 
         Public Function Clone() As esriSystem.IClone Implements esriSystem.IClone.Clone
             Dim t = CType(MemberwiseClone(), TextSymbol)
-            t.m_font = New stdole.StdFont() With {.Name = m_font.Name, .Size = m_font.Size, .Bold = m_font.Bold, .Italic = m_font.Italic}
+            t.m_font = New stdole.StdFont() With {.Name = m_font.Name, .Size = m_font.Size}
             Return t
         End Function
     End Class

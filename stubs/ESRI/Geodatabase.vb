@@ -1513,7 +1513,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Interface IFeatureClassDescription
-        ReadOnly Property ShapeFieldName As String
     End Interface
 
     ''' <summary>What every workspace kind shares: its classes by name, and how it keeps them.</summary>

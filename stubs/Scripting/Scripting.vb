@@ -7,14 +7,6 @@ Namespace Scripting
             If Not Overwrite AndAlso IO.File.Exists(FileName) Then Throw New IO.IOException("File already exists: " & FileName)
             Return New TextStream(New IO.StreamWriter(FileName, False, If(Unicode, Text.Encoding.Unicode, Text.Encoding.GetEncoding("GB2312"))))
         End Function
-
-        Public Function FileExists(ByVal FileSpec As String) As Boolean
-            Return IO.File.Exists(FileSpec)
-        End Function
-
-        Public Function FolderExists(ByVal FolderSpec As String) As Boolean
-            Return IO.Directory.Exists(FolderSpec)
-        End Function
     End Class
 
     Public Class TextStream
@@ -22,10 +14,6 @@ Namespace Scripting
 
         Friend Sub New(ByVal writer As IO.StreamWriter)
             m_writer = writer
-        End Sub
-
-        Public Sub Write(ByVal Text As String)
-            m_writer.Write(Text)
         End Sub
 
         Public Sub WriteLine(Optional ByVal Text As String = "")
