@@ -156,7 +156,7 @@ Public Class clsPickupMDB
             pFieldEdit.GeometryDef = pGeosourceDef
             pFieldsEdit.AddField(pField)
 
-            pCloneOrigF = pInFeatureClass.Fields
+            pCloneOrigF = pFields
             pFields = pCloneOrigF.Clone
             pFeatureClass = pFeatureWS.CreateFeatureClass _
                                  (strName, _
@@ -451,6 +451,7 @@ Public Class clsPickupMDB
                             ' feature's annotation object.
                             pElement = pCloneOrigF.Clone
                             If pElement Is Nothing Then
+                                pFeature = pFeatureCursor.NextFeature
                                 Continue While
                             End If
                             pFeature1 = pF2FeatureClass.CreateFeature
@@ -497,6 +498,7 @@ Public Class clsPickupMDB
                             pCloneOrigF = pAnnotFeature.Annotation
                             pElement1 = pCloneOrigF.Clone
                             If pElement1 Is Nothing Then
+                                pFeature = pFeatureCursor.NextFeature
                                 Continue While
                             End If
                             pFeature1 = pF2FeatureClass.CreateFeature
@@ -590,6 +592,7 @@ Public Class clsPickupMDB
                                         Dim pRelOper As ESRI.ArcGIS.Geometry.IRelationalOperator
                                         pRelOper = pTopOper
                                         If pRelOper.Touches(pFeature.Shape) Then
+                                            Utilities.CopyAttributes(pFeature, pFeatureBuffer, pGeom1)
                                             pFeatureBuffer.Shape = pGeom1
                                             pFeatureBuffer.Shape.Project(pNewSpatialReference)
                                             pFeatureCursor1.InsertFeature(pFeatureBuffer)
@@ -717,6 +720,7 @@ Public Class clsPickupMDB
                         Dim pElement As ESRI.ArcGIS.Carto.IElement
                         pElement = pCloneOrigF.Clone
                         If pElement Is Nothing Then
+                            pFeature = pInFeatureCursor.NextFeature
                             Continue While
                         End If
                         pFeature1 = pF2FeatureClass.CreateFeature

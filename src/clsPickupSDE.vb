@@ -454,7 +454,7 @@ Public Class clsPickupSDE
                         pInFeatureAnno = pInFClass
                         pCloneAnno = pInFeatureAnno.Annotation
                         pAnnoElement = pCloneAnno.Clone
-                        If pAnnoElement Is Nothing Then Continue Do
+                        If pAnnoElement Is Nothing Then pInFClass = pInFeatureCursor.NextFeature : Continue Do
                         pAnnoFeature = pOutFeatureClass.CreateFeature
                         pAnnoFeat = pAnnoFeature
                         pAnnoFeat.Annotation = pAnnoElement
@@ -463,6 +463,7 @@ Public Class clsPickupSDE
                         ' source reference is set on it first.
                         pAnnoGeometry.SpatialReference = pSpatialReference
                         pAnnoGeometry.Project(pNewSpatialReference)
+                        pAnnoFeature.Store()
                     Else
                         Select Case pFeatureClass.ShapeType
                             Case esriGeometryType.esriGeometryPoint  '如果是点状要素，在AOI中则提取。
@@ -616,9 +617,9 @@ Public Class clsPickupSDE
             lstReport.Items.Add("   ==========开始处理图层 " & pInFeatureLayer.Name & " 数据...")
 
             If pInFeatureLayer.FeatureClass.FeatureType = esriFeatureType.esriFTAnnotation Then
-                pOutFeatureClass = CreateAnnoFeatureClassFromFDOAnnoFC(pInFeatureLayer, strPath, strName, pNewSpatialReference, False, lstReport)
+                pOutFeatureClass = CreateAnnoFeatureClassFromFDOAnnoFC(pInFeatureLayer, m_pSDEWorkspace.OpenFeatureDataset(strPath), strName, pNewSpatialReference, False, lstReport)
             Else
-                pOutFeatureClass = CreateFeatureClassFromFC(pInFeatureLayer, strPath, strName, pNewSpatialReference, False, lstReport)
+                pOutFeatureClass = CreateFeatureClassFromFC(pInFeatureLayer, m_pSDEWorkspace.OpenFeatureDataset(strPath), strName, pNewSpatialReference, False, lstReport)
             End If
             ' Jumping to FatalError also skips the trailing blank report line written on the
             ' other exits.
@@ -662,7 +663,7 @@ Public Class clsPickupSDE
                         pInFeatureAnno = pInFClass
                         pCloneAnno = pInFeatureAnno.Annotation
                         pAnnoElement = pCloneAnno.Clone
-                        If pAnnoElement Is Nothing Then Continue Do
+                        If pAnnoElement Is Nothing Then pInFClass = pInFeatureCursor.NextFeature : Continue Do
                         pAnnoFeature = pOutFeatureClass.CreateFeature
                         pAnnoFeat = pAnnoFeature
                         pAnnoFeat.Annotation = pAnnoElement
@@ -671,6 +672,7 @@ Public Class clsPickupSDE
                         ' source reference is set on it first.
                         pFeatureGeometry.SpatialReference = pSpatialReference
                         pFeatureGeometry.Project(pNewSpatialReference)
+                        pAnnoFeature.Store()
                     Else
                         If Utilities.CopyAttributes(pInFClass, pFeatureBuffer) = False Then
                             lstReport.Items.Add("          源图层中对象ID为 " & pInFClass.OID & " 的要素属性复制时出现错误，其属性丢失。")
