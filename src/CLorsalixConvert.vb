@@ -11,7 +11,7 @@ Imports DWGCORE_COMLib
 ''' m_strTable, m_ipExtend and m_ipTable must all be set before ConvertMdb2Dwg, or bCheckValid
 ''' refuses the run.
 ''' </summary>
-Public Class CLorsalixConvert
+Public Class CDistConvert
     Dim m_strMDB As String
     Dim m_strFile As String
     Dim m_strModal As String

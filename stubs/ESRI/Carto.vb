@@ -43,6 +43,10 @@ Namespace ESRI.ArcGIS.Carto
         ReadOnly Property DataSourceType As String
     End Interface
 
+    Public Interface IGdbRasterCatalogLayer
+        Inherits ILayer
+    End Interface
+
     Public Interface IGeoFeatureLayer
         Inherits IFeatureLayer
         Property DisplayField As String
@@ -69,6 +73,7 @@ Namespace ESRI.ArcGIS.Carto
         Property SpatialReference As ISpatialReference
         Property ClipGeometry As IGeometry
         Property MapUnits As esriUnits
+        Property MapScale As Double
         ReadOnly Property SelectionCount As Integer
         ReadOnly Property FeatureSelection As ISelection
         Sub AddLayer(ByVal Layer As ILayer)
@@ -119,6 +124,23 @@ Namespace ESRI.ArcGIS.Carto
         Public Property Name As String = "图层" Implements IMap.Name
         Public Property ClipGeometry As IGeometry Implements IMap.ClipGeometry
         Public Property MapUnits As esriUnits = esriUnits.esriMeters Implements IMap.MapUnits
+
+        ''' <summary>The scale of the screen (96 dpi) over the visible extent, in map units of metres.</summary>
+        Public Property MapScale As Double Implements IMap.MapScale
+            Get
+                Dim t = m_screen.DisplayTransformation
+                Return t.VisibleBounds.Width / ((t.DeviceFrame.right - t.DeviceFrame.left) / t.Resolution * 0.0254)
+            End Get
+            Set(ByVal value As Double)
+                Dim t = m_screen.DisplayTransformation
+                Dim e = t.VisibleBounds
+                Dim w = value * (t.DeviceFrame.right - t.DeviceFrame.left) / t.Resolution * 0.0254
+                Dim h = e.Height * w / e.Width
+                Dim cx = (e.XMin + e.XMax) / 2, cy = (e.YMin + e.YMax) / 2
+                e.PutCoords(cx - w / 2, cy - h / 2, cx + w / 2, cy + h / 2)
+                t.VisibleBounds = e
+            End Set
+        End Property
 
         Public ReadOnly Property LayerCount As Integer Implements IMap.LayerCount
             Get
@@ -655,7 +677,34 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Interface IGroupElement
         Sub AddElement(ByVal Element As IElement)
+        ReadOnly Property Elements As IEnumElement
     End Interface
+
+    Public Interface IEnumElement
+        Sub Reset()
+        Function [Next]() As IElement
+    End Interface
+
+    Public Class EnumElement
+        Implements IEnumElement
+
+        Private ReadOnly m_items As List(Of IElement)
+        Private m_pos As Integer
+
+        Public Sub New(ByVal items As IEnumerable(Of IElement))
+            m_items = items.ToList()
+        End Sub
+
+        Public Sub Reset() Implements IEnumElement.Reset
+            m_pos = 0
+        End Sub
+
+        Public Function NextElement() As IElement Implements IEnumElement.Next
+            If m_pos >= m_items.Count Then Return Nothing
+            m_pos += 1
+            Return m_items(m_pos - 1)
+        End Function
+    End Class
 
     ''' <summary>A graphic element: a geometry, kept by reference, and a symbol.</summary>
     Public MustInherit Class ElementBase
@@ -740,6 +789,12 @@ Namespace ESRI.ArcGIS.Carto
         Public Sub AddElement(ByVal Element As IElement) Implements IGroupElement.AddElement
             m_elements.Add(Element)
         End Sub
+
+        Public ReadOnly Property Elements As IEnumElement Implements IGroupElement.Elements
+            Get
+                Return New EnumElement(m_elements)
+            End Get
+        End Property
 
         Public Overrides Property Geometry As IGeometry
             Get

@@ -11,6 +11,39 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IRaster
     End Interface
 
+    Public Interface IRasterBandCollection
+        ReadOnly Property Count As Integer
+        Function Item(ByVal Index As Integer) As IRasterBand
+    End Interface
+
+    Public Interface IRasterBand
+        ReadOnly Property RasterDataset As IRasterDataset
+    End Interface
+
+    Public Interface IPnt
+        Property X As Double
+        Property Y As Double
+        Sub SetCoords(ByVal dX As Double, ByVal dY As Double)
+    End Interface
+
+    Public Class Pnt
+        Implements IPnt
+        Public Property X As Double Implements IPnt.X
+        Public Property Y As Double Implements IPnt.Y
+
+        Public Sub SetCoords(ByVal dX As Double, ByVal dY As Double) Implements IPnt.SetCoords
+            X = dX : Y = dY
+        End Sub
+    End Class
+
+    Public Class PntClass
+        Inherits Pnt
+    End Class
+
+    Public Interface ISaveAs
+        Function SaveAs(ByVal newName As String, ByVal outWorkspace As IWorkspace, ByVal format As String) As IDataset
+    End Interface
+
     Public Interface IRasterProps
         Property Extent As IEnvelope
         Property Width As Integer
@@ -20,6 +53,61 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IRasterDataset
         Function CreateDefaultRaster() As IRaster
+        ReadOnly Property CompressionType As String
+    End Interface
+
+    Public Enum esriRasterCompressionType
+        esriRasterCompressionUncompressed = 0
+        esriRasterCompressionLZ77 = 1
+        esriRasterCompressionJPEG = 2
+        esriRasterCompressionPackBits = 3
+        esriRasterCompressionJPEG2000 = 4
+    End Enum
+
+    Public Enum rstResamplingTypes
+        RSP_NearestNeighbor = 0
+        RSP_BilinearInterpolation = 1
+        RSP_CubicConvolution = 2
+    End Enum
+
+    Public Interface IRasterDef
+        Property Description As String
+        Property SpatialReference As ISpatialReference
+    End Interface
+
+    Public Class RasterDef
+        Implements IRasterDef
+        Public Property Description As String Implements IRasterDef.Description
+        Public Property SpatialReference As ISpatialReference Implements IRasterDef.SpatialReference
+    End Class
+
+    Public Class RasterDefClass
+        Inherits RasterDef
+    End Class
+
+    Public Interface IRasterStorageDef
+        Property CompressionType As esriRasterCompressionType
+        Property PyramidLevel As Integer
+        Property PyramidResampleType As rstResamplingTypes
+        Property TileHeight As Integer
+        Property TileWidth As Integer
+    End Interface
+
+    Public Class RasterStorageDef
+        Implements IRasterStorageDef
+        Public Property CompressionType As esriRasterCompressionType Implements IRasterStorageDef.CompressionType
+        Public Property PyramidLevel As Integer Implements IRasterStorageDef.PyramidLevel
+        Public Property PyramidResampleType As rstResamplingTypes Implements IRasterStorageDef.PyramidResampleType
+        Public Property TileHeight As Integer Implements IRasterStorageDef.TileHeight
+        Public Property TileWidth As Integer Implements IRasterStorageDef.TileWidth
+    End Class
+
+    Public Class RasterStorageDefClass
+        Inherits RasterStorageDef
+    End Class
+
+    Public Interface IRasterWorkspaceEx
+        Function CreateRasterDataset(ByVal Name As String, ByVal numBands As Integer, ByVal PixelType As Integer, ByVal storageDef As IRasterStorageDef, ByVal keyword As String, ByVal rasterDef As IRasterDef, ByVal geometryDef As IGeometryDef) As IRasterDataset
     End Interface
 
     ''' <summary>The stand-in's access to a raster dataset's file and picture.</summary>
@@ -213,6 +301,12 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
             Get
                 If m_data Is Nothing Then m_data = RasterData.ReadImage(m_path)
                 Return m_data
+            End Get
+        End Property
+
+        Public ReadOnly Property CompressionType As String Implements IRasterDataset.CompressionType
+            Get
+                Return "Uncompressed"
             End Get
         End Property
 

@@ -47,6 +47,7 @@ Namespace ESRI.ArcGIS.Display
         Property Resolution As Double
         Property SpatialReference As ISpatialReference
         Function ToMapPoint(ByVal X As Integer, ByVal Y As Integer) As IPoint
+        Function FromPoints(ByVal points As Double) As Double
         Sub FromMapPoint(ByVal mapPoint As IPoint, ByRef X As Integer, ByRef Y As Integer)
     End Interface
 
@@ -91,6 +92,11 @@ Namespace ESRI.ArcGIS.Display
         Public Property Bounds As IEnvelope Implements IDisplayTransformation.Bounds
         Public Property Resolution As Double = 96 Implements IDisplayTransformation.Resolution
         Public Property SpatialReference As ISpatialReference Implements IDisplayTransformation.SpatialReference
+
+        ''' <summary>A length in printer's points (1/72 inch) on the screen, in map units.</summary>
+        Public Function FromPoints(ByVal points As Double) As Double Implements IDisplayTransformation.FromPoints
+            Return points / 72 * Resolution * m_visible.Width / (m_frame.right - m_frame.left)
+        End Function
 
         Public Function ToMapPoint(ByVal X As Integer, ByVal Y As Integer) As IPoint Implements IDisplayTransformation.ToMapPoint
             Dim e = m_visible
@@ -200,6 +206,68 @@ Namespace ESRI.ArcGIS.Display
 
     Public Class RubberEnvelopeClass
         Inherits RubberEnvelope
+    End Class
+
+    Public Class RubberPolygon
+        Inherits RubberBandBase
+
+        Protected Overrides Function Build(ByVal pts As List(Of IPoint)) As IGeometry
+            Dim pg As New Polygon()
+            For Each p In pts
+                pg.AddPoint(p)
+            Next
+            pg.Close()
+            Return pg
+        End Function
+    End Class
+
+    Public Class RubberPolygonClass
+        Inherits RubberPolygon
+    End Class
+
+    Public Class RubberLine
+        Inherits RubberBandBase
+
+        Protected Overrides Function Build(ByVal pts As List(Of IPoint)) As IGeometry
+            Dim pl As New Polyline()
+            For Each p In pts
+                pl.AddPoint(p)
+            Next
+            Return pl
+        End Function
+    End Class
+
+    Public Class RubberLineClass
+        Inherits RubberLine
+    End Class
+
+    Public Class RubberPoint
+        Inherits RubberBandBase
+
+        Protected Overrides Function Build(ByVal pts As List(Of IPoint)) As IGeometry
+            If pts.Count = 0 Then Return New Point()
+            Return New Point(pts(0).X, pts(0).Y)
+        End Function
+    End Class
+
+    Public Class RubberPointClass
+        Inherits RubberPoint
+    End Class
+
+    ''' <summary>A circle about the first point, through the second.</summary>
+    Public Class RubberCircle
+        Inherits RubberBandBase
+
+        Protected Overrides Function Build(ByVal pts As List(Of IPoint)) As IGeometry
+            Dim arc As New CircularArc()
+            If pts.Count < 2 Then Return arc
+            arc.ConstructCircle(pts(0), Math.Sqrt((pts(1).X - pts(0).X) ^ 2 + (pts(1).Y - pts(0).Y) ^ 2), True)
+            Return arc
+        End Function
+    End Class
+
+    Public Class RubberCircleClass
+        Inherits RubberCircle
     End Class
 
     Public Interface IColor
@@ -351,6 +419,7 @@ Namespace ESRI.ArcGIS.Display
         Property Font As stdole.IFontDisp
         Property Size As Double
         Property Color As IColor
+        Property Angle As Double
     End Interface
 
     Public Class TextSymbol
@@ -377,6 +446,7 @@ Namespace ESRI.ArcGIS.Display
         End Property
 
         Public Property Color As IColor = New RgbColor() Implements ITextSymbol.Color
+        Public Property Angle As Double Implements ITextSymbol.Angle
 
         Public Function Clone() As esriSystem.IClone Implements esriSystem.IClone.Clone
             Dim t = CType(MemberwiseClone(), TextSymbol)

@@ -885,6 +885,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Inherits IClass
         ReadOnly Property AliasName As String
         ReadOnly Property ObjectClassID As Integer
+        ReadOnly Property Extension As Object
     End Interface
 
     Public Interface ITable
@@ -907,7 +908,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property AreaField As IField
         ReadOnly Property LengthField As IField
         ReadOnly Property FeatureClassID As Integer
-        ReadOnly Property Extension As Object
         Function FeatureCount(ByVal QueryFilter As IQueryFilter) As Integer
         Function Search(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor
         Function Update(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor
@@ -1039,7 +1039,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         Friend m_id As Integer
         Private Shared s_nextId As Integer = 1
         ''' <summary>What a workspace keeps beside the class (annotation properties and the like).</summary>
-        Public Property Extension As Object Implements IFeatureClass.Extension
+        Public Property Extension As Object Implements IObjectClass.Extension
 
         Public Sub New(ByVal name As String, ByVal fields As IFields, ByVal workspace As WorkspaceBase)
             m_name = name

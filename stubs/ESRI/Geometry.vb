@@ -124,6 +124,9 @@ Namespace ESRI.ArcGIS.Geometry
         Property CenterPoint As IPoint
         Property Radius As Double
         Sub PutCoordsByAngle(ByVal cp As IPoint, ByVal fromAngle As Double, ByVal centralAngle As Double, ByVal arcRadius As Double)
+        ReadOnly Property FromAngle As Double
+        ReadOnly Property ToAngle As Double
+        ReadOnly Property IsCounterClockwise As Boolean
     End Interface
 
     Public Interface IConstructCircularArc
@@ -179,6 +182,13 @@ Namespace ESRI.ArcGIS.Geometry
         Sub Close()
         Sub SimplifyPreserveFromTo()
         ReadOnly Property ExteriorRingCount As Integer
+    End Interface
+
+    Public Interface IPolygon4
+        Inherits IPolygon
+        ReadOnly Property ExteriorRingBag As IGeometryBag
+        ReadOnly Property InteriorRingCount(ByVal exteriorRing As IRing) As Integer
+        ReadOnly Property InteriorRingBag(ByVal exteriorRing As IRing) As IGeometryBag
     End Interface
 
     Public Interface IMultipoint
@@ -963,6 +973,24 @@ Namespace ESRI.ArcGIS.Geometry
             m_to = New Point(cp.X + arcRadius * Math.Cos(fromAngle + centralAngle), cp.Y + arcRadius * Math.Sin(fromAngle + centralAngle))
         End Sub
 
+        Public ReadOnly Property FromAngle As Double Implements ICircularArc.FromAngle
+            Get
+                Return m_fromAngle
+            End Get
+        End Property
+
+        Public ReadOnly Property ToAngle As Double Implements ICircularArc.ToAngle
+            Get
+                Return m_fromAngle + m_centralAngle
+            End Get
+        End Property
+
+        Public ReadOnly Property IsCounterClockwise As Boolean Implements ICircularArc.IsCounterClockwise
+            Get
+                Return m_centralAngle > 0
+            End Get
+        End Property
+
         Public Sub ConstructCircle(ByVal cp As IPoint, ByVal radius As Double, ByVal isCCW As Boolean) Implements IConstructCircularArc.ConstructCircle
             PutCoordsByAngle(cp, 0, If(isCCW, 2 * Math.PI, -2 * Math.PI), radius)
         End Sub
@@ -1693,7 +1721,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class Polygon
         Inherits PartCollection
-        Implements IPolygon, IArea
+        Implements IPolygon4, IArea
 
         Protected Overrides Function NewPart() As PathBase
             Return New Ring()
@@ -1720,6 +1748,39 @@ Namespace ESRI.ArcGIS.Geometry
         Public Sub SimplifyPreserveFromTo() Implements IPolygon.SimplifyPreserveFromTo
             Simplify()
         End Sub
+
+        Public ReadOnly Property ExteriorRingBag As IGeometryBag Implements IPolygon4.ExteriorRingBag
+            Get
+                Return RingBag(Parts.Cast(Of Ring)().Where(Function(r) r.IsExterior))
+            End Get
+        End Property
+
+        ''' <summary>The holes whose rings lie inside the exterior ring.</summary>
+        Private Function HolesOf(ByVal exteriorRing As IRing) As IEnumerable(Of Ring)
+            Dim shell = CType(exteriorRing, Ring).ToNtsGeometry()
+            Return Parts.Cast(Of Ring)().Where(Function(r) Not r.IsExterior AndAlso shell.Covers(r.ToNtsGeometry().InteriorPoint))
+        End Function
+
+        Public ReadOnly Property InteriorRingCount(ByVal exteriorRing As IRing) As Integer Implements IPolygon4.InteriorRingCount
+            Get
+                Return HolesOf(exteriorRing).Count()
+            End Get
+        End Property
+
+        Public ReadOnly Property InteriorRingBag(ByVal exteriorRing As IRing) As IGeometryBag Implements IPolygon4.InteriorRingBag
+            Get
+                Return RingBag(HolesOf(exteriorRing))
+            End Get
+        End Property
+
+        Private Function RingBag(ByVal rings As IEnumerable(Of Ring)) As IGeometryBag
+            Dim bag As New GeometryBag() With {.SpatialReference = m_sr}
+            For Each r In rings
+                r.SpatialReference = m_sr
+                bag.AddGeometry(r)
+            Next
+            Return bag
+        End Function
 
         Public ReadOnly Property ExteriorRingCount As Integer Implements IPolygon.ExteriorRingCount
             Get
