@@ -151,7 +151,7 @@ Public Class frmDrawObjectClip
                     If m_bHasFeatureLayer = True And m_bHasRaster = False Then
                         sender.CurrentStepIndex += 1
                     Else
-                        If Trim(TextBox1.Text) = "" Then
+                        If Trim(txtImageFileName.Text) = "" Then
                             WizardControl1.NextButtonEnabled = False
                         Else
                             WizardControl1.NextButtonEnabled = True
@@ -695,7 +695,7 @@ Public Class frmDrawObjectClip
                     ProgressBar1.Minimum = 0
                     ProgressBar1.Maximum = m_pFeatureLayerCollection.Count + m_pRasterLayerCollection.Count
                     pDatasetPathName = TextBox1.Text
-                    PickupByOneClipGeometry(pGeometry, pDatasetPathName, "")
+                    PickupByOneClipGeometry(pClipPolygon, pDatasetPathName, "")
                 Else
                     With lbMainMessage
                         .Text = "总的进度：    正在进行裁切对象的合并..."

@@ -6,6 +6,7 @@ Public Class FormDriver
     Public ReadOnly Messages As New List(Of String)
     Private ReadOnly m_seen As New HashSet(Of Form)
     Private ReadOnly m_handler As Action(Of Form)
+    Private ReadOnly m_deadline As Date = Date.Now.AddSeconds(90)
 
     Public Sub New(ByVal handler As Action(Of Form))
         m_handler = handler
@@ -25,6 +26,14 @@ Public Class FormDriver
     End Sub
 
     Private Sub Tick(ByVal sender As Object, ByVal e As EventArgs)
+        If Date.Now > m_deadline Then
+            ' A dialog nobody answers would hang the run: close them all, and the test fails.
+            Messages.Add("timed out")
+            For Each f In Application.OpenForms.Cast(Of Form)().ToList()
+                f.Close()
+            Next
+            Return
+        End If
         For Each f In Application.OpenForms.Cast(Of Form)().ToList()
             If Not f.Visible OrElse m_seen.Contains(f) Then Continue For
             m_seen.Add(f)

@@ -252,6 +252,11 @@ Namespace ESRI.ArcGIS.Geometry
 
     ''' <summary>Conversion of the ESRI structure to NetTopologySuite and back.</summary>
     Public Module NtsBridge
+        ''' <summary>An optional index argument as given: Nothing and Type.Missing both mean none.</summary>
+        Friend Function Given(ByVal index As Object) As Boolean
+            Return index IsNot Nothing AndAlso Not TypeOf index Is Reflection.Missing
+        End Function
+
         Public ReadOnly Factory As New NTS.GeometryFactory()
 
         Public Function ToNts(ByVal g As IGeometry) As NTS.Geometry
@@ -1048,9 +1053,9 @@ Namespace ESRI.ArcGIS.Geometry
 
         Public Overridable Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing) Implements IPointCollection.AddPoint
             Dim p As New Point(inPoint.X, inPoint.Y)
-            If before IsNot Nothing Then
+            If Given(before) Then
                 Pts.Insert(CInt(before), p)
-            ElseIf after IsNot Nothing Then
+            ElseIf Given(after) Then
                 Pts.Insert(CInt(after) + 1, p)
             Else
                 Pts.Add(p)
@@ -1258,7 +1263,7 @@ Namespace ESRI.ArcGIS.Geometry
         End Sub
 
         Public Overrides Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
-            If before IsNot Nothing OrElse after IsNot Nothing Then Arcs.Clear()
+            If Given(before) OrElse Given(after) Then Arcs.Clear()
             MyBase.AddPoint(inPoint, before, after)
         End Sub
 
@@ -1426,9 +1431,9 @@ Namespace ESRI.ArcGIS.Geometry
             Else
                 Throw New ArgumentException("AddGeometry: " & inGeometry.GeometryType.ToString())
             End If
-            If before IsNot Nothing Then
+            If Given(before) Then
                 Parts.Insert(CInt(before), part)
-            ElseIf after IsNot Nothing Then
+            ElseIf Given(after) Then
                 Parts.Insert(CInt(after) + 1, part)
             Else
                 Parts.Add(part)

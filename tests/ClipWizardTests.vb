@@ -1,0 +1,160 @@
+' Issue 5: clip by a drawn shape, a typed rectangle or selected features, through frmDrawObjectClip
+' and its seven entry points, into shapefiles, personal and file geodatabases.
+Imports System.Reflection
+Imports ESRI.ArcGIS.Carto
+Imports ESRI.ArcGIS.DataSourcesGDB
+Imports ESRI.ArcGIS.Geodatabase
+Imports ESRI.ArcGIS.Geometry
+Imports NetTopologySuite.IO.Esri
+
+Public Class ClipWizardTests
+    Private ReadOnly m_dir As String = TestData.NewFolder()
+    Private ReadOnly m_map As Map = ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir)}, {})
+
+    ''' <summary>What the person does in the wizard: the output kind and target, a buffer, a where clause per layer.</summary>
+    Private Class Choices
+        Public Kind As String = "shp"
+        Public Target As String
+        Public Buffer As String
+        Public Where As String
+        Public TypedRect As Double()
+        Public StopOnStep As Integer = -1
+        Public ReachedStep As Integer
+    End Class
+
+    ''' <summary>Runs a command from the host and fills the wizard; returns the message boxes seen.</summary>
+    Private Function Run(ByVal command As String, ByVal track As String, ByVal c As Choices) As List(Of String)
+        Dim cmd = ArcMap.ArcMapHost.CreateCommand("DataPickup." & command, m_map)
+        Dim driver As New FormDriver(Sub(f)
+                                         If TypeOf f Is frmDrawObjectClip Then
+                                             Fill(CType(f, frmDrawObjectClip), c)
+                                         ElseIf f.Controls.Find("txtWhere", True).Length > 0 Then
+                                             f.Controls.Find("txtWhere", True)(0).Text = c.Where
+                                             CType(f.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                                         Else
+                                             FormDriver.Cancel(f)
+                                         End If
+                                     End Sub)
+        driver.Run(Sub() ArcMap.ArcMapHost.Run(cmd, m_map, ArcMap.ArcMapHost.ParseTrack(track)))
+        Return driver.Messages
+    End Function
+
+    Private Shared Sub Fill(ByVal frm As frmDrawObjectClip, ByVal c As Choices)
+        Dim w = frm.WizardControl1
+        frm.cmdAllIn1.PerformClick()
+        If c.Where IsNot Nothing Then
+            frm.ListBox2.SelectedItem = "parcels"
+            GetType(Control).GetMethod("OnDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(frm.ListBox2, {EventArgs.Empty})
+        End If
+        w.PerformNext()
+        If c.TypedRect IsNot Nothing Then
+            frm.txtXMin.Text = CStr(c.TypedRect(0)) : frm.txtYMin.Text = CStr(c.TypedRect(1))
+            frm.txtXMax.Text = CStr(c.TypedRect(2)) : frm.txtYMax.Text = CStr(c.TypedRect(3))
+        End If
+        If c.Buffer IsNot Nothing Then frm.txtScale.Text = c.Buffer
+        If c.StopOnStep = 1 Then
+            w.PerformNext()
+            c.ReachedStep = w.CurrentStepIndex
+            frm.Close()
+            Return
+        End If
+        w.PerformNext()
+        Select Case c.Kind
+            Case "shp" : frm.optSHP.PerformClick()
+            Case "mdb" : frm.optMDB.PerformClick()
+            Case "gdb" : frm.optFileGDB.PerformClick()
+        End Select
+        frm.TextBox1.Text = c.Target
+        w.PerformNext()
+        w.PerformNext()
+    End Sub
+
+    ''' <summary>The NAME values of a written shapefile.</summary>
+    Private Shared Function ShpNames(ByVal folder As String, ByVal layer As String) As String()
+        Return Shapefile.ReadAllFeatures(IO.Path.Combine(folder, layer & ".shp"), New NetTopologySuite.IO.Esri.Shapefiles.Readers.ShapefileReaderOptions() With {.Encoding = System.Text.Encoding.GetEncoding("GB2312")}).
+            Select(Function(f) CStr(f.Attributes("NAME"))).OrderBy(Function(n) n).ToArray()
+    End Function
+
+    ''' <summary>The NAME values of a class in a geodatabase, read back through its workspace factory.</summary>
+    Private Shared Function GdbNames(ByVal factory As IWorkspaceFactory, ByVal path As String, ByVal layer As String) As String()
+        Dim fc = CType(factory.OpenFromFile(path, 0), IFeatureWorkspace).OpenFeatureClass(layer)
+        Dim names As New List(Of String)
+        Dim cur = fc.Search(Nothing, False)
+        Dim f = cur.NextFeature()
+        Do While f IsNot Nothing
+            names.Add(CStr(f.Value(fc.FindField("NAME"))))
+            f = cur.NextFeature()
+        Loop
+        Return names.OrderBy(Function(n) n).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub DraggedRectangleClipsEveryLayerToShapefiles()
+        Dim msgs = Run("ExportByRectTool", "500500,2999500 502000,3000500", New Choices() With {.Target = m_dir & "\out"})
+        Assert.StartsWith("数据转换完成", msgs.Last())
+        Assert.Equal({"乙", "甲"}, ShpNames(m_dir & "/out", "parcels"))
+        Assert.Equal({"东路"}, ShpNames(m_dir & "/out", "roads"))
+        Assert.Equal({"井一"}, ShpNames(m_dir & "/out", "wells"))
+    End Sub
+
+    <Fact>
+    Public Sub DrawnPolygonClipsIntoAPersonalGeodatabase()
+        Dim mdb = m_dir & "\out.mdb"
+        Run("ExportByPolygonTool", "500000,3000000 500000,3001200 501200,3000000", New Choices() With {.Kind = "mdb", .Target = mdb})
+        Dim f As New AccessWorkspaceFactory()
+        Assert.Equal({"甲"}, GdbNames(f, mdb, "parcels"))
+        Assert.Equal({"井一", "井二"}, GdbNames(f, mdb, "wells"))
+    End Sub
+
+    <Fact>
+    Public Sub DrawnCircleClipsIntoAFileGeodatabase()
+        Dim gdb = m_dir & "\out.gdb"
+        Run("ExportByCircleTool", "500700,3000100 500750,3000100", New Choices() With {.Kind = "gdb", .Target = gdb})
+        Dim f As New FileGDBWorkspaceFactory()
+        Assert.Equal({"甲"}, GdbNames(f, gdb, "parcels"))
+        Assert.Equal({"井一"}, GdbNames(f, gdb, "wells"))
+        Assert.Empty(GdbNames(f, gdb, "roads"))
+    End Sub
+
+    <Fact>
+    Public Sub DrawnLineClipsByItsBufferAndRefusesToGoOnWithoutOne()
+        Dim refused As New Choices() With {.StopOnStep = 1}
+        Run("ExportByLineTool", "500000,3000900 500200,3000900", refused)
+        Assert.Equal(1, refused.ReachedStep)
+        Run("ExportByLineTool", "500000,3000900 500200,3000900", New Choices() With {.Buffer = "50", .Target = m_dir & "\line"})
+        Assert.Equal({"井二"}, ShpNames(m_dir & "/line", "wells"))
+        Assert.Equal({"甲"}, ShpNames(m_dir & "/line", "parcels"))
+    End Sub
+
+    <Fact>
+    Public Sub ClickedPointClipsByItsBuffer()
+        Run("ExportByPointTool", "500700,3000100", New Choices() With {.Buffer = "10", .Target = m_dir & "\point"})
+        Assert.Equal({"井一"}, ShpNames(m_dir & "/point", "wells"))
+        Assert.Empty(ShpNames(m_dir & "/point", "roads"))
+    End Sub
+
+    <Fact>
+    Public Sub SelectedFeaturesClipTogether()
+        ArcMap.ArcMapHost.SelectFeatures(m_map, "parcels.shp", "TYPE <= 2")
+        Run("ExportBySelectFeaturesCmd", "", New Choices() With {.Target = m_dir & "\sel"})
+        Assert.Equal({"乙", "甲"}, ShpNames(m_dir & "/sel", "parcels"))
+        Assert.Equal({"井一", "井二"}, ShpNames(m_dir & "/sel", "wells"))
+        Assert.Equal({"东路"}, ShpNames(m_dir & "/sel", "roads"))
+    End Sub
+
+    <Fact>
+    Public Sub TypedRectangleClipsAndRefusesMaxBelowMin()
+        Dim refused As New Choices() With {.TypedRect = {501000, 3000000, 500000, 3001000}, .StopOnStep = 1}
+        Run("InputRectClip", "", refused)
+        Assert.Equal(1, refused.ReachedStep)
+        Run("InputRectClip", "", New Choices() With {.TypedRect = {500000, 3000000, 500400, 3001000}, .Target = m_dir & "\typed"})
+        Assert.Equal({"井二"}, ShpNames(m_dir & "/typed", "wells"))
+    End Sub
+
+    <Fact>
+    Public Sub WhereClauseSetInTheQueryDialogNarrowsTheOutput()
+        Run("ExportByRectTool", "500000,3000000 503000,3003000", New Choices() With {.Target = m_dir & "\where", .Where = "TYPE = 3"})
+        Assert.Equal({"丙"}, ShpNames(m_dir & "/where", "parcels"))
+        Assert.Equal({"井一", "井二"}, ShpNames(m_dir & "/where", "wells"))
+    End Sub
+End Class
