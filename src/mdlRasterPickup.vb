@@ -204,7 +204,7 @@ errHandle:
             pEnv.SetExtent(ESRI.ArcGIS.GeoAnalyst.esriRasterEnvSettingEnum.esriRasterEnvValue, pPolygon30.Envelope)
             pRaster = pInRasterLayer.Raster
 
-            pClipGeoDs = pRasterOp.Polygon(pRaster, pPolygon30, False)
+            pClipGeoDs = pRasterOp.Polygon(pRaster, pPolygon30, True)
             ' This check runs after extraction but before saving; an existing file stops the save
             ' and the function returns Nothing.
             If My.Computer.FileSystem.FileExists(strFileName) = True Then
@@ -217,13 +217,13 @@ errHandle:
             pDS = pClipGeoDs
 
             pWorkspaceFactory = New RasterWorkspaceFactory
-            ' Only the folder of strFileName is used; the dataset is saved there under the fixed
-            ' name "extract" in the given Format.
+            ' The workspace is the folder of strFileName; the dataset is saved there under
+            ' strFileName's own name in the given Format.
             WorkSpace = pWorkspaceFactory.OpenFromFile(System.IO.Path.GetDirectoryName(strFileName), 0)
             Try
                 ' A failed save is swallowed, so no message is logged, completion is still
                 ' reported and the extracted dataset is still returned.
-                pDS.SaveAs("extract", WorkSpace, Format)
+                pDS.SaveAs(System.IO.Path.GetFileName(strFileName), WorkSpace, Format)
             Catch ex As Exception
 
             End Try
