@@ -579,8 +579,9 @@ Namespace ESRI.ArcGIS.Carto
         Inherits FeatureLayer
     End Class
 
+    ''' <summary>A layer of a raster dataset; as an IDataset it is its dataset.</summary>
     Public Class RasterLayer
-        Implements IRasterLayer, IGeoDataset, IDrawableLayer
+        Implements IRasterLayer, IGeoDataset, IDrawableLayer, IDataset
 
         Friend Dataset As IRasterDataset
         Private m_name As String
@@ -654,6 +655,83 @@ Namespace ESRI.ArcGIS.Carto
                 g.DrawImage(img, tr.RectOf(Extent))
             End Using
         End Sub
+
+        Private ReadOnly Property DS As IDataset
+            Get
+                Return CType(Dataset, IDataset)
+            End Get
+        End Property
+
+        Private ReadOnly Property DatasetName As String Implements IDataset.Name
+            Get
+                Return DS.Name
+            End Get
+        End Property
+
+        Private Property BrowseName As String Implements IDataset.BrowseName
+            Get
+                Return DS.BrowseName
+            End Get
+            Set(ByVal value As String)
+                DS.BrowseName = value
+            End Set
+        End Property
+
+        Private ReadOnly Property Category As String Implements IDataset.Category
+            Get
+                Return DS.Category
+            End Get
+        End Property
+
+        Private ReadOnly Property Type As esriDatasetType Implements IDataset.Type
+            Get
+                Return DS.Type
+            End Get
+        End Property
+
+        Private ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
+            Get
+                Return DS.Workspace
+            End Get
+        End Property
+
+        Private ReadOnly Property FullName As IName Implements IDataset.FullName
+            Get
+                Return DS.FullName
+            End Get
+        End Property
+
+        Private ReadOnly Property Subsets As IEnumDataset Implements IDataset.Subsets
+            Get
+                Return DS.Subsets
+            End Get
+        End Property
+
+        Private ReadOnly Property PropertySet As IPropertySet Implements IDataset.PropertySet
+            Get
+                Return DS.PropertySet
+            End Get
+        End Property
+
+        Private Function CanDelete() As Boolean Implements IDataset.CanDelete
+            Return DS.CanDelete()
+        End Function
+
+        Private Sub Delete() Implements IDataset.Delete
+            DS.Delete()
+        End Sub
+
+        Private Function CanRename() As Boolean Implements IDataset.CanRename
+            Return DS.CanRename()
+        End Function
+
+        Private Sub Rename(ByVal Name As String) Implements IDataset.Rename
+            DS.Rename(Name)
+        End Sub
+
+        Private Function CanCopy() As Boolean Implements IDataset.CanCopy
+            Return DS.CanCopy()
+        End Function
     End Class
 
     Public Class RasterLayerClass

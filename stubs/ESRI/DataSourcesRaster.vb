@@ -1,6 +1,6 @@
 ' Stand-in for ESRI.ArcGIS.DataSourcesRaster and the raster part of ESRI.ArcGIS.Geodatabase
 ' (ArcObjects): a raster dataset is an image file with a world file, read into pixel values
-' per band.
+' per band; GRID (a folder) and IMAGINE (.img) datasets are kept in a plain text form.
 Imports System.Drawing
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geometry
@@ -9,15 +9,6 @@ Imports ESRI.ArcGIS.Geodatabase
 Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IRaster
-    End Interface
-
-    Public Interface IRasterBandCollection
-        ReadOnly Property Count As Integer
-        Function Item(ByVal Index As Integer) As IRasterBand
-    End Interface
-
-    Public Interface IRasterBand
-        ReadOnly Property RasterDataset As IRasterDataset
     End Interface
 
     Public Interface IPnt
@@ -42,13 +33,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface ISaveAs
         Function SaveAs(ByVal newName As String, ByVal outWorkspace As IWorkspace, ByVal format As String) As IDataset
-    End Interface
-
-    Public Interface IRasterProps
-        Property Extent As IEnvelope
-        Property Width As Integer
-        Property Height As Integer
-        Property SpatialReference As ISpatialReference
     End Interface
 
     Public Interface IRasterDataset
@@ -124,8 +108,9 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Extent As IEnvelope
         Public SpatialReference As ISpatialReference
 
-        ''' <summary>One band is drawn grey from its smallest to its largest value, three as RGB.</summary>
-        Public Function ToImage() As Bitmap
+        ''' <summary>One band is drawn grey (stretched from its smallest to its largest value, or as
+        ''' its values), three as RGB; NoData is transparent.</summary>
+        Public Function ToImage(Optional ByVal stretch As Boolean = True) As Bitmap
             Dim bmp As New Bitmap(Math.Max(1, Width), Math.Max(1, Height))
             Dim lo = Single.MaxValue, hi = Single.MinValue
             For Each v In Bands(0)
@@ -138,7 +123,7 @@ Namespace ESRI.ArcGIS.Geodatabase
                     ElseIf Bands.Count >= 3 Then
                         bmp.SetPixel(x, y, Color.FromArgb(Clamp(Bands(0)(y, x)), Clamp(Bands(1)(y, x)), Clamp(Bands(2)(y, x))))
                     Else
-                        Dim gr = If(hi > lo, CInt((Bands(0)(y, x) - lo) / (hi - lo) * 255), 128)
+                        Dim gr = If(Not stretch, Clamp(Bands(0)(y, x)), If(hi > lo, CInt((Bands(0)(y, x) - lo) / (hi - lo) * 255), 128))
                         bmp.SetPixel(x, y, Color.FromArgb(gr, gr, gr))
                     End If
                 Next
@@ -149,6 +134,93 @@ Namespace ESRI.ArcGIS.Geodatabase
         Private Shared Function Clamp(ByVal v As Single) As Integer
             Return CInt(Math.Max(0, Math.Min(255, v)))
         End Function
+
+        ''' <summary>The value of the cell under a point of the extent, NaN off the raster.</summary>
+        Public Function ValueAt(ByVal band As Integer, ByVal x As Double, ByVal y As Double) As Single
+            Dim col = CInt(Math.Floor((x - Extent.XMin) / Extent.Width * Width))
+            Dim row = CInt(Math.Floor((Extent.YMax - y) / Extent.Height * Height))
+            If col < 0 OrElse row < 0 OrElse col >= Width OrElse row >= Height Then Return Single.NaN
+            Return Bands(band)(row, col)
+        End Function
+
+        ''' <summary>The same values under a copy of the extent.</summary>
+        Public Function Copy() As RasterData
+            Dim r = CType(MemberwiseClone(), RasterData)
+            r.Extent = CType(CType(Extent, IClone).Clone(), IEnvelope)
+            Return r
+        End Function
+
+        ''' <summary>Reads a GRID folder or an .img in the plain form, else an image with its world file.</summary>
+        Public Shared Function Read(ByVal path As String) As RasterData
+            If IO.Directory.Exists(path) Then Return ReadPlain(IO.Path.Combine(path, GridFile))
+            If IO.Path.GetExtension(path).ToLowerInvariant() = ".img" Then Return ReadPlain(path)
+            Return ReadImage(path)
+        End Function
+
+        ''' <summary>The file that holds a GRID folder's values.</summary>
+        Public Const GridFile As String = "grid.txt"
+
+        ''' <summary>The plain form: lines "key value" (ncols, nrows, xllcorner, yllcorner, cellsize_x,
+        ''' cellsize_y, nodata_value, nbands, projection as WKT), then each band's rows of values.</summary>
+        Public Sub WritePlain(ByVal path As String)
+            Dim inv = Globalization.CultureInfo.InvariantCulture
+            Using w As New IO.StreamWriter(path)
+                w.WriteLine("ncols " & Width)
+                w.WriteLine("nrows " & Height)
+                w.WriteLine("xllcorner " & Extent.XMin.ToString("R", inv))
+                w.WriteLine("yllcorner " & Extent.YMin.ToString("R", inv))
+                w.WriteLine("cellsize_x " & (Extent.Width / Width).ToString("R", inv))
+                w.WriteLine("cellsize_y " & (Extent.Height / Height).ToString("R", inv))
+                w.WriteLine("nodata_value " & NoData)
+                w.WriteLine("nbands " & Bands.Count)
+                w.WriteLine("projection " & CType(SpatialReference, SpatialReferenceBase).ToWkt())
+                For Each b In Bands
+                    For y = 0 To Height - 1
+                        Dim vals(Width - 1) As String
+                        For x = 0 To Width - 1
+                            vals(x) = If(Single.IsNaN(b(y, x)), NoData.ToString(), b(y, x).ToString("R", inv))
+                        Next
+                        w.WriteLine(String.Join(" ", vals))
+                    Next
+                Next
+            End Using
+        End Sub
+
+        Private Const NoData As Integer = -9999
+
+        Public Shared Function ReadPlain(ByVal path As String) As RasterData
+            Dim lines = IO.File.ReadAllLines(path)
+            Dim head = lines.Take(9).ToDictionary(Function(l) l.Split(" "c)(0), Function(l) l.Substring(l.IndexOf(" "c) + 1))
+            Dim inv = Globalization.CultureInfo.InvariantCulture
+            Dim r As New RasterData() With {.Width = CInt(head("ncols")), .Height = CInt(head("nrows"))}
+            Dim x0 = Double.Parse(head("xllcorner"), inv), y0 = Double.Parse(head("yllcorner"), inv)
+            Dim e As New Envelope()
+            e.PutCoords(x0, y0, x0 + Double.Parse(head("cellsize_x"), inv) * r.Width, y0 + Double.Parse(head("cellsize_y"), inv) * r.Height)
+            r.SpatialReference = SpatialReferenceBase.FromWkt(head("projection"))
+            e.SpatialReference = r.SpatialReference
+            r.Extent = e
+            For b = 0 To CInt(head("nbands")) - 1
+                Dim band = New Single(r.Height - 1, r.Width - 1) {}
+                For y = 0 To r.Height - 1
+                    Dim vals = lines(9 + b * r.Height + y).Split(" "c)
+                    For x = 0 To r.Width - 1
+                        band(y, x) = If(vals(x) = NoData.ToString(), Single.NaN, Single.Parse(vals(x), inv))
+                    Next
+                Next
+                r.Bands.Add(band)
+            Next
+            Return r
+        End Function
+
+        ''' <summary>Writes the values as a TIFF (grey or RGB, NoData transparent) with its world file and .prj.</summary>
+        Public Sub WriteTiff(ByVal path As String)
+            Using bmp = ToImage(False), fs = IO.File.Create(path)
+                bmp.Save(fs, Imaging.ImageFormat.Tiff)
+            End Using
+            WorldFile.Write(path, Extent, Width, Height)
+            Dim wkt = CType(SpatialReference, SpatialReferenceBase).ToWkt()
+            If wkt <> "" Then IO.File.WriteAllText(IO.Path.ChangeExtension(path, ".prj"), wkt)
+        End Sub
 
         ''' <summary>Reads an image and its world file (and .prj).</summary>
         Public Shared Function ReadImage(ByVal path As String) As RasterData
@@ -219,6 +291,22 @@ End Namespace
 
 Namespace ESRI.ArcGIS.DataSourcesRaster
 
+    Public Interface IRasterBandCollection
+        ReadOnly Property Count As Integer
+        Function Item(ByVal Index As Integer) As IRasterBand
+    End Interface
+
+    Public Interface IRasterBand
+        ReadOnly Property RasterDataset As IRasterDataset
+    End Interface
+
+    Public Interface IRasterProps
+        ReadOnly Property Extent As IEnvelope
+        ReadOnly Property Width As Integer
+        ReadOnly Property Height As Integer
+        Property SpatialReference As ISpatialReference
+    End Interface
+
     Public Interface IRasterWorkspace
         Function OpenRasterDataset(ByVal Name As String) As IRasterDataset
     End Interface
@@ -249,7 +337,7 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
         Inherits RasterWorkspaceFactory
     End Class
 
-    ''' <summary>A folder of images.</summary>
+    ''' <summary>A folder of images, GRID folders and .img files.</summary>
     Public Class RasterWorkspace
         Inherits WorkspaceBase
         Implements IRasterWorkspace
@@ -260,7 +348,7 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
 
         Public Function OpenRasterDataset(ByVal Name As String) As IRasterDataset Implements IRasterWorkspace.OpenRasterDataset
             Dim p = IO.Path.Combine(m_path, Name)
-            If Not IO.File.Exists(p) Then Throw New Runtime.InteropServices.COMException("The raster dataset was not found: " & Name)
+            If Not IO.File.Exists(p) AndAlso Not IO.Directory.Exists(p) Then Throw New Runtime.InteropServices.COMException("The raster dataset was not found: " & Name)
             Return New RasterDataset(p, Me)
         End Function
 
@@ -297,9 +385,14 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
             m_ws = ws
         End Sub
 
+        ''' <summary>A dataset held in memory, as an analysis result is before it is saved.</summary>
+        Public Sub New(ByVal data As RasterData)
+            m_data = data
+        End Sub
+
         Public ReadOnly Property Data As RasterData
             Get
-                If m_data Is Nothing Then m_data = RasterData.ReadImage(m_path)
+                If m_data Is Nothing Then m_data = RasterData.Read(m_path)
                 Return m_data
             End Get
         End Property
@@ -311,7 +404,7 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
         End Property
 
         Public Function CreateDefaultRaster() As IRaster Implements IRasterDataset.CreateDefaultRaster
-            Throw New NotSupportedException("CreateDefaultRaster: raster clipping (issue 6).")
+            Return New Raster(Data, Me)
         End Function
 
         Public ReadOnly Property FilePath As String Implements IRasterDatasetFile.FilePath
@@ -403,6 +496,91 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
         Public ReadOnly Property SpatialReference As ISpatialReference Implements IGeoDataset.SpatialReference
             Get
                 Return Data.SpatialReference
+            End Get
+        End Property
+    End Class
+
+    ''' <summary>A dataset's values seen over an extent in a spatial reference. Setting the spatial
+    ''' reference re-expresses the extent in it; the cells stay as they are.</summary>
+    Public Class Raster
+        Implements IRaster, IRasterProps, IRasterBandCollection, IGeoDataset, ISaveAs
+
+        Public ReadOnly Data As RasterData
+        Protected ReadOnly m_dataset As IRasterDataset
+
+        Public Sub New(ByVal data As RasterData, ByVal dataset As IRasterDataset)
+            Me.Data = data.Copy()
+            m_dataset = If(dataset, New RasterDataset(Me.Data))
+        End Sub
+
+        Public ReadOnly Property Extent As IEnvelope Implements IRasterProps.Extent, IGeoDataset.Extent
+            Get
+                Return CType(CType(Data.Extent, IClone).Clone(), IEnvelope)
+            End Get
+        End Property
+
+        Public ReadOnly Property Width As Integer Implements IRasterProps.Width
+            Get
+                Return Data.Width
+            End Get
+        End Property
+
+        Public ReadOnly Property Height As Integer Implements IRasterProps.Height
+            Get
+                Return Data.Height
+            End Get
+        End Property
+
+        Public Property SpatialReference As ISpatialReference Implements IRasterProps.SpatialReference, IGeoDataset.SpatialReference
+            Get
+                Return Data.SpatialReference
+            End Get
+            Set(ByVal value As ISpatialReference)
+                Data.Extent.Project(value)
+                Data.SpatialReference = value
+            End Set
+        End Property
+
+        Public ReadOnly Property Count As Integer Implements IRasterBandCollection.Count
+            Get
+                Return Data.Bands.Count
+            End Get
+        End Property
+
+        Public Function Item(ByVal Index As Integer) As IRasterBand Implements IRasterBandCollection.Item
+            Return New RasterBand(Data, m_dataset)
+        End Function
+
+        ''' <summary>TIFF is an image with a world file; GRID (a folder) and IMAGINE Image (.img) the plain form.</summary>
+        Public Function SaveAs(ByVal newName As String, ByVal outWorkspace As IWorkspace, ByVal format As String) As IDataset Implements ISaveAs.SaveAs
+            Dim p = IO.Path.Combine(outWorkspace.PathName, newName)
+            Select Case format
+                Case "TIFF"
+                    Data.WriteTiff(p)
+                Case "GRID"
+                    IO.Directory.CreateDirectory(p)
+                    Data.WritePlain(IO.Path.Combine(p, RasterData.GridFile))
+                Case "IMAGINE Image"
+                    Data.WritePlain(p)
+                Case Else
+                    Throw New Runtime.InteropServices.COMException("Unknown raster format: " & format)
+            End Select
+            Return CType(CType(outWorkspace, IRasterWorkspace).OpenRasterDataset(newName), IDataset)
+        End Function
+    End Class
+
+    ''' <summary>A band of a raster: the raster's properties and its dataset.</summary>
+    Public Class RasterBand
+        Inherits Raster
+        Implements IRasterBand
+
+        Public Sub New(ByVal data As RasterData, ByVal dataset As IRasterDataset)
+            MyBase.New(data, dataset)
+        End Sub
+
+        Public ReadOnly Property RasterDataset As IRasterDataset Implements IRasterBand.RasterDataset
+            Get
+                Return m_dataset
             End Get
         End Property
     End Class
