@@ -9,7 +9,7 @@ Imports NetTopologySuite.IO.Esri
 
 Public Class ClipWizardTests
     Private ReadOnly m_dir As String = TestData.NewFolder()
-    Private ReadOnly m_map As Map = ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir)}, {})
+    Private ReadOnly m_map As Map = ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir)}, {TestData.Image(m_dir)})
 
     ''' <summary>What the person does in the wizard: the output kind and target, a buffer, a where clause per layer.</summary>
     Private Class Choices
@@ -20,6 +20,7 @@ Public Class ClipWizardTests
         Public TypedRect As Double()
         Public StopOnStep As Integer = -1
         Public ReachedStep As Integer
+        Public ImageFolder As String
     End Class
 
     ''' <summary>Runs a command from the host and fills the wizard; returns the message boxes seen.</summary>
@@ -31,6 +32,8 @@ Public Class ClipWizardTests
                                          ElseIf f.Controls.Find("txtWhere", True).Length > 0 Then
                                              f.Controls.Find("txtWhere", True)(0).Text = c.Where
                                              CType(f.Controls.Find("btnOK", True)(0), Button).PerformClick()
+                                         ElseIf f.Controls.OfType(Of TreeView)().Any() Then
+                                             f.Controls.OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
                                          Else
                                              FormDriver.Cancel(f)
                                          End If
@@ -42,10 +45,11 @@ Public Class ClipWizardTests
     Private Shared Sub Fill(ByVal frm As frmDrawObjectClip, ByVal c As Choices)
         Dim w = frm.WizardControl1
         frm.cmdAllIn1.PerformClick()
-        If c.Where IsNot Nothing Then
-            frm.ListBox2.SelectedItem = "parcels"
-            GetType(Control).GetMethod("OnDoubleClick", BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(frm.ListBox2, {EventArgs.Empty})
+        If c.ImageFolder Is Nothing Then
+            ClickItem(frm.ListBox2, "dem.tif", "OnClick")
+            frm.cmdOneOut1.PerformClick()
         End If
+        If c.Where IsNot Nothing Then ClickItem(frm.ListBox2, "parcels", "OnDoubleClick")
         w.PerformNext()
         If c.TypedRect IsNot Nothing Then
             frm.txtXMin.Text = CStr(c.TypedRect(0)) : frm.txtYMin.Text = CStr(c.TypedRect(1))
@@ -66,7 +70,21 @@ Public Class ClipWizardTests
         End Select
         frm.TextBox1.Text = c.Target
         w.PerformNext()
+        If c.ImageFolder IsNot Nothing Then
+            ' The folder dialog opens on the box's folder, and OK keeps it.
+            frm.txtImageFileName.Text = c.ImageFolder
+            CType(frm.Controls.Find("ComboBox1", True)(0), ComboBox).SelectedIndex = 0
+            frm.txtXStep.Text = "100"
+            frm.Button6.PerformClick()
+            w.PerformNext()
+        End If
         w.PerformNext()
+    End Sub
+
+    ''' <summary>Selects a list item and clicks (or double-clicks) it, as the mouse does.</summary>
+    Private Shared Sub ClickItem(ByVal list As ListBox, ByVal item As String, ByVal click As String)
+        list.SelectedItem = item
+        GetType(Control).GetMethod(click, BindingFlags.Instance Or BindingFlags.NonPublic).Invoke(list, {EventArgs.Empty})
     End Sub
 
     ''' <summary>The NAME values of a written shapefile.</summary>
@@ -149,6 +167,16 @@ Public Class ClipWizardTests
         Assert.Equal(1, refused.ReachedStep)
         Run("InputRectClip", "", New Choices() With {.TypedRect = {500000, 3000000, 500400, 3001000}, .Target = m_dir & "\typed"})
         Assert.Equal({"井二"}, ShpNames(m_dir & "/typed", "wells"))
+    End Sub
+
+    <Fact>
+    Public Sub RasterLayersAreClippedBesideTheVectorLayers()
+        Dim images = TestData.NewFolder()
+        Run("ExportByPolygonTool", "500000,3000000 500000,3001000 501000,3001000 501000,3000000", New Choices() With {.Target = m_dir & "\both", .ImageFolder = images})
+        Assert.Equal({"甲"}, ShpNames(m_dir & "/both", "parcels"))
+        Using bmp As New System.Drawing.Bitmap(IO.Path.Combine(images, "dem.tif"))
+            Assert.Equal(10, bmp.Width)
+        End Using
     End Sub
 
     <Fact>
