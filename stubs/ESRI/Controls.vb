@@ -123,12 +123,4 @@ Namespace ESRI.ArcGIS.Controls
         End Sub
     End Class
 
-    Public Class MapControlClass
-        Inherits MapControl
-
-        Public Sub New(ByVal map As IMap)
-            MyBase.New(map)
-        End Sub
-    End Class
-
 End Namespace

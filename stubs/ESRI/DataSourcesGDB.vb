@@ -76,10 +76,6 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
         End Function
     End Class
 
-    Public Class FileGDBWorkspaceFactoryClass
-        Inherits FileGDBWorkspaceFactory
-    End Class
-
     ''' <summary>Scratch workspaces: new personal geodatabases in the temp folder.</summary>
     Public Class ScratchWorkspaceFactory
         Implements IScratchWorkspaceFactory
@@ -87,10 +83,6 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
         Public Function CreateNewScratchWorkspace() As IWorkspace Implements IScratchWorkspaceFactory.CreateNewScratchWorkspace
             Return CType(CType(New AccessWorkspaceFactory().Create(IO.Path.GetTempPath(), "scratch-" & Guid.NewGuid().ToString("N"), Nothing, 0), IName).Open(), IWorkspace)
         End Function
-    End Class
-
-    Public Class ScratchWorkspaceFactoryClass
-        Inherits ScratchWorkspaceFactory
     End Class
 
     ''' <summary>
@@ -129,10 +121,6 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
         Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
             Return False
         End Function
-    End Class
-
-    Public Class SdeWorkspaceFactoryClass
-        Inherits SdeWorkspaceFactory
     End Class
 
     ''' <summary>A geodatabase workspace over a store: classes, feature datasets and annotation classes.</summary>

@@ -27,10 +27,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Sub
     End Class
 
-    Public Class PntClass
-        Inherits Pnt
-    End Class
-
     Public Interface ISaveAs
         Function SaveAs(ByVal newName As String, ByVal outWorkspace As IWorkspace, ByVal format As String) As IDataset
     End Interface
@@ -331,10 +327,6 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
         Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
             Return IO.Directory.Exists(fileName)
         End Function
-    End Class
-
-    Public Class RasterWorkspaceFactoryClass
-        Inherits RasterWorkspaceFactory
     End Class
 
     ''' <summary>A folder of images, GRID folders and .img files.</summary>

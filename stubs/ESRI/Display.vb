@@ -221,10 +221,6 @@ Namespace ESRI.ArcGIS.Display
         End Function
     End Class
 
-    Public Class RubberPolygonClass
-        Inherits RubberPolygon
-    End Class
-
     Public Class RubberLine
         Inherits RubberBandBase
 
@@ -237,10 +233,6 @@ Namespace ESRI.ArcGIS.Display
         End Function
     End Class
 
-    Public Class RubberLineClass
-        Inherits RubberLine
-    End Class
-
     Public Class RubberPoint
         Inherits RubberBandBase
 
@@ -248,10 +240,6 @@ Namespace ESRI.ArcGIS.Display
             If pts.Count = 0 Then Return New Point()
             Return New Point(pts(0).X, pts(0).Y)
         End Function
-    End Class
-
-    Public Class RubberPointClass
-        Inherits RubberPoint
     End Class
 
     ''' <summary>A circle about the first point, through the second.</summary>
@@ -264,10 +252,6 @@ Namespace ESRI.ArcGIS.Display
             arc.ConstructCircle(pts(0), Math.Sqrt((pts(1).X - pts(0).X) ^ 2 + (pts(1).Y - pts(0).Y) ^ 2), True)
             Return arc
         End Function
-    End Class
-
-    Public Class RubberCircleClass
-        Inherits RubberCircle
     End Class
 
     Public Interface IColor
@@ -368,10 +352,6 @@ Namespace ESRI.ArcGIS.Display
         Public Property Style As esriSimpleLineStyle Implements ISimpleLineSymbol.Style
     End Class
 
-    Public Class SimpleLineSymbolClass
-        Inherits SimpleLineSymbol
-    End Class
-
     Public Interface IFillSymbol
         Inherits ISymbol
         Property Color As IColor
@@ -390,10 +370,6 @@ Namespace ESRI.ArcGIS.Display
         Public Property Style As esriSimpleFillStyle Implements ISimpleFillSymbol.Style
     End Class
 
-    Public Class SimpleFillSymbolClass
-        Inherits SimpleFillSymbol
-    End Class
-
     Public Interface IMarkerSymbol
         Inherits ISymbol
         Property Color As IColor
@@ -404,10 +380,6 @@ Namespace ESRI.ArcGIS.Display
         Implements IMarkerSymbol
         Public Property Color As IColor = New RgbColor() Implements IMarkerSymbol.Color
         Public Property Size As Double = 4 Implements IMarkerSymbol.Size
-    End Class
-
-    Public Class SimpleMarkerSymbolClass
-        Inherits SimpleMarkerSymbol
     End Class
 
     Public Interface IOutputRasterSettings
@@ -483,10 +455,6 @@ Namespace ESRI.ArcGIS.Display
         Public Sub [Set](ByVal ID As Integer, ByVal sym As ISymbol) Implements ISymbolCollection.Set
             m_symbols(ID) = sym
         End Sub
-    End Class
-
-    Public Class SymbolCollectionClass
-        Inherits SymbolCollection
     End Class
 
 End Namespace

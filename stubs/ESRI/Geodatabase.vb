@@ -280,10 +280,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Function
     End Class
 
-    Public Class FieldClass
-        Inherits Field
-    End Class
-
     Public Interface IFields
         ReadOnly Property FieldCount As Integer
         ReadOnly Property Field(ByVal Index As Integer) As IField
@@ -360,10 +356,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             Next
             Return c
         End Function
-    End Class
-
-    Public Class FieldsClass
-        Inherits Fields
     End Class
 
     Public Interface IGeometryDef
@@ -502,10 +494,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             g.m_grids.AddRange(m_grids)
             Return g
         End Function
-    End Class
-
-    Public Class GeometryDefClass
-        Inherits GeometryDef
     End Class
 
     ' ------------------------------------------------------------------ rows and features
@@ -689,10 +677,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Sub AddField(ByVal subField As String) Implements IQueryFilter.AddField
             If SubFields = "*" OrElse SubFields = "" Then SubFields = subField Else SubFields &= "," & subField
         End Sub
-    End Class
-
-    Public Class QueryFilterClass
-        Inherits QueryFilter
     End Class
 
     Public Class SpatialFilter

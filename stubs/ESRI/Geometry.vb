@@ -602,10 +602,6 @@ Namespace ESRI.ArcGIS.Geometry
         End Sub
     End Class
 
-    Public Class PointClass
-        Inherits Point
-    End Class
-
     Public Class Envelope
         Inherits GeometryBase
         Implements IEnvelope, IArea
@@ -942,10 +938,6 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
     End Class
 
-    Public Class LineClass
-        Inherits Line
-    End Class
-
     Public Class CircularArc
         Inherits SegmentBase
         Implements ICircularArc, IConstructCircularArc
@@ -1026,10 +1018,6 @@ Namespace ESRI.ArcGIS.Geometry
             a.PutCoordsByAngle(m_center, m_fromAngle, m_centralAngle, m_radius)
             Return a
         End Function
-    End Class
-
-    Public Class CircularArcClass
-        Inherits CircularArc
     End Class
 
     ''' <summary>A sequence of vertices; between two vertices a segment that is a line unless an arc is kept.</summary>
@@ -1154,10 +1142,6 @@ Namespace ESRI.ArcGIS.Geometry
             Pts.Clear()
             Pts.AddRange(CType(other.Clone(), GeometryBase).Vertices())
         End Sub
-    End Class
-
-    Public Class MultipointClass
-        Inherits Multipoint
     End Class
 
     ''' <summary>A path or ring: vertices, with an optional arc for the segment that starts at each vertex.</summary>
@@ -1339,10 +1323,6 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
     End Class
 
-    Public Class PathClass
-        Inherits Path
-    End Class
-
     Public Class Ring
         Inherits PathBase
         Implements IRing
@@ -1382,10 +1362,6 @@ Namespace ESRI.ArcGIS.Geometry
             CopyTo(r)
             Return r
         End Function
-    End Class
-
-    Public Class RingClass
-        Inherits Ring
     End Class
 
     ''' <summary>Polyline and polygon: a collection of paths or rings.</summary>
@@ -1689,10 +1665,6 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
     End Class
 
-    Public Class PolylineClass
-        Inherits Polyline
-    End Class
-
     ''' <summary>Vertices with their part and vertex indexes; as a split's result, the points cut at.</summary>
     Public Class VertexEnum
         Implements IEnumSplitPoint
@@ -1940,10 +1912,6 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
     End Class
 
-    Public Class GeometryBagClass
-        Inherits GeometryBag
-    End Class
-
     ' ---------------------------------------------------------------- spatial references
 
     Public Interface ISpatialReference
@@ -2082,10 +2050,6 @@ Namespace ESRI.ArcGIS.Geometry
         Implements IGeographicCoordinateSystem
     End Class
 
-    Public Class GeographicCoordinateSystemClass
-        Inherits GeographicCoordinateSystem
-    End Class
-
     Public Class ProjectedCoordinateSystem
         Inherits SpatialReferenceBase
         Implements IProjectedCoordinateSystem
@@ -2104,10 +2068,6 @@ Namespace ESRI.ArcGIS.Geometry
         End Property
     End Class
 
-    Public Class ProjectedCoordinateSystemClass
-        Inherits ProjectedCoordinateSystem
-    End Class
-
     Public Class UnknownCoordinateSystem
         Inherits SpatialReferenceBase
         Implements IUnknownCoordinateSystem
@@ -2121,10 +2081,6 @@ Namespace ESRI.ArcGIS.Geometry
         Public Overrides Function ToWkt() As String
             Return ""
         End Function
-    End Class
-
-    Public Class UnknownCoordinateSystemClass
-        Inherits UnknownCoordinateSystem
     End Class
 
     Public Interface ISpatialReferenceFactory
@@ -2142,10 +2098,6 @@ Namespace ESRI.ArcGIS.Geometry
             If Not Known.ContainsKey(gcsType) Then Throw New ArgumentException("Unknown geographic coordinate system: " & gcsType)
             Return CType(SpatialReferenceBase.FromWkt(Known(gcsType)), IGeographicCoordinateSystem)
         End Function
-    End Class
-
-    Public Class SpatialReferenceEnvironmentClass
-        Inherits SpatialReferenceEnvironment
     End Class
 
 End Namespace

@@ -82,8 +82,4 @@ Namespace ESRI.ArcGIS.SpatialAnalyst
         End Function
     End Class
 
-    Public Class RasterExtractionOpClass
-        Inherits RasterExtractionOp
-    End Class
-
 End Namespace

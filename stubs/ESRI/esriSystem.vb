@@ -109,8 +109,4 @@ Namespace ESRI.ArcGIS.esriSystem
         Public Property Value As Object Implements IUID.Value
     End Class
 
-    Public Class UIDClass
-        Inherits UID
-    End Class
-
 End Namespace
