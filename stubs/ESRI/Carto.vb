@@ -10,22 +10,13 @@ Imports ESRI.ArcGIS.Display
 Namespace ESRI.ArcGIS.Carto
 
     Public Enum esriViewDrawPhase
-        esriViewNone = 0
-        esriViewBackground = 1
-        esriViewGeography = 2
         esriViewGeoSelection = 4
         esriViewGraphics = 8
-        esriViewGraphicSelection = 16
-        esriViewForeground = 32
         esriViewAll = 255
     End Enum
 
     Public Enum esriSelectionResultEnum
         esriSelectionResultNew = 0
-        esriSelectionResultAdd = 1
-        esriSelectionResultSubtract = 2
-        esriSelectionResultAnd = 3
-        esriSelectionResultXOR = 4
     End Enum
 
     Public Interface ILayer

@@ -37,17 +37,11 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Enum esriRasterCompressionType
-        esriRasterCompressionUncompressed = 0
-        esriRasterCompressionLZ77 = 1
-        esriRasterCompressionJPEG = 2
         esriRasterCompressionPackBits = 3
-        esriRasterCompressionJPEG2000 = 4
     End Enum
 
     Public Enum rstResamplingTypes
-        RSP_NearestNeighbor = 0
         RSP_BilinearInterpolation = 1
-        RSP_CubicConvolution = 2
     End Enum
 
     Public Interface IRasterDef

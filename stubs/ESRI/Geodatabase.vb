@@ -16,44 +16,25 @@ Namespace ESRI.ArcGIS.Geodatabase
         esriFieldTypeOID = 6
         esriFieldTypeGeometry = 7
         esriFieldTypeBlob = 8
-        esriFieldTypeRaster = 9
         esriFieldTypeGUID = 10
         esriFieldTypeGlobalID = 11
-        esriFieldTypeXML = 12
     End Enum
 
     Public Enum esriFeatureType
         esriFTSimple = 1
-        esriFTSimpleJunction = 7
-        esriFTSimpleEdge = 8
-        esriFTComplexJunction = 9
-        esriFTComplexEdge = 10
         esriFTAnnotation = 11
-        esriFTCoverageAnnotation = 12
-        esriFTDimension = 13
-        esriFTRasterCatalogItem = 14
     End Enum
 
     Public Enum esriDatasetType
         esriDTAny = 1
         esriDTContainer = 2
-        esriDTGeo = 3
         esriDTFeatureDataset = 4
         esriDTFeatureClass = 5
-        esriDTPlanarGraph = 6
-        esriDTGeometricNetwork = 7
-        esriDTText = 9
         esriDTTable = 10
-        esriDTRelationshipClass = 11
         esriDTRasterDataset = 12
-        esriDTRasterBand = 13
-        esriDTTin = 14
-        esriDTCadDrawing = 15
-        esriDTRasterCatalog = 16
     End Enum
 
     Public Enum esriSpatialRelEnum
-        esriSpatialRelUndefined = 0
         esriSpatialRelIntersects = 1
         esriSpatialRelEnvelopeIntersects = 2
         esriSpatialRelIndexIntersects = 3
@@ -62,13 +43,10 @@ Namespace ESRI.ArcGIS.Geodatabase
         esriSpatialRelCrosses = 6
         esriSpatialRelWithin = 7
         esriSpatialRelContains = 8
-        esriSpatialRelRelation = 9
     End Enum
 
     Public Enum esriSelectionType
         esriSelectionTypeIDSet = 1
-        esriSelectionTypeSnapshot = 2
-        esriSelectionTypeHybrid = 3
     End Enum
 
     Public Enum esriSelectionOption

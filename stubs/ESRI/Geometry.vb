@@ -17,7 +17,6 @@ Namespace ESRI.ArcGIS.Geometry
         esriGeometryEnvelope = 5
         esriGeometryPath = 6
         esriGeometryAny = 7
-        esriGeometryMultiPatch = 9
         esriGeometryRing = 11
         esriGeometryLine = 13
         esriGeometryCircularArc = 14

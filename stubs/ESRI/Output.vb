@@ -16,8 +16,6 @@ Namespace ESRI.ArcGIS.Output
         esriExportImageTypeGrayscale = 7
         esriExportImageTypeIndexed = 8
         esriExportImageTypeTrueColor = 24
-        esriExportImageTypeBiLevelMask = 1
-        esriExportImageTypeBiLevelThreshold = 2
         esriExportImageTypeBlackMask = 1
         esriExportImageTypeBlackWhite = 2
         esriExportImageTypePseudoColor = 8

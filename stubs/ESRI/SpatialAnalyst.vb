@@ -10,8 +10,6 @@ Imports NetTopologySuite.Geometries.Prepared
 Namespace ESRI.ArcGIS.GeoAnalyst
 
     Public Enum esriRasterEnvSettingEnum
-        esriRasterEnvMinOf = 0
-        esriRasterEnvMaxOf = 1
         esriRasterEnvValue = 2
     End Enum
 

@@ -10,9 +10,7 @@ Namespace ESRI.ArcGIS.esriSystem
         esriInches = 1
         esriPoints = 2
         esriFeet = 3
-        esriYards = 4
         esriMiles = 5
-        esriNauticalMiles = 6
         esriMillimeters = 7
         esriCentimeters = 8
         esriMeters = 9
