@@ -87,11 +87,6 @@ Namespace DevExpress.XtraEditors
                 m_tip.SetToolTip(m_text, value)
             End Set
         End Property
-
-        ''' <summary>Presses the editor's button, as a click on it does.</summary>
-        Public Sub PerformButtonClick()
-            m_button.PerformClick()
-        End Sub
     End Class
 
     Public Class ComboBoxEdit

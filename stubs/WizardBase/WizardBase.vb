@@ -24,8 +24,6 @@ Namespace WizardBase
         Public Property TitleFont As Font = New Font(FontFamily.GenericSansSerif, 8.25F, FontStyle.Bold)
         Public Property SubtitleFont As Font = New Font(FontFamily.GenericSansSerif, 8.25F)
         Public Property BindingImage As Image
-        Public Property Icon As Image
-        Public Property LeftPanelBackColor As Color = SystemColors.ControlDark
 
         Protected Overrides Sub OnPaint(ByVal e As PaintEventArgs)
             MyBase.OnPaint(e)
@@ -34,15 +32,7 @@ Namespace WizardBase
         End Sub
     End Class
 
-    Public Class StartStep
-        Inherits WizardStep
-    End Class
-
     Public Class IntermediateStep
-        Inherits WizardStep
-    End Class
-
-    Public Class FinishStep
         Inherits WizardStep
     End Class
 
@@ -53,7 +43,6 @@ Namespace WizardBase
         Public Event BackButtonClick(ByVal sender As WizardControl, ByVal args As WizardClickEventArgs)
         Public Event FinishButtonClick As EventHandler
         Public Event CancelButtonClick As EventHandler
-        Public Event HelpButtonClick As EventHandler
 
         Public ReadOnly WizardSteps As New List(Of WizardStep)
         Private ReadOnly m_page As New Panel() With {.Dock = DockStyle.Fill}
@@ -72,7 +61,6 @@ Namespace WizardBase
             AddHandler m_next.Click, AddressOf OnNext
             AddHandler m_back.Click, AddressOf OnBack
             AddHandler m_cancel.Click, Sub() RaiseEvent CancelButtonClick(Me, EventArgs.Empty)
-            AddHandler m_help.Click, Sub() RaiseEvent HelpButtonClick(Me, EventArgs.Empty)
         End Sub
 
         Protected Overrides Sub OnLoad(ByVal e As EventArgs)
@@ -113,10 +101,6 @@ Namespace WizardBase
         ''' <summary>Presses Next (Finish on the last page), as the button does.</summary>
         Public Sub PerformNext()
             If m_next.Enabled Then m_next.PerformClick()
-        End Sub
-
-        Public Sub PerformBack()
-            If m_back.Enabled Then m_back.PerformClick()
         End Sub
 
         Public Property NextButtonEnabled As Boolean
