@@ -13,37 +13,10 @@ Namespace ESRI.ArcGIS.ADF.BaseClasses
         Protected m_message As String = ""
         Protected m_name As String = ""
         Protected m_toolTip As String = ""
-        Protected m_helpFile As String = ""
-        Protected m_helpID As Integer
         Protected m_enabled As Boolean = True
-        Protected m_checked As Boolean
 
         Public MustOverride Sub OnCreate(ByVal hook As Object) Implements ICommand.OnCreate
         Public MustOverride Sub OnClick() Implements ICommand.OnClick
-
-        Public Overridable ReadOnly Property Enabled As Boolean Implements ICommand.Enabled
-            Get
-                Return m_enabled
-            End Get
-        End Property
-
-        Public Overridable ReadOnly Property Name As String Implements ICommand.Name
-            Get
-                Return m_name
-            End Get
-        End Property
-
-        Public Overridable ReadOnly Property Caption As String Implements ICommand.Caption
-            Get
-                Return m_caption
-            End Get
-        End Property
-
-        Public Overridable ReadOnly Property Checked As Boolean
-            Get
-                Return m_checked
-            End Get
-        End Property
     End Class
 
     Public MustInherit Class BaseTool
@@ -51,23 +24,15 @@ Namespace ESRI.ArcGIS.ADF.BaseClasses
         Implements ITool
 
         Protected m_cursor As System.Windows.Forms.Cursor
-        Protected m_deactivate As Boolean = True
 
         Public Overridable Sub OnMouseDown(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer) Implements ITool.OnMouseDown
         End Sub
 
-        Public Overridable Sub OnMouseMove(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer) Implements ITool.OnMouseMove
+        Public Overridable Sub OnMouseMove(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer)
         End Sub
 
         Public Overridable Sub OnMouseUp(ByVal Button As Integer, ByVal Shift As Integer, ByVal X As Integer, ByVal Y As Integer) Implements ITool.OnMouseUp
         End Sub
-
-        Public Overridable Sub OnDblClick() Implements ITool.OnDblClick
-        End Sub
-
-        Public Overridable Function Deactivate() As Boolean Implements ITool.Deactivate
-            Return m_deactivate
-        End Function
     End Class
 
 End Namespace

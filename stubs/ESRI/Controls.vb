@@ -47,12 +47,6 @@ Namespace ESRI.ArcGIS.Controls
     Public Interface IMapControl2
         ReadOnly Property ActiveView As IActiveView
         Property Map As IMap
-        Property Extent As IEnvelope
-        Property SpatialReference As ISpatialReference
-        ReadOnly Property LayerCount As Integer
-        ReadOnly Property Layer(ByVal index As Integer) As ILayer
-        Sub AddLayer(ByVal Layer As ILayer, Optional ByVal toIndex As Integer = 0)
-        Sub Refresh(Optional ByVal phase As esriViewDrawPhase = esriViewDrawPhase.esriViewAll, Optional ByVal layerOrElement As Object = Nothing, Optional ByVal envelope As Object = Nothing)
     End Interface
 
     Public Interface IMapControl3
@@ -83,44 +77,6 @@ Namespace ESRI.ArcGIS.Controls
                 m_map = value
             End Set
         End Property
-
-        Public Property Extent As IEnvelope Implements IMapControl2.Extent
-            Get
-                Return ActiveView.Extent
-            End Get
-            Set(ByVal value As IEnvelope)
-                ActiveView.Extent = value
-            End Set
-        End Property
-
-        Public Property SpatialReference As ISpatialReference Implements IMapControl2.SpatialReference
-            Get
-                Return m_map.SpatialReference
-            End Get
-            Set(ByVal value As ISpatialReference)
-                m_map.SpatialReference = value
-            End Set
-        End Property
-
-        Public ReadOnly Property LayerCount As Integer Implements IMapControl2.LayerCount
-            Get
-                Return m_map.LayerCount
-            End Get
-        End Property
-
-        Public ReadOnly Property Layer(ByVal index As Integer) As ILayer Implements IMapControl2.Layer
-            Get
-                Return m_map.Layer(index)
-            End Get
-        End Property
-
-        Public Sub AddLayer(ByVal Layer As ILayer, Optional ByVal toIndex As Integer = 0) Implements IMapControl2.AddLayer
-            m_map.AddLayer(Layer)
-        End Sub
-
-        Public Sub Refresh(Optional ByVal phase As esriViewDrawPhase = esriViewDrawPhase.esriViewAll, Optional ByVal layerOrElement As Object = Nothing, Optional ByVal envelope As Object = Nothing) Implements IMapControl2.Refresh
-            ActiveView.Refresh()
-        End Sub
     End Class
 
 End Namespace

@@ -43,10 +43,8 @@ Namespace ESRI.ArcGIS.Display
     Public Interface IDisplayTransformation
         Property DeviceFrame As tagRECT
         Property VisibleBounds As IEnvelope
-        Property Bounds As IEnvelope
         Property Resolution As Double
         Property SpatialReference As ISpatialReference
-        Function ToMapPoint(ByVal X As Integer, ByVal Y As Integer) As IPoint
         Function FromPoints(ByVal points As Double) As Double
         Sub FromMapPoint(ByVal mapPoint As IPoint, ByRef X As Integer, ByRef Y As Integer)
     End Interface
@@ -89,20 +87,12 @@ Namespace ESRI.ArcGIS.Display
             End Set
         End Property
 
-        Public Property Bounds As IEnvelope Implements IDisplayTransformation.Bounds
         Public Property Resolution As Double = 96 Implements IDisplayTransformation.Resolution
         Public Property SpatialReference As ISpatialReference Implements IDisplayTransformation.SpatialReference
 
         ''' <summary>A length in printer's points (1/72 inch) on the screen, in map units.</summary>
         Public Function FromPoints(ByVal points As Double) As Double Implements IDisplayTransformation.FromPoints
             Return points / 72 * Resolution * m_visible.Width / (m_frame.right - m_frame.left)
-        End Function
-
-        Public Function ToMapPoint(ByVal X As Integer, ByVal Y As Integer) As IPoint Implements IDisplayTransformation.ToMapPoint
-            Dim e = m_visible
-            Dim px = e.XMin + (X - m_frame.left) * e.Width / (m_frame.right - m_frame.left)
-            Dim py = e.YMax - (Y - m_frame.top) * e.Height / (m_frame.bottom - m_frame.top)
-            Return New Point(px, py) With {.SpatialReference = SpatialReference}
         End Function
 
         Public Sub FromMapPoint(ByVal mapPoint As IPoint, ByRef X As Integer, ByRef Y As Integer) Implements IDisplayTransformation.FromMapPoint
@@ -114,19 +104,10 @@ Namespace ESRI.ArcGIS.Display
 
     Public Interface IDisplay
         ReadOnly Property DisplayTransformation As IDisplayTransformation
-        Sub StartDrawing(ByVal hDC As Integer, ByVal cacheID As Short)
-        Sub FinishDrawing()
-        Sub SetSymbol(ByVal sym As ISymbol)
-        Sub DrawPolygon(ByVal polygon As IGeometry)
-        Sub DrawPolyline(ByVal polyline As IGeometry)
-        Sub DrawPoint(ByVal point As IGeometry)
-        Sub DrawRectangle(ByVal rectangle As IEnvelope)
     End Interface
 
     Public Interface IScreenDisplay
         Inherits IDisplay
-        ReadOnly Property hWnd As Integer
-        Sub Invalidate(ByVal rect As IEnvelope, ByVal [erase] As Boolean, ByVal cacheIndex As Short)
     End Interface
 
     ''' <summary>The map's screen. Track holds what the user drags, in map coordinates.</summary>
@@ -143,37 +124,6 @@ Namespace ESRI.ArcGIS.Display
                 Return m_trans
             End Get
         End Property
-
-        Public ReadOnly Property hWnd As Integer Implements IScreenDisplay.hWnd
-            Get
-                Return 0
-            End Get
-        End Property
-
-        Public Sub StartDrawing(ByVal hDC As Integer, ByVal cacheID As Short) Implements IDisplay.StartDrawing
-        End Sub
-
-        Public Sub FinishDrawing() Implements IDisplay.FinishDrawing
-        End Sub
-
-        Public Sub SetSymbol(ByVal sym As ISymbol) Implements IDisplay.SetSymbol
-        End Sub
-
-        ' The screen itself is not drawn: the map is only drawn through IActiveView.Output.
-        Public Sub DrawPolygon(ByVal polygon As IGeometry) Implements IDisplay.DrawPolygon
-        End Sub
-
-        Public Sub DrawPolyline(ByVal polyline As IGeometry) Implements IDisplay.DrawPolyline
-        End Sub
-
-        Public Sub DrawPoint(ByVal point As IGeometry) Implements IDisplay.DrawPoint
-        End Sub
-
-        Public Sub DrawRectangle(ByVal rectangle As IEnvelope) Implements IDisplay.DrawRectangle
-        End Sub
-
-        Public Sub Invalidate(ByVal rect As IEnvelope, ByVal [erase] As Boolean, ByVal cacheIndex As Short) Implements IScreenDisplay.Invalidate
-        End Sub
     End Class
 
     Public Interface IRubberBand
@@ -255,25 +205,20 @@ Namespace ESRI.ArcGIS.Display
     End Class
 
     Public Interface IColor
-        Property RGB As Integer
-        Property UseWindowsDithering As Boolean
     End Interface
 
     Public Interface IRgbColor
         Inherits IColor
-        Property Red As Integer
-        Property Green As Integer
-        Property Blue As Integer
     End Interface
 
     Public Class RgbColor
         Implements IRgbColor
 
         ' ArcObjects keeps the colour as 0x00BBGGRR.
-        Public Property RGB As Integer Implements IColor.RGB
-        Public Property UseWindowsDithering As Boolean = True Implements IColor.UseWindowsDithering
+        Public Property RGB As Integer
+        Public Property UseWindowsDithering As Boolean = True
 
-        Public Property Red As Integer Implements IRgbColor.Red
+        Public Property Red As Integer
             Get
                 Return RGB And &HFF
             End Get
@@ -282,7 +227,7 @@ Namespace ESRI.ArcGIS.Display
             End Set
         End Property
 
-        Public Property Green As Integer Implements IRgbColor.Green
+        Public Property Green As Integer
             Get
                 Return (RGB >> 8) And &HFF
             End Get
@@ -291,7 +236,7 @@ Namespace ESRI.ArcGIS.Display
             End Set
         End Property
 
-        Public Property Blue As Integer Implements IRgbColor.Blue
+        Public Property Blue As Integer
             Get
                 Return (RGB >> 16) And &HFF
             End Get
@@ -299,10 +244,6 @@ Namespace ESRI.ArcGIS.Display
                 RGB = (RGB And &HFFFF) Or ((value And &HFF) << 16)
             End Set
         End Property
-
-        Friend Function ToColor() As System.Drawing.Color
-            Return System.Drawing.Color.FromArgb(Red, Green, Blue)
-        End Function
     End Class
 
     Public Class RgbColorClass
@@ -312,74 +253,30 @@ Namespace ESRI.ArcGIS.Display
     Public Interface ISymbol
     End Interface
 
-    Public Enum esriSimpleFillStyle
-        esriSFSSolid = 0
-        esriSFSNull = 1
-        esriSFSHollow = 1
-        esriSFSHorizontal = 2
-        esriSFSVertical = 3
-        esriSFSForwardDiagonal = 4
-        esriSFSBackwardDiagonal = 5
-        esriSFSCross = 6
-        esriSFSDiagonalCross = 7
-    End Enum
-
-    Public Enum esriSimpleLineStyle
-        esriSLSSolid = 0
-        esriSLSDash = 1
-        esriSLSDot = 2
-        esriSLSDashDot = 3
-        esriSLSDashDotDot = 4
-        esriSLSNull = 5
-        esriSLSInsideFrame = 6
-    End Enum
-
     Public Interface ILineSymbol
         Inherits ISymbol
-        Property Color As IColor
-        Property Width As Double
     End Interface
 
     Public Interface ISimpleLineSymbol
         Inherits ILineSymbol
-        Property Style As esriSimpleLineStyle
     End Interface
 
     Public Class SimpleLineSymbol
         Implements ISimpleLineSymbol
-        Public Property Color As IColor = New RgbColor() Implements ILineSymbol.Color
-        Public Property Width As Double = 1 Implements ILineSymbol.Width
-        Public Property Style As esriSimpleLineStyle Implements ISimpleLineSymbol.Style
     End Class
 
     Public Interface IFillSymbol
         Inherits ISymbol
-        Property Color As IColor
         Property Outline As ILineSymbol
     End Interface
 
     Public Interface ISimpleFillSymbol
         Inherits IFillSymbol
-        Property Style As esriSimpleFillStyle
     End Interface
 
     Public Class SimpleFillSymbol
         Implements ISimpleFillSymbol
-        Public Property Color As IColor = New RgbColor() Implements IFillSymbol.Color
         Public Property Outline As ILineSymbol = New SimpleLineSymbol() Implements IFillSymbol.Outline
-        Public Property Style As esriSimpleFillStyle Implements ISimpleFillSymbol.Style
-    End Class
-
-    Public Interface IMarkerSymbol
-        Inherits ISymbol
-        Property Color As IColor
-        Property Size As Double
-    End Interface
-
-    Public Class SimpleMarkerSymbol
-        Implements IMarkerSymbol
-        Public Property Color As IColor = New RgbColor() Implements IMarkerSymbol.Color
-        Public Property Size As Double = 4 Implements IMarkerSymbol.Size
     End Class
 
     Public Interface IOutputRasterSettings
@@ -390,7 +287,6 @@ Namespace ESRI.ArcGIS.Display
         Inherits ISymbol
         Property Font As stdole.IFontDisp
         Property Size As Double
-        Property Color As IColor
         Property Angle As Double
     End Interface
 
@@ -417,7 +313,7 @@ Namespace ESRI.ArcGIS.Display
             End Set
         End Property
 
-        Public Property Color As IColor = New RgbColor() Implements ITextSymbol.Color
+        Public Property Color As IColor = New RgbColor()
         Public Property Angle As Double Implements ITextSymbol.Angle
 
         Public Function Clone() As esriSystem.IClone Implements esriSystem.IClone.Clone
@@ -433,7 +329,6 @@ Namespace ESRI.ArcGIS.Display
 
     Public Interface ISymbolCollection
         ReadOnly Property Symbol(ByVal ID As Integer) As ISymbol
-        Sub [Set](ByVal ID As Integer, ByVal sym As ISymbol)
     End Interface
 
     Public Interface ISymbolCollection2
@@ -451,10 +346,6 @@ Namespace ESRI.ArcGIS.Display
                 Return s
             End Get
         End Property
-
-        Public Sub [Set](ByVal ID As Integer, ByVal sym As ISymbol) Implements ISymbolCollection.Set
-            m_symbols(ID) = sym
-        End Sub
     End Class
 
 End Namespace

@@ -25,8 +25,6 @@ Namespace ESRI.ArcGIS.Output
         Property ExportFileName As String
         Property Resolution As Double
         Property PixelBounds As IEnvelope
-        ReadOnly Property Name As String
-        ReadOnly Property Filter As String
         Function StartExporting() As Integer
         Sub FinishExporting()
         Sub Cleanup()
@@ -34,8 +32,6 @@ Namespace ESRI.ArcGIS.Output
 
     Public Interface IExportImage
         Property ImageType As esriExportImageType
-        Property Width As Integer
-        Property Height As Integer
     End Interface
 
     Public Interface IWorldFileSettings
@@ -54,8 +50,6 @@ Namespace ESRI.ArcGIS.Output
         Public Property Resolution As Double = 96 Implements IExport.Resolution
         Public Property PixelBounds As IEnvelope Implements IExport.PixelBounds
         Public Property ResampleRatio As Integer = 1 Implements IOutputRasterSettings.ResampleRatio
-        Public MustOverride ReadOnly Property Name As String Implements IExport.Name
-        Public MustOverride ReadOnly Property Filter As String Implements IExport.Filter
 
         Public Function StartExporting() As Integer Implements IExport.StartExporting
             Dim w = Math.Max(1, CInt(Math.Round(PixelBounds.Width))), h = Math.Max(1, CInt(Math.Round(PixelBounds.Height)))
@@ -89,22 +83,6 @@ Namespace ESRI.ArcGIS.Output
         Public Property ImageType As esriExportImageType = esriExportImageType.esriExportImageTypeTrueColor Implements IExportImage.ImageType
         Public Property MapExtent As IEnvelope Implements IWorldFileSettings.MapExtent
         Public Property OutputWorldFile As Boolean Implements IWorldFileSettings.OutputWorldFile
-
-        Public Property Width As Integer Implements IExportImage.Width
-            Get
-                Return CInt(PixelBounds.Width)
-            End Get
-            Set(ByVal value As Integer)
-            End Set
-        End Property
-
-        Public Property Height As Integer Implements IExportImage.Height
-            Get
-                Return CInt(PixelBounds.Height)
-            End Get
-            Set(ByVal value As Integer)
-            End Set
-        End Property
 
         Protected MustOverride ReadOnly Property Format As ImageFormat
 
@@ -142,36 +120,26 @@ Namespace ESRI.ArcGIS.Output
 
     Public Class ExportBMP
         Inherits ExportImageBase
-        Public Overrides ReadOnly Property Name As String = "BMP"
-        Public Overrides ReadOnly Property Filter As String = "BMP (*.bmp)|*.bmp"
         Protected Overrides ReadOnly Property Format As ImageFormat = ImageFormat.Bmp
     End Class
 
     Public Class ExportGIF
         Inherits ExportImageBase
-        Public Overrides ReadOnly Property Name As String = "GIF"
-        Public Overrides ReadOnly Property Filter As String = "GIF (*.gif)|*.gif"
         Protected Overrides ReadOnly Property Format As ImageFormat = ImageFormat.Gif
     End Class
 
     Public Class ExportJPEG
         Inherits ExportImageBase
-        Public Overrides ReadOnly Property Name As String = "JPEG"
-        Public Overrides ReadOnly Property Filter As String = "JPEG (*.jpg)|*.jpg"
         Protected Overrides ReadOnly Property Format As ImageFormat = ImageFormat.Jpeg
     End Class
 
     Public Class ExportPNG
         Inherits ExportImageBase
-        Public Overrides ReadOnly Property Name As String = "PNG"
-        Public Overrides ReadOnly Property Filter As String = "PNG (*.png)|*.png"
         Protected Overrides ReadOnly Property Format As ImageFormat = ImageFormat.Png
     End Class
 
     Public Class ExportTIFF
         Inherits ExportImageBase
-        Public Overrides ReadOnly Property Name As String = "TIFF"
-        Public Overrides ReadOnly Property Filter As String = "TIFF (*.tif)|*.tif"
         Protected Overrides ReadOnly Property Format As ImageFormat = ImageFormat.Tiff
     End Class
 
@@ -220,8 +188,6 @@ Namespace ESRI.ArcGIS.Output
 
     Public Class ExportPS
         Inherits ExportVectorBase
-        Public Overrides ReadOnly Property Name As String = "PS"
-        Public Overrides ReadOnly Property Filter As String = "PostScript (*.ps)|*.ps"
 
         Protected Overrides Sub WriteFile(ByVal path As String)
             IO.File.WriteAllText(path, PostScript("%!PS-Adobe-3.0"))
@@ -231,8 +197,6 @@ Namespace ESRI.ArcGIS.Output
     ''' <summary>An Illustrator file in its PostScript-based (EPS) form.</summary>
     Public Class ExportAI
         Inherits ExportVectorBase
-        Public Overrides ReadOnly Property Name As String = "AI"
-        Public Overrides ReadOnly Property Filter As String = "AI (*.ai)|*.ai"
 
         Protected Overrides Sub WriteFile(ByVal path As String)
             IO.File.WriteAllText(path, PostScript("%!PS-Adobe-3.0 EPSF-3.0" & vbLf & "%%Creator: Adobe Illustrator(R) 8.0"))
@@ -241,8 +205,6 @@ Namespace ESRI.ArcGIS.Output
 
     Public Class ExportSVG
         Inherits ExportVectorBase
-        Public Overrides ReadOnly Property Name As String = "SVG"
-        Public Overrides ReadOnly Property Filter As String = "SVG (*.svg)|*.svg"
 
         Protected Overrides Sub WriteFile(ByVal path As String)
             Dim png As String
@@ -259,8 +221,6 @@ Namespace ESRI.ArcGIS.Output
 
     Public Class ExportPDF
         Inherits ExportVectorBase
-        Public Overrides ReadOnly Property Name As String = "PDF"
-        Public Overrides ReadOnly Property Filter As String = "PDF (*.pdf)|*.pdf"
 
         Protected Overrides Sub WriteFile(ByVal path As String)
             Dim inv = Globalization.CultureInfo.InvariantCulture
@@ -296,8 +256,6 @@ Namespace ESRI.ArcGIS.Output
     ''' <summary>An enhanced metafile of three records: header, the picture (StretchDIBits) and end.</summary>
     Public Class ExportEMF
         Inherits ExportVectorBase
-        Public Overrides ReadOnly Property Name As String = "EMF"
-        Public Overrides ReadOnly Property Filter As String = "EMF (*.emf)|*.emf"
 
         Protected Overrides Sub WriteFile(ByVal path As String)
             Dim w = m_bitmap.Width, h = m_bitmap.Height

@@ -25,13 +25,11 @@ Namespace ESRI.ArcGIS.esriSystem
     End Interface
 
     Public Interface ITrackCancel
-        Function [Continue]() As Boolean
     End Interface
 
     Public Interface IPropertySet
         Sub SetProperty(ByVal Name As String, ByVal Value As Object)
         Function GetProperty(ByVal Name As String) As Object
-        ReadOnly Property Count As Integer
     End Interface
 
     Public Class PropertySet
@@ -48,12 +46,6 @@ Namespace ESRI.ArcGIS.esriSystem
             m_values.TryGetValue(Name, v)
             Return v
         End Function
-
-        Public ReadOnly Property Count As Integer Implements IPropertySet.Count
-            Get
-                Return m_values.Count
-            End Get
-        End Property
     End Class
 
     Public Class PropertySetClass
@@ -62,36 +54,16 @@ Namespace ESRI.ArcGIS.esriSystem
 
     Public Interface ISet
         Sub Add(ByVal unk As Object)
-        Sub Reset()
-        Function [Next]() As Object
-        ReadOnly Property Count As Integer
     End Interface
 
     Public Class [Set]
         Implements ISet
 
         Private ReadOnly m_items As New List(Of Object)
-        Private m_pos As Integer
 
         Public Sub Add(ByVal unk As Object) Implements ISet.Add
             m_items.Add(unk)
         End Sub
-
-        Public Sub Reset() Implements ISet.Reset
-            m_pos = 0
-        End Sub
-
-        Public Function NextItem() As Object Implements ISet.Next
-            If m_pos >= m_items.Count Then Return Nothing
-            m_pos += 1
-            Return m_items(m_pos - 1)
-        End Function
-
-        Public ReadOnly Property Count As Integer Implements ISet.Count
-            Get
-                Return m_items.Count
-            End Get
-        End Property
     End Class
 
     Public Class SetClass
@@ -99,12 +71,11 @@ Namespace ESRI.ArcGIS.esriSystem
     End Class
 
     Public Interface IUID
-        Property Value As Object
     End Interface
 
     Public Class UID
         Implements IUID
-        Public Property Value As Object Implements IUID.Value
+        Public Property Value As Object
     End Class
 
 End Namespace
