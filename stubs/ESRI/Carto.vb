@@ -12,7 +12,6 @@ Namespace ESRI.ArcGIS.Carto
     Public Enum esriViewDrawPhase
         esriViewGeoSelection = 4
         esriViewGraphics = 8
-        esriViewAll = 255
     End Enum
 
     Public Enum esriSelectionResultEnum
@@ -22,7 +21,6 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface ILayer
         Property Name As String
         Property Visible As Boolean
-        ReadOnly Property Valid As Boolean
         ReadOnly Property AreaOfInterest As IEnvelope
         WriteOnly Property SpatialReference As ISpatialReference
     End Interface
@@ -30,8 +28,6 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface IFeatureLayer
         Inherits ILayer
         Property FeatureClass As IFeatureClass
-        Property Selectable As Boolean
-        ReadOnly Property DataSourceType As String
     End Interface
 
     Public Interface IGdbRasterCatalogLayer
@@ -40,7 +36,6 @@ Namespace ESRI.ArcGIS.Carto
 
     Public Interface IGeoFeatureLayer
         Inherits IFeatureLayer
-        Property DisplayField As String
     End Interface
 
     Public Interface IFeatureSelection
@@ -52,13 +47,10 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface IRasterLayer
         Inherits ILayer
         ReadOnly Property Raster As ESRI.ArcGIS.Geodatabase.IRaster
-        ReadOnly Property FilePath As String
         Sub CreateFromDataset(ByVal rasterDataset As IRasterDataset)
-        Sub CreateFromFilePath(ByVal path As String)
     End Interface
 
     Public Interface IMap
-        Property Name As String
         ReadOnly Property LayerCount As Integer
         ReadOnly Property Layer(ByVal Index As Integer) As ILayer
         Property SpatialReference As ISpatialReference
@@ -66,25 +58,15 @@ Namespace ESRI.ArcGIS.Carto
         Property MapUnits As esriUnits
         Property MapScale As Double
         ReadOnly Property SelectionCount As Integer
-        ReadOnly Property FeatureSelection As ISelection
-        Sub AddLayer(ByVal Layer As ILayer)
-        Sub DeleteLayer(ByVal Layer As ILayer)
         Sub ClearSelection()
-        Sub SelectFeature(ByVal Layer As ILayer, ByVal Feature As IFeature)
-        Sub SelectByShape(ByVal Shape As IGeometry, ByVal env As Object, ByVal justOne As Boolean)
-    End Interface
-
-    Public Interface ISelection
     End Interface
 
     Public Interface IActiveView
         Property Extent As IEnvelope
-        ReadOnly Property FullExtent As IEnvelope
         ReadOnly Property ScreenDisplay As IScreenDisplay
         ReadOnly Property FocusMap As IMap
         ReadOnly Property GraphicsContainer As IGraphicsContainer
         Sub Output(ByVal hDC As Integer, ByVal Dpi As Integer, ByRef pixelBounds As tagRECT, ByVal VisibleBounds As IEnvelope, ByVal TrackCancel As ITrackCancel)
-        Sub Refresh()
         Sub PartialRefresh(ByVal phase As esriViewDrawPhase, ByVal data As Object, ByVal envelope As IEnvelope)
     End Interface
 
@@ -95,24 +77,19 @@ Namespace ESRI.ArcGIS.Carto
     Public Interface IGraphicsContainer
         Sub AddElement(ByVal Element As IElement, ByVal zorder As Integer)
         Sub MoveElementToGroup(ByVal Element As IElement, ByVal group As IGroupElement)
-        Sub DeleteElement(ByVal Element As IElement)
         Sub DeleteAllElements()
-        Sub Reset()
-        Function [Next]() As IElement
     End Interface
 
     ''' <summary>The map, which is also its own active view and graphics container.</summary>
     Public Class Map
-        Implements IMap, IActiveView, IGraphicsContainer, ISelection
+        Implements IMap, IActiveView, IGraphicsContainer
 
         Private ReadOnly m_layers As New List(Of ILayer)
         Private ReadOnly m_elements As New List(Of IElement)
-        Private m_elementPos As Integer
         Private ReadOnly m_screen As New ScreenDisplay()
         Private m_sr As ISpatialReference
         Private m_extent As IEnvelope
 
-        Public Property Name As String = "图层" Implements IMap.Name
         Public Property ClipGeometry As IGeometry Implements IMap.ClipGeometry
         Public Property MapUnits As esriUnits = esriUnits.esriMeters Implements IMap.MapUnits
 
@@ -156,7 +133,7 @@ Namespace ESRI.ArcGIS.Carto
         End Property
 
         ''' <summary>Layers are added at the top; the first layer sets the spatial reference.</summary>
-        Public Sub AddLayer(ByVal Layer As ILayer) Implements IMap.AddLayer
+        Public Sub AddLayer(ByVal Layer As ILayer)
             If m_sr Is Nothing Then
                 Dim gd = TryCast(LayerDataset(Layer), IGeoDataset)
                 If gd IsNot Nothing Then SpatialReference = gd.SpatialReference
@@ -171,36 +148,15 @@ Namespace ESRI.ArcGIS.Carto
             Return Nothing
         End Function
 
-        Public Sub DeleteLayer(ByVal Layer As ILayer) Implements IMap.DeleteLayer
-            m_layers.Remove(Layer)
-        End Sub
-
         Public ReadOnly Property SelectionCount As Integer Implements IMap.SelectionCount
             Get
                 Return m_layers.OfType(Of IFeatureSelection)().Sum(Function(l) l.SelectionSet.Count)
             End Get
         End Property
 
-        Public ReadOnly Property FeatureSelection As ISelection Implements IMap.FeatureSelection
-            Get
-                Return Me
-            End Get
-        End Property
-
         Public Sub ClearSelection() Implements IMap.ClearSelection
             For Each l In m_layers.OfType(Of IFeatureSelection)()
                 l.Clear()
-            Next
-        End Sub
-
-        Public Sub SelectFeature(ByVal Layer As ILayer, ByVal Feature As IFeature) Implements IMap.SelectFeature
-            CType(Layer, IFeatureSelection).SelectionSet.Add(Feature.OID)
-        End Sub
-
-        Public Sub SelectByShape(ByVal Shape As IGeometry, ByVal env As Object, ByVal justOne As Boolean) Implements IMap.SelectByShape
-            Dim f As New SpatialFilter() With {.Geometry = Shape}
-            For Each l In m_layers.OfType(Of IFeatureSelection)()
-                l.SelectFeatures(f, esriSelectionResultEnum.esriSelectionResultNew, justOne)
             Next
         End Sub
 
@@ -215,7 +171,7 @@ Namespace ESRI.ArcGIS.Carto
             End Set
         End Property
 
-        Public ReadOnly Property FullExtent As IEnvelope Implements IActiveView.FullExtent
+        Public ReadOnly Property FullExtent As IEnvelope
             Get
                 Dim e As New Envelope()
                 For Each l In m_layers
@@ -243,9 +199,6 @@ Namespace ESRI.ArcGIS.Carto
                 Return Me
             End Get
         End Property
-
-        Public Sub Refresh() Implements IActiveView.Refresh
-        End Sub
 
         Public Sub PartialRefresh(ByVal phase As esriViewDrawPhase, ByVal data As Object, ByVal envelope As IEnvelope) Implements IActiveView.PartialRefresh
         End Sub
@@ -281,10 +234,6 @@ Namespace ESRI.ArcGIS.Carto
             m_elements.Add(Element)
         End Sub
 
-        Public Sub DeleteElement(ByVal Element As IElement) Implements IGraphicsContainer.DeleteElement
-            m_elements.Remove(Element)
-        End Sub
-
         Public Sub DeleteAllElements() Implements IGraphicsContainer.DeleteAllElements
             m_elements.Clear()
         End Sub
@@ -293,16 +242,6 @@ Namespace ESRI.ArcGIS.Carto
             m_elements.Remove(Element)
             group.AddElement(Element)
         End Sub
-
-        Public Sub Reset() Implements IGraphicsContainer.Reset
-            m_elementPos = 0
-        End Sub
-
-        Public Function NextElement() As IElement Implements IGraphicsContainer.Next
-            If m_elementPos >= m_elements.Count Then Return Nothing
-            m_elementPos += 1
-            Return m_elements(m_elementPos - 1)
-        End Function
     End Class
 
     ''' <summary>Map coordinates to the pixels of a device rectangle.</summary>
@@ -410,14 +349,6 @@ Namespace ESRI.ArcGIS.Carto
         End Property
 
         Public Property Visible As Boolean = True Implements ILayer.Visible
-        Public Property Selectable As Boolean = True Implements IFeatureLayer.Selectable
-        Public Property DisplayField As String Implements IGeoFeatureLayer.DisplayField
-
-        Public ReadOnly Property Valid As Boolean Implements ILayer.Valid
-            Get
-                Return m_class IsNot Nothing
-            End Get
-        End Property
 
         Public ReadOnly Property AreaOfInterest As IEnvelope Implements ILayer.AreaOfInterest
             Get
@@ -438,12 +369,6 @@ Namespace ESRI.ArcGIS.Carto
                 m_class = value
                 m_selection = Nothing
             End Set
-        End Property
-
-        Public ReadOnly Property DataSourceType As String Implements IFeatureLayer.DataSourceType
-            Get
-                Return "Shapefile Feature Class"
-            End Get
         End Property
 
         Public Property SelectionSet As ISelectionSet Implements IFeatureSelection.SelectionSet
@@ -493,18 +418,6 @@ Namespace ESRI.ArcGIS.Carto
             End Get
         End Property
 
-        Public ReadOnly Property Category As String Implements IDataset.Category
-            Get
-                Return ClassDataset.Category
-            End Get
-        End Property
-
-        Public ReadOnly Property Type As esriDatasetType Implements IDataset.Type
-            Get
-                Return ClassDataset.Type
-            End Get
-        End Property
-
         Public ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
             Get
                 Return ClassDataset.Workspace
@@ -523,12 +436,6 @@ Namespace ESRI.ArcGIS.Carto
             End Get
         End Property
 
-        Public ReadOnly Property PropertySet As IPropertySet Implements IDataset.PropertySet
-            Get
-                Return ClassDataset.PropertySet
-            End Get
-        End Property
-
         Public Function CanDelete() As Boolean Implements IDataset.CanDelete
             Return False
         End Function
@@ -536,18 +443,6 @@ Namespace ESRI.ArcGIS.Carto
         Public Sub Delete() Implements IDataset.Delete
             Throw New NotSupportedException("Delete")
         End Sub
-
-        Public Function CanRename() As Boolean Implements IDataset.CanRename
-            Return False
-        End Function
-
-        Public Sub Rename(ByVal Name As String) Implements IDataset.Rename
-            Me.Name = Name
-        End Sub
-
-        Public Function CanCopy() As Boolean Implements IDataset.CanCopy
-            Return False
-        End Function
 
         Public ReadOnly Property Extent As IEnvelope Implements IGeoDataset.Extent
             Get
@@ -581,12 +476,6 @@ Namespace ESRI.ArcGIS.Carto
 
         Public Property Visible As Boolean = True Implements ILayer.Visible
 
-        Public ReadOnly Property Valid As Boolean Implements ILayer.Valid
-            Get
-                Return Dataset IsNot Nothing
-            End Get
-        End Property
-
         Public ReadOnly Property AreaOfInterest As IEnvelope Implements ILayer.AreaOfInterest
             Get
                 Return Extent
@@ -604,17 +493,11 @@ Namespace ESRI.ArcGIS.Carto
             End Get
         End Property
 
-        Public ReadOnly Property FilePath As String Implements IRasterLayer.FilePath
-            Get
-                Return CType(Dataset, IRasterDatasetFile).FilePath
-            End Get
-        End Property
-
         Public Sub CreateFromDataset(ByVal rasterDataset As IRasterDataset) Implements IRasterLayer.CreateFromDataset
             Dataset = rasterDataset
         End Sub
 
-        Public Sub CreateFromFilePath(ByVal path As String) Implements IRasterLayer.CreateFromFilePath
+        Public Sub CreateFromFilePath(ByVal path As String)
             Dim ws = CType(New DataSourcesRaster.RasterWorkspaceFactory().OpenFromFile(System.IO.Path.GetDirectoryName(path), 0), DataSourcesRaster.IRasterWorkspace)
             Dataset = ws.OpenRasterDataset(System.IO.Path.GetFileName(path))
         End Sub
@@ -660,18 +543,6 @@ Namespace ESRI.ArcGIS.Carto
             End Set
         End Property
 
-        Private ReadOnly Property Category As String Implements IDataset.Category
-            Get
-                Return DS.Category
-            End Get
-        End Property
-
-        Private ReadOnly Property Type As esriDatasetType Implements IDataset.Type
-            Get
-                Return DS.Type
-            End Get
-        End Property
-
         Private ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
             Get
                 Return DS.Workspace
@@ -690,12 +561,6 @@ Namespace ESRI.ArcGIS.Carto
             End Get
         End Property
 
-        Private ReadOnly Property PropertySet As IPropertySet Implements IDataset.PropertySet
-            Get
-                Return DS.PropertySet
-            End Get
-        End Property
-
         Private Function CanDelete() As Boolean Implements IDataset.CanDelete
             Return DS.CanDelete()
         End Function
@@ -703,18 +568,6 @@ Namespace ESRI.ArcGIS.Carto
         Private Sub Delete() Implements IDataset.Delete
             DS.Delete()
         End Sub
-
-        Private Function CanRename() As Boolean Implements IDataset.CanRename
-            Return DS.CanRename()
-        End Function
-
-        Private Sub Rename(ByVal Name As String) Implements IDataset.Rename
-            DS.Rename(Name)
-        End Sub
-
-        Private Function CanCopy() As Boolean Implements IDataset.CanCopy
-            Return DS.CanCopy()
-        End Function
     End Class
 
     ' ---------------------------------------------------------------- graphic elements

@@ -29,10 +29,6 @@ Namespace ESRI.ArcGIS.DataSourcesFile
             IO.Directory.CreateDirectory(p)
             Return New ShapefileWorkspace(p, Me)
         End Function
-
-        Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
-            Return IO.Directory.Exists(fileName)
-        End Function
     End Class
 
     Public Class ShapefileWorkspaceFactoryClass
@@ -48,12 +44,6 @@ Namespace ESRI.ArcGIS.DataSourcesFile
         Public Sub New(ByVal path As String, ByVal factory As IWorkspaceFactory)
             MyBase.New(IO.Path.GetFullPath(path), factory)
         End Sub
-
-        Public Overrides ReadOnly Property Type As esriWorkspaceType
-            Get
-                Return esriWorkspaceType.esriFileSystemWorkspace
-            End Get
-        End Property
 
         Private Function ShpPath(ByVal name As String) As String
             If name.EndsWith(".shp", StringComparison.OrdinalIgnoreCase) Then name = name.Substring(0, name.Length - 4)
@@ -221,10 +211,6 @@ Namespace ESRI.ArcGIS.DataSourcesFile
                 s_cache.Remove(shp)
             End SyncLock
         End Sub
-
-        Friend Overrides Function CategoryOf(ByVal cls As FeatureClass) As String
-            Return "Shapefile Feature Class"
-        End Function
     End Class
 
 End Namespace

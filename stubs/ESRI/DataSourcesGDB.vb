@@ -37,7 +37,7 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
             Return New GdbWorkspace(path, Me, StoreFile(path), esriWorkspaceType.esriLocalDatabaseWorkspace)
         End Function
 
-        Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
+        Public Function IsWorkspace(ByVal fileName As String) As Boolean
             Return IO.File.Exists(StoreFile(fileName))
         End Function
     End Class
@@ -117,10 +117,6 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
         Public Function Create(ByVal parentDirectory As String, ByVal Name As String, ByVal ConnectionProperties As IPropertySet, ByVal hWnd As Integer) As IWorkspaceName Implements IWorkspaceFactory.Create
             Throw New NotSupportedException("An SDE workspace is opened from its connection properties.")
         End Function
-
-        Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
-            Return False
-        End Function
     End Class
 
     ''' <summary>A geodatabase workspace over a store: classes, feature datasets and annotation classes.</summary>
@@ -136,12 +132,6 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
             m_type = type
             Store = GdbStore.Open(storeFile, Me)
         End Sub
-
-        Public Overrides ReadOnly Property Type As esriWorkspaceType
-            Get
-                Return m_type
-            End Get
-        End Property
 
         Protected Overrides Function Classes() As IEnumerable(Of FeatureClass)
             Return Store.Classes.ToList()
@@ -249,13 +239,7 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
             End Get
         End Property
 
-        Public ReadOnly Property Category As String Implements IDataset.Category
-            Get
-                Return "Feature Dataset"
-            End Get
-        End Property
-
-        Public ReadOnly Property Type As esriDatasetType Implements IDataset.Type
+        Public ReadOnly Property Type As esriDatasetType
             Get
                 Return esriDatasetType.esriDTFeatureDataset
             End Get
@@ -273,12 +257,6 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
             End Get
         End Property
 
-        Public ReadOnly Property PropertySet As IPropertySet Implements IDataset.PropertySet
-            Get
-                Return New PropertySet()
-            End Get
-        End Property
-
         Public Function CanDelete() As Boolean Implements IDataset.CanDelete
             Return Not Classes.Any()
         End Function
@@ -288,18 +266,6 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
             m_ws.Store.Datasets.Remove(Me)
             m_ws.Store.Save()
         End Sub
-
-        Public Function CanRename() As Boolean Implements IDataset.CanRename
-            Return False
-        End Function
-
-        Public Sub Rename(ByVal Name As String) Implements IDataset.Rename
-            Throw New NotSupportedException("Rename")
-        End Sub
-
-        Public Function CanCopy() As Boolean Implements IDataset.CanCopy
-            Return False
-        End Function
 
         Public ReadOnly Property Extent As IEnvelope Implements IGeoDataset.Extent
             Get

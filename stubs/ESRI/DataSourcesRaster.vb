@@ -14,17 +14,12 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IPnt
         Property X As Double
         Property Y As Double
-        Sub SetCoords(ByVal dX As Double, ByVal dY As Double)
     End Interface
 
     Public Class Pnt
         Implements IPnt
         Public Property X As Double Implements IPnt.X
         Public Property Y As Double Implements IPnt.Y
-
-        Public Sub SetCoords(ByVal dX As Double, ByVal dY As Double) Implements IPnt.SetCoords
-            X = dX : Y = dY
-        End Sub
     End Class
 
     Public Interface ISaveAs
@@ -86,7 +81,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     ''' <summary>The stand-in's access to a raster dataset's file and picture.</summary>
     Public Interface IRasterDatasetFile
-        ReadOnly Property FilePath As String
         Function ToImage() As Bitmap
     End Interface
 
@@ -282,7 +276,6 @@ End Namespace
 Namespace ESRI.ArcGIS.DataSourcesRaster
 
     Public Interface IRasterBandCollection
-        ReadOnly Property Count As Integer
         Function Item(ByVal Index As Integer) As IRasterBand
     End Interface
 
@@ -317,10 +310,6 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
             IO.Directory.CreateDirectory(p)
             Return New RasterWorkspace(p, Me)
         End Function
-
-        Public Function IsWorkspace(ByVal fileName As String) As Boolean Implements IWorkspaceFactory.IsWorkspace
-            Return IO.Directory.Exists(fileName)
-        End Function
     End Class
 
     ''' <summary>A folder of images, GRID folders and .img files.</summary>
@@ -337,12 +326,6 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
             If Not IO.File.Exists(p) AndAlso Not IO.Directory.Exists(p) Then Throw New Runtime.InteropServices.COMException("The raster dataset was not found: " & Name)
             Return New RasterDataset(p, Me)
         End Function
-
-        Public Overrides ReadOnly Property Type As esriWorkspaceType
-            Get
-                Return esriWorkspaceType.esriFileSystemWorkspace
-            End Get
-        End Property
 
         Protected Overrides Function Classes() As IEnumerable(Of FeatureClass)
             Return New FeatureClass() {}
@@ -393,12 +376,6 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
             Return New Raster(Data, Me)
         End Function
 
-        Public ReadOnly Property FilePath As String Implements IRasterDatasetFile.FilePath
-            Get
-                Return m_path
-            End Get
-        End Property
-
         Public Function ToImage() As Bitmap Implements IRasterDatasetFile.ToImage
             Return Data.ToImage()
         End Function
@@ -417,13 +394,7 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
             End Set
         End Property
 
-        Public ReadOnly Property Category As String Implements IDataset.Category
-            Get
-                Return "Raster Dataset"
-            End Get
-        End Property
-
-        Public ReadOnly Property Type As esriDatasetType Implements IDataset.Type
+        Public ReadOnly Property Type As esriDatasetType
             Get
                 Return esriDatasetType.esriDTRasterDataset
             End Get
@@ -447,12 +418,6 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
             End Get
         End Property
 
-        Public ReadOnly Property PropertySet As IPropertySet Implements IDataset.PropertySet
-            Get
-                Return New PropertySet()
-            End Get
-        End Property
-
         Public Function CanDelete() As Boolean Implements IDataset.CanDelete
             Return True
         End Function
@@ -460,18 +425,6 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
         Public Sub Delete() Implements IDataset.Delete
             IO.File.Delete(m_path)
         End Sub
-
-        Public Function CanRename() As Boolean Implements IDataset.CanRename
-            Return False
-        End Function
-
-        Public Sub Rename(ByVal Name As String) Implements IDataset.Rename
-            Throw New NotSupportedException("Rename")
-        End Sub
-
-        Public Function CanCopy() As Boolean Implements IDataset.CanCopy
-            Return False
-        End Function
 
         Public ReadOnly Property Extent As IEnvelope Implements IGeoDataset.Extent
             Get
@@ -525,12 +478,6 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
                 Data.Extent.Project(value)
                 Data.SpatialReference = value
             End Set
-        End Property
-
-        Public ReadOnly Property Count As Integer Implements IRasterBandCollection.Count
-            Get
-                Return Data.Bands.Count
-            End Get
         End Property
 
         Public Function Item(ByVal Index As Integer) As IRasterBand Implements IRasterBandCollection.Item

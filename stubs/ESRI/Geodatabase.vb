@@ -56,7 +56,6 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Enum
 
     Public Enum esriWorkspaceType
-        esriFileSystemWorkspace = 0
         esriLocalDatabaseWorkspace = 1
         esriRemoteDatabaseWorkspace = 2
     End Enum
@@ -65,16 +64,10 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IField
         ReadOnly Property Name As String
-        ReadOnly Property AliasName As String
         ReadOnly Property Type As esriFieldType
         ReadOnly Property Length As Integer
-        ReadOnly Property Precision As Integer
-        ReadOnly Property Scale As Integer
         ReadOnly Property Editable As Boolean
-        ReadOnly Property IsNullable As Boolean
-        ReadOnly Property Required As Boolean
         ReadOnly Property GeometryDef As IGeometryDef
-        ReadOnly Property DefaultValue As Object
     End Interface
 
     Public Interface IFieldEdit
@@ -83,17 +76,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Shadows Property AliasName As String
         Shadows Property Type As esriFieldType
         Shadows Property GeometryDef As IGeometryDef
-        WriteOnly Property Name_2 As String
-        WriteOnly Property AliasName_2 As String
-        WriteOnly Property Type_2 As esriFieldType
-        WriteOnly Property Length_2 As Integer
-        WriteOnly Property Precision_2 As Integer
-        WriteOnly Property Scale_2 As Integer
-        WriteOnly Property Editable_2 As Boolean
-        WriteOnly Property IsNullable_2 As Boolean
-        WriteOnly Property Required_2 As Boolean
-        WriteOnly Property GeometryDef_2 As IGeometryDef
-        WriteOnly Property DefaultValue_2 As Object
     End Interface
 
     Public Class Field
@@ -101,9 +83,9 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Private m_name As String = "", m_alias As String
         Private m_type As esriFieldType = esriFieldType.esriFieldTypeString
-        Private m_length As Integer, m_precision As Integer, m_scale As Integer
-        Private m_editable As Boolean = True, m_nullable As Boolean = True, m_required As Boolean
-        Private m_geometryDef As IGeometryDef, m_default As Object
+        Private m_length As Integer, m_scale As Integer
+        Private m_editable As Boolean = True
+        Private m_geometryDef As IGeometryDef
 
         Public Property Name As String Implements IField.Name, IFieldEdit.Name
             Get
@@ -114,7 +96,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Set
         End Property
 
-        Public Property AliasName As String Implements IField.AliasName, IFieldEdit.AliasName
+        Public Property AliasName As String Implements IFieldEdit.AliasName
             Get
                 Return If(m_alias, m_name)
             End Get
@@ -139,34 +121,10 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property Precision As Integer Implements IField.Precision
-            Get
-                Return m_precision
-            End Get
-        End Property
-
-        Public ReadOnly Property Scale As Integer Implements IField.Scale
-            Get
-                Return m_scale
-            End Get
-        End Property
-
         ''' <summary>The OID and shape-measure fields are kept by the class itself.</summary>
         Public ReadOnly Property Editable As Boolean Implements IField.Editable
             Get
                 Return m_editable AndAlso m_type <> esriFieldType.esriFieldTypeOID
-            End Get
-        End Property
-
-        Public ReadOnly Property IsNullable As Boolean Implements IField.IsNullable
-            Get
-                Return m_nullable
-            End Get
-        End Property
-
-        Public ReadOnly Property Required As Boolean Implements IField.Required
-            Get
-                Return m_required OrElse m_type = esriFieldType.esriFieldTypeOID OrElse m_type = esriFieldType.esriFieldTypeGeometry
             End Get
         End Property
 
@@ -179,75 +137,33 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Set
         End Property
 
-        Public ReadOnly Property DefaultValue As Object Implements IField.DefaultValue
-            Get
-                Return m_default
-            End Get
-        End Property
-
-        Public WriteOnly Property Name_2 As String Implements IFieldEdit.Name_2
+        Public WriteOnly Property Name_2 As String
             Set(ByVal value As String)
                 m_name = value
             End Set
         End Property
 
-        Public WriteOnly Property AliasName_2 As String Implements IFieldEdit.AliasName_2
-            Set(ByVal value As String)
-                m_alias = value
-            End Set
-        End Property
-
-        Public WriteOnly Property Type_2 As esriFieldType Implements IFieldEdit.Type_2
+        Public WriteOnly Property Type_2 As esriFieldType
             Set(ByVal value As esriFieldType)
                 m_type = value
             End Set
         End Property
 
-        Public WriteOnly Property Length_2 As Integer Implements IFieldEdit.Length_2
+        Public WriteOnly Property Length_2 As Integer
             Set(ByVal value As Integer)
                 m_length = value
             End Set
         End Property
 
-        Public WriteOnly Property Precision_2 As Integer Implements IFieldEdit.Precision_2
-            Set(ByVal value As Integer)
-                m_precision = value
-            End Set
-        End Property
-
-        Public WriteOnly Property Scale_2 As Integer Implements IFieldEdit.Scale_2
+        Public WriteOnly Property Scale_2 As Integer
             Set(ByVal value As Integer)
                 m_scale = value
             End Set
         End Property
 
-        Public WriteOnly Property Editable_2 As Boolean Implements IFieldEdit.Editable_2
-            Set(ByVal value As Boolean)
-                m_editable = value
-            End Set
-        End Property
-
-        Public WriteOnly Property IsNullable_2 As Boolean Implements IFieldEdit.IsNullable_2
-            Set(ByVal value As Boolean)
-                m_nullable = value
-            End Set
-        End Property
-
-        Public WriteOnly Property Required_2 As Boolean Implements IFieldEdit.Required_2
-            Set(ByVal value As Boolean)
-                m_required = value
-            End Set
-        End Property
-
-        Public WriteOnly Property GeometryDef_2 As IGeometryDef Implements IFieldEdit.GeometryDef_2
+        Public WriteOnly Property GeometryDef_2 As IGeometryDef
             Set(ByVal value As IGeometryDef)
                 m_geometryDef = value
-            End Set
-        End Property
-
-        Public WriteOnly Property DefaultValue_2 As Object Implements IFieldEdit.DefaultValue_2
-            Set(ByVal value As Object)
-                m_default = value
             End Set
         End Property
 
@@ -262,16 +178,11 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property FieldCount As Integer
         ReadOnly Property Field(ByVal Index As Integer) As IField
         Function FindField(ByVal Name As String) As Integer
-        Function FindFieldByAliasName(ByVal Name As String) As Integer
     End Interface
 
     Public Interface IFieldsEdit
         Inherits IFields
-        WriteOnly Property FieldCount_2 As Integer
-        WriteOnly Property Field_2(ByVal Index As Integer) As IField
         Sub AddField(ByVal Field As IField)
-        Sub DeleteField(ByVal Field As IField)
-        Sub DeleteAllFields()
     End Interface
 
     Public Class Fields
@@ -295,35 +206,8 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return List.FindIndex(Function(f) String.Equals(f.Name, Name, StringComparison.OrdinalIgnoreCase))
         End Function
 
-        Public Function FindFieldByAliasName(ByVal Name As String) As Integer Implements IFields.FindFieldByAliasName
-            Return List.FindIndex(Function(f) String.Equals(f.AliasName, Name, StringComparison.OrdinalIgnoreCase))
-        End Function
-
-        Public WriteOnly Property FieldCount_2 As Integer Implements IFieldsEdit.FieldCount_2
-            Set(ByVal value As Integer)
-                Do While List.Count < value
-                    List.Add(Nothing)
-                Loop
-                If List.Count > value Then List.RemoveRange(value, List.Count - value)
-            End Set
-        End Property
-
-        Public WriteOnly Property Field_2(ByVal Index As Integer) As IField Implements IFieldsEdit.Field_2
-            Set(ByVal value As IField)
-                List(Index) = value
-            End Set
-        End Property
-
         Public Sub AddField(ByVal Field As IField) Implements IFieldsEdit.AddField
             List.Add(Field)
-        End Sub
-
-        Public Sub DeleteField(ByVal Field As IField) Implements IFieldsEdit.DeleteField
-            List.Remove(Field)
-        End Sub
-
-        Public Sub DeleteAllFields() Implements IFieldsEdit.DeleteAllFields
-            List.Clear()
         End Sub
 
         ''' <summary>A deep copy: each field is cloned.</summary>
@@ -341,9 +225,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property SpatialReference As ISpatialReference
         ReadOnly Property HasZ As Boolean
         ReadOnly Property HasM As Boolean
-        ReadOnly Property GridCount As Integer
-        ReadOnly Property GridSize(ByVal Index As Integer) As Double
-        ReadOnly Property AvgNumPoints As Integer
     End Interface
 
     Public Interface IGeometryDefEdit
@@ -352,13 +233,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Shadows Property SpatialReference As ISpatialReference
         Shadows Property HasZ As Boolean
         Shadows Property HasM As Boolean
-        WriteOnly Property GeometryType_2 As esriGeometryType
-        WriteOnly Property SpatialReference_2 As ISpatialReference
-        WriteOnly Property HasZ_2 As Boolean
-        WriteOnly Property HasM_2 As Boolean
-        WriteOnly Property GridCount_2 As Integer
-        WriteOnly Property GridSize_2(ByVal Index As Integer) As Double
-        WriteOnly Property AvgNumPoints_2 As Integer
     End Interface
 
     Public Class GeometryDef
@@ -404,66 +278,15 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Set
         End Property
 
-        Public ReadOnly Property GridCount As Integer Implements IGeometryDef.GridCount
-            Get
-                Return m_grids.Count
-            End Get
-        End Property
-
-        Public ReadOnly Property GridSize(ByVal Index As Integer) As Double Implements IGeometryDef.GridSize
-            Get
-                Return m_grids(Index)
-            End Get
-        End Property
-
-        Public ReadOnly Property AvgNumPoints As Integer Implements IGeometryDef.AvgNumPoints
-            Get
-                Return m_avg
-            End Get
-        End Property
-
-        Public WriteOnly Property GeometryType_2 As esriGeometryType Implements IGeometryDefEdit.GeometryType_2
+        Public WriteOnly Property GeometryType_2 As esriGeometryType
             Set(ByVal value As esriGeometryType)
                 m_type = value
             End Set
         End Property
 
-        Public WriteOnly Property SpatialReference_2 As ISpatialReference Implements IGeometryDefEdit.SpatialReference_2
+        Public WriteOnly Property SpatialReference_2 As ISpatialReference
             Set(ByVal value As ISpatialReference)
                 m_sr = value
-            End Set
-        End Property
-
-        Public WriteOnly Property HasZ_2 As Boolean Implements IGeometryDefEdit.HasZ_2
-            Set(ByVal value As Boolean)
-                m_hasZ = value
-            End Set
-        End Property
-
-        Public WriteOnly Property HasM_2 As Boolean Implements IGeometryDefEdit.HasM_2
-            Set(ByVal value As Boolean)
-                m_hasM = value
-            End Set
-        End Property
-
-        Public WriteOnly Property GridCount_2 As Integer Implements IGeometryDefEdit.GridCount_2
-            Set(ByVal value As Integer)
-                Do While m_grids.Count < value
-                    m_grids.Add(0)
-                Loop
-            End Set
-        End Property
-
-        Public WriteOnly Property GridSize_2(ByVal Index As Integer) As Double Implements IGeometryDefEdit.GridSize_2
-            Set(ByVal value As Double)
-                GridCount_2 = Index + 1
-                m_grids(Index) = value
-            End Set
-        End Property
-
-        Public WriteOnly Property AvgNumPoints_2 As Integer Implements IGeometryDefEdit.AvgNumPoints_2
-            Set(ByVal value As Integer)
-                m_avg = value
             End Set
         End Property
 
@@ -484,10 +307,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IRow
         Inherits IRowBuffer
         ReadOnly Property OID As Integer
-        ReadOnly Property HasOID As Boolean
-        ReadOnly Property Table As ITable
         Sub Store()
-        Sub Delete()
     End Interface
 
     Public Interface IObject
@@ -505,7 +325,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Property Shape As IGeometry
         ReadOnly Property ShapeCopy As IGeometry
         ReadOnly Property Extent As IEnvelope
-        ReadOnly Property FeatureType As esriFeatureType
     End Interface
 
     Public Class Feature
@@ -544,18 +363,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property HasOID As Boolean Implements IRow.HasOID
-            Get
-                Return True
-            End Get
-        End Property
-
-        Public ReadOnly Property Table As ITable Implements IRow.Table
-            Get
-                Return Owner
-            End Get
-        End Property
-
         Public ReadOnly Property [Class] As IObjectClass Implements IObject.Class
             Get
                 Return Owner
@@ -564,10 +371,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Public Sub Store() Implements IRow.Store
             Owner.StoreFeature(Me)
-        End Sub
-
-        Public Sub Delete() Implements IRow.Delete
-            Owner.DeleteFeature(Me)
         End Sub
 
         ''' <summary>What a kind of feature derives from its values before it is stored.</summary>
@@ -602,12 +405,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property FeatureType As esriFeatureType Implements IFeature.FeatureType
-            Get
-                Return Owner.FeatureType
-            End Get
-        End Property
-
         Friend Function Copy(ByVal owner As FeatureClass) As Feature
             Dim f = owner.NewFeature()
             f.m_oid = m_oid
@@ -620,9 +417,7 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IQueryFilter
         Property WhereClause As String
-        Property SubFields As String
         Property OutputSpatialReference(ByVal fieldName As String) As ISpatialReference
-        Sub AddField(ByVal subField As String)
     End Interface
 
     Public Interface ISpatialFilter
@@ -630,7 +425,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Property Geometry As IGeometry
         Property GeometryField As String
         Property SpatialRel As esriSpatialRelEnum
-        Property SpatialRelDescription As String
     End Interface
 
     Public Class QueryFilter
@@ -639,7 +433,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Private ReadOnly m_outSr As New Dictionary(Of String, ISpatialReference)(StringComparer.OrdinalIgnoreCase)
 
         Public Property WhereClause As String = "" Implements IQueryFilter.WhereClause
-        Public Property SubFields As String = "*" Implements IQueryFilter.SubFields
 
         Public Property OutputSpatialReference(ByVal fieldName As String) As ISpatialReference Implements IQueryFilter.OutputSpatialReference
             Get
@@ -651,10 +444,6 @@ Namespace ESRI.ArcGIS.Geodatabase
                 m_outSr(fieldName) = value
             End Set
         End Property
-
-        Public Sub AddField(ByVal subField As String) Implements IQueryFilter.AddField
-            If SubFields = "*" OrElse SubFields = "" Then SubFields = subField Else SubFields &= "," & subField
-        End Sub
     End Class
 
     Public Class SpatialFilter
@@ -664,7 +453,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Property Geometry As IGeometry Implements ISpatialFilter.Geometry
         Public Property GeometryField As String Implements ISpatialFilter.GeometryField
         Public Property SpatialRel As esriSpatialRelEnum = esriSpatialRelEnum.esriSpatialRelIntersects Implements ISpatialFilter.SpatialRel
-        Public Property SpatialRelDescription As String Implements ISpatialFilter.SpatialRelDescription
     End Class
 
     Public Class SpatialFilterClass
@@ -672,23 +460,11 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Class
 
     Public Interface ICursor
-        Function NextRow() As IRow
-        Function InsertRow(ByVal buffer As IRowBuffer) As Object
-        Sub UpdateRow(ByVal row As IRow)
-        Sub DeleteRow()
-        Sub Flush()
-        ReadOnly Property Fields As IFields
-        Function FindField(ByVal Name As String) As Integer
     End Interface
 
     Public Interface IFeatureCursor
         Function NextFeature() As IFeature
         Function InsertFeature(ByVal buffer As IFeatureBuffer) As Object
-        Sub UpdateFeature(ByVal feature As IFeature)
-        Sub DeleteFeature()
-        Sub Flush()
-        ReadOnly Property Fields As IFields
-        Function FindField(ByVal Name As String) As Integer
     End Interface
 
     ''' <summary>A cursor over a snapshot of features, or an insert cursor on a class.</summary>
@@ -720,42 +496,8 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return f
         End Function
 
-        Public Function NextRow() As IRow Implements ICursor.NextRow
-            Return NextFeature()
-        End Function
-
         Public Function InsertFeature(ByVal buffer As IFeatureBuffer) As Object Implements IFeatureCursor.InsertFeature
             Return m_class.InsertFrom(CType(buffer, IRowBuffer))
-        End Function
-
-        Public Function InsertRow(ByVal buffer As IRowBuffer) As Object Implements ICursor.InsertRow
-            Return m_class.InsertFrom(buffer)
-        End Function
-
-        Public Sub UpdateFeature(ByVal feature As IFeature) Implements IFeatureCursor.UpdateFeature
-            feature.Store()
-        End Sub
-
-        Public Sub UpdateRow(ByVal row As IRow) Implements ICursor.UpdateRow
-            row.Store()
-        End Sub
-
-        Public Sub DeleteFeature() Implements IFeatureCursor.DeleteFeature, ICursor.DeleteRow
-            m_items(m_pos - 1).Delete()
-        End Sub
-
-        Public Sub Flush() Implements IFeatureCursor.Flush, ICursor.Flush
-            m_class.Save()
-        End Sub
-
-        Public ReadOnly Property Fields As IFields Implements IFeatureCursor.Fields, ICursor.Fields
-            Get
-                Return m_class.m_fields
-            End Get
-        End Property
-
-        Public Function FindField(ByVal Name As String) As Integer Implements IFeatureCursor.FindField, ICursor.FindField
-            Return m_class.m_fields.FindField(Name)
         End Function
     End Class
 
@@ -763,16 +505,13 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IEnumIDs
         Function [Next]() As Integer
-        Sub Reset()
     End Interface
 
     Public Interface ISelectionSet
         ReadOnly Property Count As Integer
         ReadOnly Property IDs As IEnumIDs
-        ReadOnly Property Target As ITable
         Sub Add(ByVal OID As Integer)
         Sub Search(ByVal QueryFilter As IQueryFilter, ByVal Recycling As Boolean, ByRef Cursor As ICursor)
-        Function [Select](ByVal QueryFilter As IQueryFilter, ByVal selType As esriSelectionType, ByVal selOption As esriSelectionOption, ByVal selectionContainer As IWorkspace) As ISelectionSet
     End Interface
 
     Public Class SelectionSet
@@ -799,21 +538,11 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property Target As ITable Implements ISelectionSet.Target
-            Get
-                Return Owner
-            End Get
-        End Property
-
         Public Function NextID() As Integer Implements IEnumIDs.Next
             If m_pos >= OIDs.Count Then Return -1
             m_pos += 1
             Return OIDs(m_pos - 1)
         End Function
-
-        Public Sub Reset() Implements IEnumIDs.Reset
-            m_pos = 0
-        End Sub
 
         Public Sub Add(ByVal OID As Integer) Implements ISelectionSet.Add
             If Not OIDs.Contains(OID) Then OIDs.Add(OID)
@@ -822,43 +551,23 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Sub Search(ByVal QueryFilter As IQueryFilter, ByVal Recycling As Boolean, ByRef Cursor As ICursor) Implements ISelectionSet.Search
             Cursor = Owner.SearchWithin(QueryFilter, OIDs)
         End Sub
-
-        Public Function [Select](ByVal QueryFilter As IQueryFilter, ByVal selType As esriSelectionType, ByVal selOption As esriSelectionOption, ByVal selectionContainer As IWorkspace) As ISelectionSet Implements ISelectionSet.Select
-            Dim s As New SelectionSet(Owner)
-            For Each f In Owner.Matching(QueryFilter, OIDs)
-                s.Add(f.m_oid)
-            Next
-            Return s
-        End Function
     End Class
 
     ' ------------------------------------------------------------------ classes and datasets
 
     Public Interface IClass
         ReadOnly Property Fields As IFields
-        ReadOnly Property HasOID As Boolean
-        ReadOnly Property OIDFieldName As String
         Function FindField(ByVal Name As String) As Integer
-        Sub AddField(ByVal Field As IField)
-        Sub DeleteField(ByVal Field As IField)
     End Interface
 
     Public Interface IObjectClass
         Inherits IClass
         ReadOnly Property AliasName As String
-        ReadOnly Property ObjectClassID As Integer
         ReadOnly Property Extension As Object
     End Interface
 
     Public Interface ITable
         Inherits IClass
-        Function Search(ByVal QueryFilter As IQueryFilter, ByVal Recycling As Boolean) As ICursor
-        Function Insert(ByVal useBuffering As Boolean) As ICursor
-        Function CreateRow() As IRow
-        Function CreateRowBuffer() As IRowBuffer
-        Function GetRow(ByVal OID As Integer) As IRow
-        Function RowCount(ByVal QueryFilter As IQueryFilter) As Integer
-        Function [Select](ByVal QueryFilter As IQueryFilter, ByVal selType As esriSelectionType, ByVal selOption As esriSelectionOption, ByVal selectionContainer As IWorkspace) As ISelectionSet
     End Interface
 
     Public Interface IFeatureClass
@@ -867,33 +576,23 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property ShapeFieldName As String
         ReadOnly Property FeatureType As esriFeatureType
         ReadOnly Property FeatureDataset As IFeatureDataset
-        ReadOnly Property AreaField As IField
-        ReadOnly Property LengthField As IField
         ReadOnly Property FeatureClassID As Integer
         Function FeatureCount(ByVal QueryFilter As IQueryFilter) As Integer
         Function Search(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor
-        Function Update(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor
         Function Insert(ByVal useBuffering As Boolean) As IFeatureCursor
         Function CreateFeature() As IFeature
         Function CreateFeatureBuffer() As IFeatureBuffer
-        Function GetFeature(ByVal ID As Integer) As IFeature
         Function [Select](ByVal QueryFilter As IQueryFilter, ByVal selType As esriSelectionType, ByVal selOption As esriSelectionOption, ByVal selectionContainer As IWorkspace) As ISelectionSet
     End Interface
 
     Public Interface IDataset
         ReadOnly Property Name As String
         Property BrowseName As String
-        ReadOnly Property Category As String
-        ReadOnly Property Type As esriDatasetType
         ReadOnly Property Workspace As IWorkspace
         ReadOnly Property FullName As IName
         ReadOnly Property Subsets As IEnumDataset
-        ReadOnly Property PropertySet As IPropertySet
         Function CanDelete() As Boolean
         Sub Delete()
-        Function CanRename() As Boolean
-        Sub Rename(ByVal Name As String)
-        Function CanCopy() As Boolean
     End Interface
 
     Public Interface IGeoDataset
@@ -903,13 +602,9 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IDatasetName
         Property Name As String
-        ReadOnly Property Type As esriDatasetType
-        ReadOnly Property WorkspaceName As IWorkspaceName
     End Interface
 
     Public Interface IWorkspaceName
-        Property PathName As String
-        ReadOnly Property WorkspaceFactory As IWorkspaceFactory
     End Interface
 
     Public Interface IEnumDataset
@@ -919,7 +614,6 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IEnumDatasetName
         Function [Next]() As IDatasetName
-        Sub Reset()
     End Interface
 
     Public Class EnumDataset
@@ -971,18 +665,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             Set(ByVal value As String)
                 NameString = value
             End Set
-        End Property
-
-        Public ReadOnly Property Type As esriDatasetType Implements IDatasetName.Type
-            Get
-                Return m_type
-            End Get
-        End Property
-
-        Public ReadOnly Property WorkspaceName As IWorkspaceName Implements IDatasetName.WorkspaceName
-            Get
-                Return m_ws
-            End Get
         End Property
     End Class
 
@@ -1062,42 +744,9 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property HasOID As Boolean Implements IClass.HasOID
-            Get
-                Return OIDFieldName <> ""
-            End Get
-        End Property
-
-        Public ReadOnly Property OIDFieldName As String Implements IClass.OIDFieldName
-            Get
-                Dim f = m_fields.List.FirstOrDefault(Function(x) x.Type = esriFieldType.esriFieldTypeOID)
-                Return If(f Is Nothing, "", f.Name)
-            End Get
-        End Property
-
         Public Function FindField(ByVal Name As String) As Integer Implements IClass.FindField
             Return m_fields.FindField(Name)
         End Function
-
-        Public Sub AddField(ByVal Field As IField) Implements IClass.AddField
-            m_fields.List.Add(Field)
-            For Each r In Rows
-                r.Values = r.Values.Concat({CObj(DBNull.Value)}).ToArray()
-            Next
-            Save()
-        End Sub
-
-        Public Sub DeleteField(ByVal Field As IField) Implements IClass.DeleteField
-            Dim i = m_fields.FindField(Field.Name)
-            If i < 0 Then Return
-            m_fields.List.RemoveAt(i)
-            For Each r In Rows
-                Dim l = r.Values.ToList()
-                l.RemoveAt(i)
-                r.Values = l.ToArray()
-            Next
-            Save()
-        End Sub
 
         Public ReadOnly Property AliasName As String Implements IObjectClass.AliasName
             Get
@@ -1105,7 +754,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property ObjectClassID As Integer Implements IObjectClass.ObjectClassID, IFeatureClass.FeatureClassID
+        Public ReadOnly Property ObjectClassID As Integer Implements IFeatureClass.FeatureClassID
             Get
                 Return m_id
             End Get
@@ -1135,24 +784,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public ReadOnly Property FeatureDataset As IFeatureDataset Implements IFeatureClass.FeatureDataset
             Get
                 Return m_dataset
-            End Get
-        End Property
-
-        Public ReadOnly Property AreaField As IField Implements IFeatureClass.AreaField
-            Get
-                Return Nothing
-            End Get
-        End Property
-
-        Public ReadOnly Property LengthField As IField Implements IFeatureClass.LengthField
-            Get
-                Return Nothing
-            End Get
-        End Property
-
-        Public ReadOnly Property FeatureClassID As Integer
-            Get
-                Return m_id
             End Get
         End Property
 
@@ -1202,23 +833,15 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return New FeatureCursor(Me, Matching(filter, within), outSr)
         End Function
 
-        Public Function FeatureCount(ByVal QueryFilter As IQueryFilter) As Integer Implements IFeatureClass.FeatureCount, ITable.RowCount
+        Public Function FeatureCount(ByVal QueryFilter As IQueryFilter) As Integer Implements IFeatureClass.FeatureCount
             Return Matching(QueryFilter).Count
         End Function
 
-        Public Function Search(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor Implements IFeatureClass.Search, IFeatureClass.Update
+        Public Function Search(ByVal filter As IQueryFilter, ByVal Recycling As Boolean) As IFeatureCursor Implements IFeatureClass.Search
             Return SearchWithin(filter, Nothing)
         End Function
 
-        Public Function SearchRows(ByVal QueryFilter As IQueryFilter, ByVal Recycling As Boolean) As ICursor Implements ITable.Search
-            Return SearchWithin(QueryFilter, Nothing)
-        End Function
-
         Public Function Insert(ByVal useBuffering As Boolean) As IFeatureCursor Implements IFeatureClass.Insert
-            Return New FeatureCursor(Me, Nothing, Nothing)
-        End Function
-
-        Public Function InsertRows(ByVal useBuffering As Boolean) As ICursor Implements ITable.Insert
             Return New FeatureCursor(Me, Nothing, Nothing)
         End Function
 
@@ -1226,29 +849,11 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return NewFeature()
         End Function
 
-        Public Function CreateRow() As IRow Implements ITable.CreateRow
-            Return NewFeature()
-        End Function
-
         Public Function CreateFeatureBuffer() As IFeatureBuffer Implements IFeatureClass.CreateFeatureBuffer
             Return NewFeature()
         End Function
 
-        Public Function CreateRowBuffer() As IRowBuffer Implements ITable.CreateRowBuffer
-            Return NewFeature()
-        End Function
-
-        Public Function GetFeature(ByVal ID As Integer) As IFeature Implements IFeatureClass.GetFeature
-            Dim f = Rows.FirstOrDefault(Function(r) r.m_oid = ID)
-            If f Is Nothing Then Throw New System.Runtime.InteropServices.COMException("A requested row object could not be located.")
-            Return f
-        End Function
-
-        Public Function GetRow(ByVal OID As Integer) As IRow Implements ITable.GetRow
-            Return GetFeature(OID)
-        End Function
-
-        Public Function [Select](ByVal QueryFilter As IQueryFilter, ByVal selType As esriSelectionType, ByVal selOption As esriSelectionOption, ByVal selectionContainer As IWorkspace) As ISelectionSet Implements IFeatureClass.Select, ITable.Select
+        Public Function [Select](ByVal QueryFilter As IQueryFilter, ByVal selType As esriSelectionType, ByVal selOption As esriSelectionOption, ByVal selectionContainer As IWorkspace) As ISelectionSet Implements IFeatureClass.Select
             Dim s As New SelectionSet(Me)
             If selOption = esriSelectionOption.esriSelectionOptionEmpty Then Return s
             For Each f In Matching(QueryFilter)
@@ -1285,11 +890,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             Save()
         End Sub
 
-        Friend Sub DeleteFeature(ByVal f As Feature)
-            Rows.Remove(f)
-            Save()
-        End Sub
-
         ''' <summary>Hands the class to its workspace to be written.</summary>
         Friend Sub Save()
             If m_workspace IsNot Nothing Then m_workspace.SaveClass(Me)
@@ -1310,14 +910,7 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Set
         End Property
 
-        Public ReadOnly Property Category As String Implements IDataset.Category
-            Get
-                If m_workspace Is Nothing Then Return ""
-                Return m_workspace.CategoryOf(Me)
-            End Get
-        End Property
-
-        Public ReadOnly Property Type As esriDatasetType Implements IDataset.Type
+        Public ReadOnly Property Type As esriDatasetType
             Get
                 Return If(ShapeIndex >= 0, esriDatasetType.esriDTFeatureClass, esriDatasetType.esriDTTable)
             End Get
@@ -1341,12 +934,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property PropertySet As IPropertySet Implements IDataset.PropertySet
-            Get
-                Return New PropertySet()
-            End Get
-        End Property
-
         Public Function CanDelete() As Boolean Implements IDataset.CanDelete
             Return m_workspace IsNot Nothing
         End Function
@@ -1354,18 +941,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Sub Delete() Implements IDataset.Delete
             m_workspace.DeleteClass(Me)
         End Sub
-
-        Public Function CanRename() As Boolean Implements IDataset.CanRename
-            Return False
-        End Function
-
-        Public Sub Rename(ByVal Name As String) Implements IDataset.Rename
-            Throw New NotSupportedException("Rename")
-        End Sub
-
-        Public Function CanCopy() As Boolean Implements IDataset.CanCopy
-            Return False
-        End Function
 
         ' ---- geo dataset
         Public ReadOnly Property Extent As IEnvelope Implements IGeoDataset.Extent
@@ -1429,14 +1004,8 @@ Namespace ESRI.ArcGIS.Geodatabase
 
     Public Interface IWorkspace
         ReadOnly Property PathName As String
-        ReadOnly Property Type As esriWorkspaceType
-        ReadOnly Property WorkspaceFactory As IWorkspaceFactory
-        ReadOnly Property ConnectionProperties As IPropertySet
         ReadOnly Property DatasetNames(ByVal DatasetType As esriDatasetType) As IEnumDatasetName
         ReadOnly Property Datasets(ByVal DatasetType As esriDatasetType) As IEnumDataset
-        Function IsDirectory() As Boolean
-        Function Exists() As Boolean
-        Sub ExecuteSQL(ByVal sqlStmt As String)
     End Interface
 
     Public Interface IFeatureWorkspace
@@ -1444,7 +1013,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function OpenTable(ByVal Name As String) As ITable
         Function OpenFeatureDataset(ByVal Name As String) As IFeatureDataset
         Function CreateFeatureClass(ByVal Name As String, ByVal Fields As IFields, ByVal CLSID As UID, ByVal EXTCLSID As UID, ByVal FeatureType As esriFeatureType, ByVal ShapeFieldName As String, ByVal ConfigKeyword As String) As IFeatureClass
-        Function CreateTable(ByVal Name As String, ByVal Fields As IFields, ByVal CLSID As UID, ByVal EXTCLSID As UID, ByVal ConfigKeyword As String) As ITable
         Function CreateFeatureDataset(ByVal Name As String, ByVal SpatialReference As ISpatialReference) As IFeatureDataset
     End Interface
 
@@ -1452,7 +1020,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Function OpenFromFile(ByVal fileName As String, ByVal hWnd As Integer) As IWorkspace
         Function Open(ByVal ConnectionProperties As IPropertySet, ByVal hWnd As Integer) As IWorkspace
         Function Create(ByVal parentDirectory As String, ByVal Name As String, ByVal ConnectionProperties As IPropertySet, ByVal hWnd As Integer) As IWorkspaceName
-        Function IsWorkspace(ByVal fileName As String) As Boolean
     End Interface
 
     Public Interface IFeatureDataset
@@ -1495,36 +1062,16 @@ Namespace ESRI.ArcGIS.Geodatabase
         Friend MustOverride Sub SaveClass(ByVal cls As FeatureClass)
         Friend MustOverride Sub DeleteClass(ByVal cls As FeatureClass)
 
-        Friend Overridable Function CategoryOf(ByVal cls As FeatureClass) As String
-            Return ""
-        End Function
-
         Protected Overridable Function FindClass(ByVal name As String) As FeatureClass
             Return Classes().FirstOrDefault(Function(c) String.Equals(c.m_name, name, StringComparison.OrdinalIgnoreCase))
         End Function
 
-        Public Property PathName As String Implements IWorkspace.PathName, IWorkspaceName.PathName
+        Public Property PathName As String Implements IWorkspace.PathName
             Get
                 Return m_path
             End Get
             Set(ByVal value As String)
             End Set
-        End Property
-
-        Public MustOverride ReadOnly Property Type As esriWorkspaceType Implements IWorkspace.Type
-
-        Public ReadOnly Property WorkspaceFactory As IWorkspaceFactory Implements IWorkspace.WorkspaceFactory, IWorkspaceName.WorkspaceFactory
-            Get
-                Return m_factory
-            End Get
-        End Property
-
-        Public Overridable ReadOnly Property ConnectionProperties As IPropertySet Implements IWorkspace.ConnectionProperties
-            Get
-                Dim p As New PropertySet()
-                p.SetProperty("DATABASE", m_path)
-                Return p
-            End Get
         End Property
 
         Public ReadOnly Property DatasetNames(ByVal DatasetType As esriDatasetType) As IEnumDatasetName Implements IWorkspace.DatasetNames
@@ -1538,18 +1085,6 @@ Namespace ESRI.ArcGIS.Geodatabase
                 Return New EnumDataset(Classes().Where(Function(c) DatasetType = esriDatasetType.esriDTAny OrElse c.Type = DatasetType).Cast(Of IDataset)())
             End Get
         End Property
-
-        Public Function IsDirectory() As Boolean Implements IWorkspace.IsDirectory
-            Return System.IO.Directory.Exists(m_path)
-        End Function
-
-        Public Function Exists() As Boolean Implements IWorkspace.Exists
-            Return System.IO.Directory.Exists(m_path) OrElse System.IO.File.Exists(m_path)
-        End Function
-
-        Public Sub ExecuteSQL(ByVal sqlStmt As String) Implements IWorkspace.ExecuteSQL
-            Throw New NotSupportedException("ExecuteSQL")
-        End Sub
 
         Public Function OpenFeatureClass(ByVal Name As String) As IFeatureClass Implements IFeatureWorkspace.OpenFeatureClass
             Dim c = FindClass(Name)
@@ -1577,10 +1112,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             Return AddClass(cls)
         End Function
 
-        Public Function CreateTable(ByVal Name As String, ByVal Fields As IFields, ByVal CLSID As UID, ByVal EXTCLSID As UID, ByVal ConfigKeyword As String) As ITable Implements IFeatureWorkspace.CreateTable
-            Return CreateClassIn(Name, Fields, esriFeatureType.esriFTSimple, Nothing)
-        End Function
-
         Public Overridable Function CreateFeatureDataset(ByVal Name As String, ByVal SpatialReference As ISpatialReference) As IFeatureDataset Implements IFeatureWorkspace.CreateFeatureDataset
             Throw New NotSupportedException("This workspace holds no feature datasets.")
         End Function
@@ -1598,18 +1129,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
             Set(ByVal value As String)
             End Set
-        End Property
-
-        Public ReadOnly Property Category As String Implements IDataset.Category
-            Get
-                Return ""
-            End Get
-        End Property
-
-        Private ReadOnly Property DatasetType As esriDatasetType Implements IDataset.Type
-            Get
-                Return esriDatasetType.esriDTContainer
-            End Get
         End Property
 
         Public ReadOnly Property Workspace As IWorkspace Implements IDataset.Workspace
@@ -1630,12 +1149,6 @@ Namespace ESRI.ArcGIS.Geodatabase
             End Get
         End Property
 
-        Public ReadOnly Property PropertySet As IPropertySet Implements IDataset.PropertySet
-            Get
-                Return ConnectionProperties
-            End Get
-        End Property
-
         Public Function CanDelete() As Boolean Implements IDataset.CanDelete
             Return False
         End Function
@@ -1643,18 +1156,6 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Sub Delete() Implements IDataset.Delete
             Throw New NotSupportedException("Delete")
         End Sub
-
-        Public Function CanRename() As Boolean Implements IDataset.CanRename
-            Return False
-        End Function
-
-        Public Sub Rename(ByVal Name As String) Implements IDataset.Rename
-            Throw New NotSupportedException("Rename")
-        End Sub
-
-        Public Function CanCopy() As Boolean Implements IDataset.CanCopy
-            Return False
-        End Function
     End Class
 
 End Namespace
