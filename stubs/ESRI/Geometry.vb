@@ -32,20 +32,13 @@ Namespace ESRI.ArcGIS.Geometry
         esriGeometryNoDimension = 0
     End Enum
 
-    Public Enum esriSegmentExtension
-        esriNoExtension = 0
-    End Enum
-
     Public Interface IGeometry
         ReadOnly Property GeometryType As esriGeometryType
         ReadOnly Property Dimension As esriGeometryDimension
         ReadOnly Property Envelope As IEnvelope
         ReadOnly Property IsEmpty As Boolean
         Property SpatialReference As ISpatialReference
-        Sub SetEmpty()
         Sub Project(ByVal newReferenceSystem As ISpatialReference)
-        Sub QueryEnvelope(ByVal outEnvelope As IEnvelope)
-        Sub SnapToSpatialReference()
     End Interface
 
     Public Interface IPoint
@@ -53,9 +46,7 @@ Namespace ESRI.ArcGIS.Geometry
         Property X As Double
         Property Y As Double
         Property Z As Double
-        Property M As Double
         Sub PutCoords(ByVal X As Double, ByVal Y As Double)
-        Sub QueryCoords(ByRef X As Double, ByRef Y As Double)
     End Interface
 
     Public Interface IEnvelope
@@ -71,21 +62,13 @@ Namespace ESRI.ArcGIS.Geometry
         Property LowerRight As IPoint
         Property UpperLeft As IPoint
         Sub PutCoords(ByVal XMin As Double, ByVal YMin As Double, ByVal XMax As Double, ByVal YMax As Double)
-        Sub QueryCoords(ByRef XMin As Double, ByRef YMin As Double, ByRef XMax As Double, ByRef YMax As Double)
-        Sub Expand(ByVal dx As Double, ByVal dy As Double, ByVal asRatio As Boolean)
         Sub Union(ByVal inEnvelope As IEnvelope)
-        Sub Intersect(ByVal inEnvelope As IEnvelope)
-        Sub CenterAt(ByVal p As IPoint)
-        Sub Offset(ByVal X As Double, ByVal Y As Double)
     End Interface
 
     Public Interface IPointCollection
         ReadOnly Property PointCount As Integer
         ReadOnly Property Point(ByVal i As Integer) As IPoint
         Sub AddPoint(ByVal inPoint As IPoint, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
-        Sub UpdatePoint(ByVal i As Integer, ByVal p As IPoint)
-        Sub QueryPoint(ByVal i As Integer, ByVal outPoint As IPoint)
-        Sub RemovePoints(ByVal i As Integer, ByVal count As Integer)
         ReadOnly Property EnumVertices As IEnumVertex
     End Interface
 
@@ -107,29 +90,15 @@ Namespace ESRI.ArcGIS.Geometry
         Inherits IGeometry
         Property FromPoint As IPoint
         Property ToPoint As IPoint
-        ReadOnly Property Length As Double
-        ReadOnly Property IsClosed As Boolean
-        Sub QueryFromPoint(ByVal p As IPoint)
-        Sub QueryToPoint(ByVal p As IPoint)
-    End Interface
-
-    Public Interface ILine
-        Inherits ISegment
-        Sub PutCoords(ByVal fromPoint As IPoint, ByVal toPoint As IPoint)
     End Interface
 
     Public Interface ICircularArc
         Inherits ISegment
         Property CenterPoint As IPoint
         Property Radius As Double
-        Sub PutCoordsByAngle(ByVal cp As IPoint, ByVal fromAngle As Double, ByVal centralAngle As Double, ByVal arcRadius As Double)
         ReadOnly Property FromAngle As Double
         ReadOnly Property ToAngle As Double
         ReadOnly Property IsCounterClockwise As Boolean
-    End Interface
-
-    Public Interface IConstructCircularArc
-        Sub ConstructCircle(ByVal cp As IPoint, ByVal radius As Double, ByVal isCCW As Boolean)
     End Interface
 
     Public Interface ISegmentCollection
@@ -137,7 +106,6 @@ Namespace ESRI.ArcGIS.Geometry
         ReadOnly Property Segment(ByVal i As Integer) As ISegment
         Sub AddSegment(ByVal inSegment As ISegment, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
         Sub SetCircle(ByVal cp As IPoint, ByVal circleRadius As Double)
-        Sub SetRectangle(ByVal inEnvelope As IEnvelope)
         Sub AddSegmentCollection(ByVal segments As ISegmentCollection)
     End Interface
 
@@ -145,15 +113,11 @@ Namespace ESRI.ArcGIS.Geometry
         ReadOnly Property GeometryCount As Integer
         ReadOnly Property Geometry(ByVal i As Integer) As IGeometry
         Sub AddGeometry(ByVal inGeometry As IGeometry, Optional ByRef before As Object = Nothing, Optional ByRef after As Object = Nothing)
-        Sub RemoveGeometries(ByVal i As Integer, ByVal count As Integer)
-        Sub GeometriesChanged()
         Sub AddGeometries(ByVal Count As Integer, ByRef newGeometries As IGeometry)
     End Interface
 
     Public Interface IPolycurve
         Inherits ICurve
-        Sub Generalize(ByVal maxAllowableOffset As Double)
-        Sub Densify(ByVal maxSegmentLength As Double, ByVal maxDeviation As Double)
     End Interface
 
     Public Interface IPolycurve2
@@ -168,18 +132,15 @@ Namespace ESRI.ArcGIS.Geometry
     Public Interface IRing
         Inherits IPath
         Sub Close()
-        ReadOnly Property IsExterior As Boolean
     End Interface
 
     Public Interface IPolyline
         Inherits IPolycurve
-        Sub SimplifyNetwork()
     End Interface
 
     Public Interface IPolygon
         Inherits IPolycurve
         Sub Close()
-        Sub SimplifyPreserveFromTo()
         ReadOnly Property ExteriorRingCount As Integer
     End Interface
 
@@ -190,34 +151,20 @@ Namespace ESRI.ArcGIS.Geometry
         ReadOnly Property InteriorRingBag(ByVal exteriorRing As IRing) As IGeometryBag
     End Interface
 
-    Public Interface IMultipoint
-        Inherits IGeometry
-    End Interface
-
     Public Interface IArea
         ReadOnly Property Area As Double
         ReadOnly Property Centroid As IPoint
-        ReadOnly Property LabelPoint As IPoint
     End Interface
 
     Public Interface ITopologicalOperator
-        ReadOnly Property IsKnownSimple As Boolean
-        ReadOnly Property IsSimple As Boolean
-        ReadOnly Property Boundary As IGeometry
         Function Buffer(ByVal distance As Double) As IGeometry
         Function Intersect(ByVal other As IGeometry, ByVal resultDimension As esriGeometryDimension) As IGeometry
         Function Union(ByVal other As IGeometry) As IGeometry
-        Function Difference(ByVal other As IGeometry) As IGeometry
-        Function SymmetricDifference(ByVal other As IGeometry) As IGeometry
-        Function ConvexHull() As IGeometry
         Sub Simplify()
-        Sub Clip(ByVal clipperEnvelope As IEnvelope)
-        Sub ConstructUnion(ByVal geometries As IEnumGeometry)
     End Interface
 
     Public Interface ITopologicalOperator2
         Inherits ITopologicalOperator
-        Property IsKnownSimple_2 As Boolean
         Shadows Property IsKnownSimple As Boolean
     End Interface
 
@@ -227,22 +174,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Interface IRelationalOperator
         Function Contains(ByVal other As IGeometry) As Boolean
-        Function Within(ByVal other As IGeometry) As Boolean
         Function Touches(ByVal other As IGeometry) As Boolean
-        Function Crosses(ByVal other As IGeometry) As Boolean
-        Function Overlaps(ByVal other As IGeometry) As Boolean
-        Function Disjoint(ByVal other As IGeometry) As Boolean
-        Function Equals(ByVal other As IGeometry) As Boolean
-    End Interface
-
-    Public Interface IProximityOperator
-        Function ReturnDistance(ByVal other As IGeometry) As Double
-    End Interface
-
-    Public Interface IEnumGeometry
-        Sub Reset()
-        Function [Next]() As IGeometry
-        ReadOnly Property Count As Integer
     End Interface
 
     Public Interface IGeometryBag
@@ -306,10 +238,6 @@ Namespace ESRI.ArcGIS.Geometry
             Return result
         End Function
 
-        Public Function DimensionOf(ByVal g As IGeometry) As esriGeometryDimension
-            Return g.Dimension
-        End Function
-
         Private Function RingOf(ByVal ls As NTS.LineString, ByVal exterior As Boolean) As Ring
             Dim cs = ls.Coordinates
             ' ESRI keeps exterior rings clockwise and holes counter-clockwise.
@@ -335,14 +263,14 @@ Namespace ESRI.ArcGIS.Geometry
 
     ''' <summary>What every stand-in geometry shares: spatial reference, projection and the NTS operators.</summary>
     Public MustInherit Class GeometryBase
-        Implements IGeometry, IClone, ITopologicalOperator3, IRelationalOperator, IProximityOperator
+        Implements IGeometry, IClone, ITopologicalOperator3, IRelationalOperator
 
         Protected m_sr As ISpatialReference
 
         Public MustOverride ReadOnly Property GeometryType As esriGeometryType Implements IGeometry.GeometryType
         Public MustOverride ReadOnly Property Dimension As esriGeometryDimension Implements IGeometry.Dimension
         Public MustOverride ReadOnly Property IsEmpty As Boolean Implements IGeometry.IsEmpty
-        Public MustOverride Sub SetEmpty() Implements IGeometry.SetEmpty
+        Public MustOverride Sub SetEmpty()
         Friend MustOverride Function ToNtsGeometry() As NTS.Geometry
         ''' <summary>Every vertex of the geometry, for projection and envelopes.</summary>
         Friend MustOverride Function Vertices() As IEnumerable(Of Point)
@@ -368,12 +296,6 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        Public Sub QueryEnvelope(ByVal outEnvelope As IEnvelope) Implements IGeometry.QueryEnvelope
-            Dim e = Envelope
-            outEnvelope.PutCoords(e.XMin, e.YMin, e.XMax, e.YMax)
-            outEnvelope.SpatialReference = m_sr
-        End Sub
-
         Public Overridable Sub Project(ByVal newReferenceSystem As ISpatialReference) Implements IGeometry.Project
             If newReferenceSystem Is Nothing Then Return
             If m_sr IsNot Nothing AndAlso Not SpatialReferenceBase.SameSystem(m_sr, newReferenceSystem) Then
@@ -392,9 +314,6 @@ Namespace ESRI.ArcGIS.Geometry
         Protected Overridable Sub AfterProject(ByVal tr As ICoordinateTransformation)
         End Sub
 
-        Public Sub SnapToSpatialReference() Implements IGeometry.SnapToSpatialReference
-        End Sub
-
         Public Function Clone() As IClone Implements IClone.Clone
             Dim c = CloneCore()
             c.m_sr = m_sr
@@ -405,32 +324,12 @@ Namespace ESRI.ArcGIS.Geometry
             Return FromNts(g, dimension, m_sr)
         End Function
 
-        Public Property IsKnownSimple As Boolean Implements ITopologicalOperator.IsKnownSimple, ITopologicalOperator2.IsKnownSimple
+        Public Property IsKnownSimple As Boolean Implements ITopologicalOperator2.IsKnownSimple
             Get
                 Return True
             End Get
             Set(ByVal value As Boolean)
             End Set
-        End Property
-
-        Public Property IsKnownSimple_2 As Boolean Implements ITopologicalOperator2.IsKnownSimple_2
-            Get
-                Return True
-            End Get
-            Set(ByVal value As Boolean)
-            End Set
-        End Property
-
-        Public ReadOnly Property IsSimple As Boolean Implements ITopologicalOperator.IsSimple
-            Get
-                Return ToNtsGeometry().IsValid
-            End Get
-        End Property
-
-        Public ReadOnly Property Boundary As IGeometry Implements ITopologicalOperator.Boundary
-            Get
-                Return Wrap(ToNtsGeometry().Boundary, CType(Math.Max(1, CInt(Dimension) \ 2), esriGeometryDimension))
-            End Get
         End Property
 
         Public Function Buffer(ByVal distance As Double) As IGeometry Implements ITopologicalOperator.Buffer
@@ -445,34 +344,7 @@ Namespace ESRI.ArcGIS.Geometry
             Return Wrap(ToNtsGeometry().Union(ToNts(other)), Dimension)
         End Function
 
-        Public Function Difference(ByVal other As IGeometry) As IGeometry Implements ITopologicalOperator.Difference
-            Return Wrap(ToNtsGeometry().Difference(ToNts(other)), Dimension)
-        End Function
-
-        Public Function SymmetricDifference(ByVal other As IGeometry) As IGeometry Implements ITopologicalOperator.SymmetricDifference
-            Return Wrap(ToNtsGeometry().SymmetricDifference(ToNts(other)), Dimension)
-        End Function
-
-        Public Function ConvexHull() As IGeometry Implements ITopologicalOperator.ConvexHull
-            Return Wrap(ToNtsGeometry().ConvexHull(), esriGeometryDimension.esriGeometry2Dimension)
-        End Function
-
         Public Overridable Sub Simplify() Implements ITopologicalOperator.Simplify
-        End Sub
-
-        Public Sub Clip(ByVal clipperEnvelope As IEnvelope) Implements ITopologicalOperator.Clip
-            ReplaceWith(CType(Intersect(clipperEnvelope, Dimension), GeometryBase))
-        End Sub
-
-        Public Sub ConstructUnion(ByVal geometries As IEnumGeometry) Implements ITopologicalOperator.ConstructUnion
-            Dim g = ToNtsGeometry()
-            geometries.Reset()
-            Dim item = geometries.Next()
-            Do While item IsNot Nothing
-                g = g.Union(ToNts(item))
-                item = geometries.Next()
-            Loop
-            ReplaceWith(CType(Wrap(g, Dimension), GeometryBase))
         End Sub
 
         ''' <summary>Takes over the content of another geometry of the same kind.</summary>
@@ -484,32 +356,8 @@ Namespace ESRI.ArcGIS.Geometry
             Return ToNtsGeometry().Contains(ToNts(other))
         End Function
 
-        Public Function Within(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Within
-            Return ToNtsGeometry().Within(ToNts(other))
-        End Function
-
         Public Function Touches(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Touches
             Return ToNtsGeometry().Touches(ToNts(other))
-        End Function
-
-        Public Function Crosses(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Crosses
-            Return ToNtsGeometry().Crosses(ToNts(other))
-        End Function
-
-        Public Function Overlaps(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Overlaps
-            Return ToNtsGeometry().Overlaps(ToNts(other))
-        End Function
-
-        Public Function Disjoint(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Disjoint
-            Return ToNtsGeometry().Disjoint(ToNts(other))
-        End Function
-
-        Public Function EqualsGeometry(ByVal other As IGeometry) As Boolean Implements IRelationalOperator.Equals
-            Return ToNtsGeometry().EqualsTopologically(ToNts(other))
-        End Function
-
-        Public Function ReturnDistance(ByVal other As IGeometry) As Double Implements IProximityOperator.ReturnDistance
-            Return ToNtsGeometry().Distance(ToNts(other))
         End Function
     End Class
 
@@ -549,14 +397,10 @@ Namespace ESRI.ArcGIS.Geometry
         End Property
 
         Public Property Z As Double Implements IPoint.Z
-        Public Property M As Double Implements IPoint.M
+        Public Property M As Double
 
         Public Sub PutCoords(ByVal X As Double, ByVal Y As Double) Implements IPoint.PutCoords
             m_x = X : m_y = Y
-        End Sub
-
-        Public Sub QueryCoords(ByRef X As Double, ByRef Y As Double) Implements IPoint.QueryCoords
-            X = m_x : Y = m_y
         End Sub
 
         Public Overrides ReadOnly Property GeometryType As esriGeometryType
@@ -594,11 +438,6 @@ Namespace ESRI.ArcGIS.Geometry
         Protected Overrides Function CloneCore() As GeometryBase
             Return New Point(m_x, m_y) With {.Z = Z, .M = M}
         End Function
-
-        Protected Overrides Sub ReplaceWith(ByVal other As GeometryBase)
-            Dim p = TryCast(other, Point)
-            If p Is Nothing Then SetEmpty() Else SetXY(p.X, p.Y)
-        End Sub
     End Class
 
     Public Class Envelope
@@ -718,37 +557,10 @@ Namespace ESRI.ArcGIS.Geometry
             m_ymin = Math.Min(YMin, YMax) : m_ymax = Math.Max(YMin, YMax)
         End Sub
 
-        Public Sub QueryCoords(ByRef XMin As Double, ByRef YMin As Double, ByRef XMax As Double, ByRef YMax As Double) Implements IEnvelope.QueryCoords
-            XMin = m_xmin : YMin = m_ymin : XMax = m_xmax : YMax = m_ymax
-        End Sub
-
-        Public Sub Expand(ByVal dx As Double, ByVal dy As Double, ByVal asRatio As Boolean) Implements IEnvelope.Expand
-            Dim w = Width, h = Height
-            If asRatio Then
-                dx = (w * dx - w) / 2 : dy = (h * dy - h) / 2
-            End If
-            m_xmin -= dx : m_xmax += dx : m_ymin -= dy : m_ymax += dy
-        End Sub
-
         Public Sub UnionEnvelope(ByVal inEnvelope As IEnvelope) Implements IEnvelope.Union
             If inEnvelope Is Nothing OrElse inEnvelope.IsEmpty Then Return
             Include(inEnvelope.XMin, inEnvelope.YMin)
             Include(inEnvelope.XMax, inEnvelope.YMax)
-        End Sub
-
-        Public Sub IntersectEnvelope(ByVal inEnvelope As IEnvelope) Implements IEnvelope.Intersect
-            m_xmin = Math.Max(m_xmin, inEnvelope.XMin) : m_ymin = Math.Max(m_ymin, inEnvelope.YMin)
-            m_xmax = Math.Min(m_xmax, inEnvelope.XMax) : m_ymax = Math.Min(m_ymax, inEnvelope.YMax)
-            If m_xmin > m_xmax OrElse m_ymin > m_ymax Then SetEmpty()
-        End Sub
-
-        Public Sub CenterAt(ByVal p As IPoint) Implements IEnvelope.CenterAt
-            Dim w = Width, h = Height
-            PutCoords(p.X - w / 2, p.Y - h / 2, p.X + w / 2, p.Y + h / 2)
-        End Sub
-
-        Public Sub Offset(ByVal X As Double, ByVal Y As Double) Implements IEnvelope.Offset
-            m_xmin += X : m_xmax += X : m_ymin += Y : m_ymax += Y
         End Sub
 
         Public ReadOnly Property Area As Double Implements IArea.Area
@@ -760,12 +572,6 @@ Namespace ESRI.ArcGIS.Geometry
         Public ReadOnly Property Centroid As IPoint Implements IArea.Centroid
             Get
                 Return Corner((m_xmin + m_xmax) / 2, (m_ymin + m_ymax) / 2)
-            End Get
-        End Property
-
-        Public ReadOnly Property LabelPoint As IPoint Implements IArea.LabelPoint
-            Get
-                Return Centroid
             End Get
         End Property
 
@@ -825,11 +631,6 @@ Namespace ESRI.ArcGIS.Geometry
             e.m_xmin = m_xmin : e.m_ymin = m_ymin : e.m_xmax = m_xmax : e.m_ymax = m_ymax
             Return e
         End Function
-
-        Protected Overrides Sub ReplaceWith(ByVal other As GeometryBase)
-            Dim e = other.Envelope
-            If e.IsEmpty Then SetEmpty() Else PutCoords(e.XMin, e.YMin, e.XMax, e.YMax)
-        End Sub
     End Class
 
     Public Class EnvelopeClass
@@ -859,26 +660,6 @@ Namespace ESRI.ArcGIS.Geometry
             Set(ByVal value As IPoint)
                 m_to = New Point(value.X, value.Y)
             End Set
-        End Property
-
-        Public Sub QueryFromPoint(ByVal p As IPoint) Implements ICurve.QueryFromPoint
-            p.PutCoords(m_from.X, m_from.Y)
-        End Sub
-
-        Public Sub QueryToPoint(ByVal p As IPoint) Implements ICurve.QueryToPoint
-            p.PutCoords(m_to.X, m_to.Y)
-        End Sub
-
-        Public ReadOnly Property Length As Double Implements ICurve.Length
-            Get
-                Return ToNtsGeometry().Length
-            End Get
-        End Property
-
-        Public ReadOnly Property IsClosed As Boolean Implements ICurve.IsClosed
-            Get
-                Return m_from.X = m_to.X AndAlso m_from.Y = m_to.Y
-            End Get
         End Property
 
         Public Overrides ReadOnly Property Dimension As esriGeometryDimension
@@ -913,9 +694,8 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class Line
         Inherits SegmentBase
-        Implements ILine
 
-        Public Sub PutCoords(ByVal fromPoint As IPoint, ByVal toPoint As IPoint) Implements ILine.PutCoords
+        Public Sub PutCoords(ByVal fromPoint As IPoint, ByVal toPoint As IPoint)
             m_from = New Point(fromPoint.X, fromPoint.Y)
             m_to = New Point(toPoint.X, toPoint.Y)
         End Sub
@@ -939,7 +719,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class CircularArc
         Inherits SegmentBase
-        Implements ICircularArc, IConstructCircularArc
+        Implements ICircularArc
 
         Private m_center As New Point()
         Private m_fromAngle As Double, m_centralAngle As Double, m_radius As Double
@@ -962,7 +742,7 @@ Namespace ESRI.ArcGIS.Geometry
             End Set
         End Property
 
-        Public Sub PutCoordsByAngle(ByVal cp As IPoint, ByVal fromAngle As Double, ByVal centralAngle As Double, ByVal arcRadius As Double) Implements ICircularArc.PutCoordsByAngle
+        Public Sub PutCoordsByAngle(ByVal cp As IPoint, ByVal fromAngle As Double, ByVal centralAngle As Double, ByVal arcRadius As Double)
             m_center = New Point(cp.X, cp.Y)
             m_fromAngle = fromAngle : m_centralAngle = centralAngle : m_radius = arcRadius
             m_from = New Point(cp.X + arcRadius * Math.Cos(fromAngle), cp.Y + arcRadius * Math.Sin(fromAngle))
@@ -987,7 +767,7 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        Public Sub ConstructCircle(ByVal cp As IPoint, ByVal radius As Double, ByVal isCCW As Boolean) Implements IConstructCircularArc.ConstructCircle
+        Public Sub ConstructCircle(ByVal cp As IPoint, ByVal radius As Double, ByVal isCCW As Boolean)
             PutCoordsByAngle(cp, 0, If(isCCW, 2 * Math.PI, -2 * Math.PI), radius)
         End Sub
 
@@ -1049,16 +829,8 @@ Namespace ESRI.ArcGIS.Geometry
             End If
         End Sub
 
-        Public Sub UpdatePoint(ByVal i As Integer, ByVal p As IPoint) Implements IPointCollection.UpdatePoint
+        Public Sub UpdatePoint(ByVal i As Integer, ByVal p As IPoint)
             Pts(i) = New Point(p.X, p.Y)
-        End Sub
-
-        Public Sub QueryPoint(ByVal i As Integer, ByVal outPoint As IPoint) Implements IPointCollection.QueryPoint
-            outPoint.PutCoords(Pts(i).X, Pts(i).Y)
-        End Sub
-
-        Public Sub RemovePoints(ByVal i As Integer, ByVal count As Integer) Implements IPointCollection.RemovePoints
-            Pts.RemoveRange(i, count)
         End Sub
 
         Public ReadOnly Property EnumVertices As IEnumVertex Implements IPointCollection.EnumVertices
@@ -1084,7 +856,7 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class Multipoint
         Inherits PointSequence
-        Implements IMultipoint, IGeometryCollection
+        Implements IGeometryCollection
 
         Public Overrides ReadOnly Property GeometryType As esriGeometryType
             Get
@@ -1114,15 +886,8 @@ Namespace ESRI.ArcGIS.Geometry
             AddPoint(CType(inGeometry, IPoint), before, after)
         End Sub
 
-        Public Sub RemoveGeometries(ByVal i As Integer, ByVal count As Integer) Implements IGeometryCollection.RemoveGeometries
-            RemovePoints(i, count)
-        End Sub
-
         Public Sub AddGeometries(ByVal Count As Integer, ByRef newGeometries As IGeometry) Implements IGeometryCollection.AddGeometries
             AddGeometry(newGeometries)
-        End Sub
-
-        Public Sub GeometriesChanged() Implements IGeometryCollection.GeometriesChanged
         End Sub
 
         Friend Overrides Function ToNtsGeometry() As NTS.Geometry
@@ -1136,11 +901,6 @@ Namespace ESRI.ArcGIS.Geometry
             Next
             Return m
         End Function
-
-        Protected Overrides Sub ReplaceWith(ByVal other As GeometryBase)
-            Pts.Clear()
-            Pts.AddRange(CType(other.Clone(), GeometryBase).Vertices())
-        End Sub
     End Class
 
     ''' <summary>A path or ring: vertices, with an optional arc for the segment that starts at each vertex.</summary>
@@ -1168,21 +928,13 @@ Namespace ESRI.ArcGIS.Geometry
             End Set
         End Property
 
-        Public Sub QueryFromPoint(ByVal p As IPoint) Implements ICurve.QueryFromPoint
-            QueryPoint(0, p)
-        End Sub
-
-        Public Sub QueryToPoint(ByVal p As IPoint) Implements ICurve.QueryToPoint
-            QueryPoint(Pts.Count - 1, p)
-        End Sub
-
-        Public ReadOnly Property Length As Double Implements ICurve.Length
+        Public ReadOnly Property Length As Double
             Get
                 Return ToNtsGeometry().Length
             End Get
         End Property
 
-        Public ReadOnly Property IsClosed As Boolean Implements ICurve.IsClosed
+        Public ReadOnly Property IsClosed As Boolean
             Get
                 Return Pts.Count > 1 AndAlso Pts(0).X = Pts(Pts.Count - 1).X AndAlso Pts(0).Y = Pts(Pts.Count - 1).Y
             End Get
@@ -1232,7 +984,7 @@ Namespace ESRI.ArcGIS.Geometry
             AddSegment(a)
         End Sub
 
-        Public Sub SetRectangle(ByVal inEnvelope As IEnvelope) Implements ISegmentCollection.SetRectangle
+        Public Sub SetRectangle(ByVal inEnvelope As IEnvelope)
             SetEmpty()
             For Each p In New Point() {New Point(inEnvelope.XMin, inEnvelope.YMin), New Point(inEnvelope.XMin, inEnvelope.YMax),
                                        New Point(inEnvelope.XMax, inEnvelope.YMax), New Point(inEnvelope.XMax, inEnvelope.YMin),
@@ -1336,7 +1088,7 @@ Namespace ESRI.ArcGIS.Geometry
             If Pts.Count > 0 AndAlso Not IsClosed Then Pts.Add(New Point(Pts(0).X, Pts(0).Y))
         End Sub
 
-        Public ReadOnly Property IsExterior As Boolean Implements IRing.IsExterior
+        Public ReadOnly Property IsExterior As Boolean
             Get
                 Return Not NetTopologySuite.Algorithm.Orientation.IsCCW(ClosedCoordinates())
             End Get
@@ -1415,10 +1167,6 @@ Namespace ESRI.ArcGIS.Geometry
             End If
         End Sub
 
-        Public Sub RemoveGeometries(ByVal i As Integer, ByVal count As Integer) Implements IGeometryCollection.RemoveGeometries
-            Parts.RemoveRange(i, count)
-        End Sub
-
         Public Sub AddGeometries(ByVal Count As Integer, ByRef newGeometries As IGeometry) Implements IGeometryCollection.AddGeometries
             AddGeometry(newGeometries)
         End Sub
@@ -1431,9 +1179,6 @@ Namespace ESRI.ArcGIS.Geometry
 
         Public Sub AddSegmentCollection(ByVal segments As ISegmentCollection) Implements ISegmentCollection.AddSegmentCollection
             LastPart().AddSegmentCollection(segments)
-        End Sub
-
-        Public Sub GeometriesChanged() Implements IGeometryCollection.GeometriesChanged
         End Sub
 
         Public ReadOnly Property PointCount As Integer Implements IPointCollection.PointCount
@@ -1465,23 +1210,6 @@ Namespace ESRI.ArcGIS.Geometry
             LastPart().AddPoint(inPoint, before, after)
         End Sub
 
-        Public Sub UpdatePoint(ByVal i As Integer, ByVal p As IPoint) Implements IPointCollection.UpdatePoint
-            Dim k As Integer
-            Locate(i, k).UpdatePoint(k, p)
-        End Sub
-
-        Public Sub QueryPoint(ByVal i As Integer, ByVal outPoint As IPoint) Implements IPointCollection.QueryPoint
-            Dim k As Integer
-            Locate(i, k).QueryPoint(k, outPoint)
-        End Sub
-
-        Public Sub RemovePoints(ByVal i As Integer, ByVal count As Integer) Implements IPointCollection.RemovePoints
-            For n = 1 To count
-                Dim k As Integer
-                Locate(i, k).RemovePoints(k, 1)
-            Next
-        End Sub
-
         Public ReadOnly Property SegmentCount As Integer Implements ISegmentCollection.SegmentCount
             Get
                 Return Parts.Sum(Function(p) p.SegmentCount)
@@ -1507,7 +1235,7 @@ Namespace ESRI.ArcGIS.Geometry
             LastPart().SetCircle(cp, circleRadius)
         End Sub
 
-        Public Sub SetRectangle(ByVal inEnvelope As IEnvelope) Implements ISegmentCollection.SetRectangle
+        Public Sub SetRectangle(ByVal inEnvelope As IEnvelope)
             Parts.Clear()
             LastPart().SetRectangle(inEnvelope)
         End Sub
@@ -1530,31 +1258,7 @@ Namespace ESRI.ArcGIS.Geometry
             End Set
         End Property
 
-        Public Sub QueryFromPoint(ByVal p As IPoint) Implements ICurve.QueryFromPoint
-            Parts(0).QueryFromPoint(p)
-        End Sub
-
-        Public Sub QueryToPoint(ByVal p As IPoint) Implements ICurve.QueryToPoint
-            Parts(Parts.Count - 1).QueryToPoint(p)
-        End Sub
-
-        Public ReadOnly Property Length As Double Implements ICurve.Length
-            Get
-                Return Parts.Sum(Function(p) p.Length)
-            End Get
-        End Property
-
-        Public ReadOnly Property IsClosed As Boolean Implements ICurve.IsClosed
-            Get
-                Return Parts.Count > 0 AndAlso Parts.All(Function(p) p.IsClosed)
-            End Get
-        End Property
-
-        Public Sub Generalize(ByVal maxAllowableOffset As Double) Implements IPolycurve.Generalize
-            ReplaceWith(CType(Wrap(NetTopologySuite.Simplify.DouglasPeuckerSimplifier.Simplify(ToNtsGeometry(), maxAllowableOffset), Dimension), GeometryBase))
-        End Sub
-
-        Public Sub Densify(ByVal maxSegmentLength As Double, ByVal maxDeviation As Double) Implements IPolycurve.Densify
+        Public Sub Densify(ByVal maxSegmentLength As Double, ByVal maxDeviation As Double)
             For Each p In Parts
                 p.Densify(maxSegmentLength)
             Next
@@ -1616,10 +1320,6 @@ Namespace ESRI.ArcGIS.Geometry
                 Return esriGeometryDimension.esriGeometry1Dimension
             End Get
         End Property
-
-        Public Sub SimplifyNetwork() Implements IPolyline.SimplifyNetwork
-            Simplify()
-        End Sub
 
         Public Overrides Sub Simplify()
             Parts.RemoveAll(Function(p) p.PointCount < 2)
@@ -1721,10 +1421,6 @@ Namespace ESRI.ArcGIS.Geometry
             Next
         End Sub
 
-        Public Sub SimplifyPreserveFromTo() Implements IPolygon.SimplifyPreserveFromTo
-            Simplify()
-        End Sub
-
         Public ReadOnly Property ExteriorRingBag As IGeometryBag Implements IPolygon4.ExteriorRingBag
             Get
                 Return RingBag(Parts.Cast(Of Ring)().Where(Function(r) r.IsExterior))
@@ -1811,13 +1507,6 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        Public ReadOnly Property LabelPoint As IPoint Implements IArea.LabelPoint
-            Get
-                Dim c = ToNtsGeometry().InteriorPoint
-                Return New Point(c.X, c.Y) With {.SpatialReference = m_sr}
-            End Get
-        End Property
-
         Protected Overrides Function CloneCore() As GeometryBase
             Return CopyParts(New Polygon())
         End Function
@@ -1829,10 +1518,9 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class GeometryBag
         Inherits GeometryBase
-        Implements IGeometryBag, IGeometryCollection, IEnumGeometry
+        Implements IGeometryBag, IGeometryCollection
 
         Private ReadOnly m_items As New List(Of IGeometry)
-        Private m_pos As Integer
 
         Public Overrides ReadOnly Property GeometryType As esriGeometryType
             Get
@@ -1857,7 +1545,7 @@ Namespace ESRI.ArcGIS.Geometry
             m_items.Clear()
         End Sub
 
-        Public ReadOnly Property GeometryCount As Integer Implements IGeometryCollection.GeometryCount, IEnumGeometry.Count
+        Public ReadOnly Property GeometryCount As Integer Implements IGeometryCollection.GeometryCount
             Get
                 Return m_items.Count
             End Get
@@ -1873,26 +1561,9 @@ Namespace ESRI.ArcGIS.Geometry
             m_items.Add(inGeometry)
         End Sub
 
-        Public Sub RemoveGeometries(ByVal i As Integer, ByVal count As Integer) Implements IGeometryCollection.RemoveGeometries
-            m_items.RemoveRange(i, count)
-        End Sub
-
         Public Sub AddGeometries(ByVal Count As Integer, ByRef newGeometries As IGeometry) Implements IGeometryCollection.AddGeometries
             m_items.Add(newGeometries)
         End Sub
-
-        Public Sub GeometriesChanged() Implements IGeometryCollection.GeometriesChanged
-        End Sub
-
-        Public Sub Reset() Implements IEnumGeometry.Reset
-            m_pos = 0
-        End Sub
-
-        Public Function NextGeometry() As IGeometry Implements IEnumGeometry.Next
-            If m_pos >= m_items.Count Then Return Nothing
-            m_pos += 1
-            Return m_items(m_pos - 1)
-        End Function
 
         Friend Overrides Function ToNtsGeometry() As NTS.Geometry
             Return Factory.CreateGeometryCollection(m_items.Select(Function(g) ToNts(g)).ToArray())
@@ -1915,11 +1586,6 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Interface ISpatialReference
         ReadOnly Property Name As String
-        ReadOnly Property FactoryCode As Integer
-        ReadOnly Property Abbreviation As String
-        Sub SetDomain(ByVal XMin As Double, ByVal XMax As Double, ByVal YMin As Double, ByVal YMax As Double)
-        Sub GetDomain(ByRef XMin As Double, ByRef XMax As Double, ByRef YMin As Double, ByRef YMax As Double)
-        Sub SetFalseOriginAndUnits(ByVal falseX As Double, ByVal falseY As Double, ByVal xyUnits As Double)
     End Interface
 
     Public Interface IGeographicCoordinateSystem
@@ -1932,28 +1598,10 @@ Namespace ESRI.ArcGIS.Geometry
         ReadOnly Property CentralMeridian(ByVal inDegrees As Boolean) As Double
     End Interface
 
-    Public Interface IUnknownCoordinateSystem
-        Inherits ISpatialReference
-    End Interface
-
-    Public Interface IESRISpatialReferenceGEN
-        Sub ExportToESRISpatialReference(ByRef buffer As String, ByRef bytes As Integer)
-    End Interface
-
-    Public Interface ISpatialReferenceResolution
-        Sub ConstructFromHorizon()
-        Property XYResolution(ByVal bStandardUnits As Boolean) As Double
-    End Interface
-
-    Public Interface ISpatialReferenceTolerance
-        Property XYTolerance As Double
-    End Interface
-
     Public MustInherit Class SpatialReferenceBase
-        Implements ISpatialReference, IClone, IESRISpatialReferenceGEN, ISpatialReferenceResolution, ISpatialReferenceTolerance
+        Implements ISpatialReference, IClone
 
         Friend m_cs As CoordinateSystem
-        Private m_domain As Double() = {-10000000000.0, 10000000000.0, -10000000000.0, 10000000000.0}
 
         Public Overridable ReadOnly Property Name As String Implements ISpatialReference.Name
             Get
@@ -1961,55 +1609,10 @@ Namespace ESRI.ArcGIS.Geometry
             End Get
         End Property
 
-        Public ReadOnly Property FactoryCode As Integer Implements ISpatialReference.FactoryCode
-            Get
-                If m_cs Is Nothing OrElse m_cs.AuthorityCode <= 0 Then Return 0
-                Return CInt(m_cs.AuthorityCode)
-            End Get
-        End Property
-
-        Public ReadOnly Property Abbreviation As String Implements ISpatialReference.Abbreviation
-            Get
-                Return Name
-            End Get
-        End Property
-
-        Public Sub SetDomain(ByVal XMin As Double, ByVal XMax As Double, ByVal YMin As Double, ByVal YMax As Double) Implements ISpatialReference.SetDomain
-            m_domain = {XMin, XMax, YMin, YMax}
-        End Sub
-
-        Public Sub GetDomain(ByRef XMin As Double, ByRef XMax As Double, ByRef YMin As Double, ByRef YMax As Double) Implements ISpatialReference.GetDomain
-            XMin = m_domain(0) : XMax = m_domain(1) : YMin = m_domain(2) : YMax = m_domain(3)
-        End Sub
-
-        Public Sub SetFalseOriginAndUnits(ByVal falseX As Double, ByVal falseY As Double, ByVal xyUnits As Double) Implements ISpatialReference.SetFalseOriginAndUnits
-        End Sub
-
-        Public Sub ConstructFromHorizon() Implements ISpatialReferenceResolution.ConstructFromHorizon
-        End Sub
-
-        Private m_resolution As Double = 0.0001
-
-        Public Property XYResolution(ByVal bStandardUnits As Boolean) As Double Implements ISpatialReferenceResolution.XYResolution
-            Get
-                Return m_resolution
-            End Get
-            Set(ByVal value As Double)
-                m_resolution = value
-            End Set
-        End Property
-
-        Public Property XYTolerance As Double Implements ISpatialReferenceTolerance.XYTolerance
-
         ''' <summary>The ESRI WKT of the system, as a .prj file holds it.</summary>
         Public Overridable Function ToWkt() As String
             Return m_cs.WKT
         End Function
-
-        Public Sub ExportToESRISpatialReference(ByRef buffer As String, ByRef bytes As Integer) Implements IESRISpatialReferenceGEN.ExportToESRISpatialReference
-            buffer = ToWkt()
-            bytes = buffer.Length
-        End Sub
 
         Public Function Clone() As IClone Implements IClone.Clone
             Return FromWkt(ToWkt())
@@ -2069,7 +1672,6 @@ Namespace ESRI.ArcGIS.Geometry
 
     Public Class UnknownCoordinateSystem
         Inherits SpatialReferenceBase
-        Implements IUnknownCoordinateSystem
 
         Public Overrides ReadOnly Property Name As String
             Get
