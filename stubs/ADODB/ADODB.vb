@@ -9,6 +9,10 @@ Namespace ADODB
         End Function
     End Class
 
+    Public Class ConnectionClass
+        Inherits Connection
+    End Class
+
     Public Class Command
         Public Property ActiveConnection As Connection
         Public Property CommandText As String = ""
@@ -17,6 +21,10 @@ Namespace ADODB
             If ActiveConnection Is Nothing Then Throw New Runtime.InteropServices.COMException("The connection cannot be used to perform this operation.", 3709)
             Return ActiveConnection.Execute(CommandText)
         End Function
+    End Class
+
+    Public Class CommandClass
+        Inherits Command
     End Class
 
     ''' <summary>A recordset is opened only on a connection, so here it stays closed.</summary>
@@ -40,6 +48,10 @@ Namespace ADODB
         Public Sub Close()
             Throw Closed()
         End Sub
+    End Class
+
+    Public Class RecordsetClass
+        Inherits Recordset
     End Class
 
 End Namespace

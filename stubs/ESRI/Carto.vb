@@ -244,6 +244,10 @@ Namespace ESRI.ArcGIS.Carto
         End Sub
     End Class
 
+    Public Class MapClass
+        Inherits Map
+    End Class
+
     ''' <summary>Map coordinates to the pixels of a device rectangle.</summary>
     Public Class MapToPixels
         Private ReadOnly m_ext As IEnvelope
@@ -457,6 +461,10 @@ Namespace ESRI.ArcGIS.Carto
         End Property
     End Class
 
+    Public Class FeatureLayerClass
+        Inherits FeatureLayer
+    End Class
+
     ''' <summary>A layer of a raster dataset; as an IDataset it is its dataset.</summary>
     Public Class RasterLayer
         Implements IRasterLayer, IGeoDataset, IDrawableLayer, IDataset
@@ -570,6 +578,10 @@ Namespace ESRI.ArcGIS.Carto
         End Sub
     End Class
 
+    Public Class RasterLayerClass
+        Inherits RasterLayer
+    End Class
+
     ' ---------------------------------------------------------------- graphic elements
 
     Public Interface ITextElement
@@ -645,6 +657,10 @@ Namespace ESRI.ArcGIS.Carto
         End Sub
     End Class
 
+    Public Class TextElementClass
+        Inherits TextElement
+    End Class
+
     Public Class FillShapeElement
         Inherits ElementBase
         Implements IFillShapeElement
@@ -655,18 +671,34 @@ Namespace ESRI.ArcGIS.Carto
         Inherits FillShapeElement
     End Class
 
+    Public Class RectangleElementClass
+        Inherits RectangleElement
+    End Class
+
     Public Class PolygonElement
         Inherits FillShapeElement
+    End Class
+
+    Public Class PolygonElementClass
+        Inherits PolygonElement
     End Class
 
     Public Class CircleElement
         Inherits FillShapeElement
     End Class
 
+    Public Class CircleElementClass
+        Inherits CircleElement
+    End Class
+
     Public Class LineElement
         Inherits ElementBase
         Implements ILineElement
         Public Property Symbol As ILineSymbol = New SimpleLineSymbol() Implements ILineElement.Symbol
+    End Class
+
+    Public Class LineElementClass
+        Inherits LineElement
     End Class
 
     ''' <summary>Elements drawn as one; its geometry is the bag of theirs.</summary>
@@ -697,6 +729,10 @@ Namespace ESRI.ArcGIS.Carto
             Set(ByVal value As IGeometry)
             End Set
         End Property
+    End Class
+
+    Public Class GroupElementClass
+        Inherits GroupElement
     End Class
 
     ' ---------------------------------------------------------------- annotation
@@ -812,6 +848,10 @@ Namespace ESRI.ArcGIS.Carto
         Inherits FeatureLayer
     End Class
 
+    Public Class FDOGraphicsLayerClass
+        Inherits FDOGraphicsLayer
+    End Class
+
     Public Interface IGraphicsLayerScale
         Property ReferenceScale As Double
         Property Units As esriUnits
@@ -823,12 +863,20 @@ Namespace ESRI.ArcGIS.Carto
         Public Property Units As esriUnits Implements IGraphicsLayerScale.Units
     End Class
 
+    Public Class GraphicsLayerScaleClass
+        Inherits GraphicsLayerScale
+    End Class
+
     Public Interface IAnnotationExpressionEngine
     End Interface
 
     ''' <summary>The VBScript label expression engine; nothing here evaluates expressions.</summary>
     Public Class AnnotationVBScriptEngine
         Implements IAnnotationExpressionEngine
+    End Class
+
+    Public Class AnnotationVBScriptEngineClass
+        Inherits AnnotationVBScriptEngine
     End Class
 
     Public Interface IAnnotateLayerProperties
@@ -887,6 +935,10 @@ Namespace ESRI.ArcGIS.Carto
         Public Sub Add(ByVal Item As IAnnotateLayerProperties) Implements IAnnotateLayerPropertiesCollection.Add
             m_items.Add(Item)
         End Sub
+    End Class
+
+    Public Class AnnotateLayerPropertiesCollectionClass
+        Inherits AnnotateLayerPropertiesCollection
     End Class
 
 End Namespace

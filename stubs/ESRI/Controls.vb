@@ -79,4 +79,12 @@ Namespace ESRI.ArcGIS.Controls
         End Property
     End Class
 
+    Public Class MapControlClass
+        Inherits MapControl
+
+        Public Sub New(ByVal map As IMap)
+            MyBase.New(map)
+        End Sub
+    End Class
+
 End Namespace

@@ -76,6 +76,10 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
         End Function
     End Class
 
+    Public Class FileGDBWorkspaceFactoryClass
+        Inherits FileGDBWorkspaceFactory
+    End Class
+
     ''' <summary>Scratch workspaces: new personal geodatabases in the temp folder.</summary>
     Public Class ScratchWorkspaceFactory
         Implements IScratchWorkspaceFactory
@@ -83,6 +87,10 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
         Public Function CreateNewScratchWorkspace() As IWorkspace Implements IScratchWorkspaceFactory.CreateNewScratchWorkspace
             Return CType(CType(New AccessWorkspaceFactory().Create(IO.Path.GetTempPath(), "scratch-" & Guid.NewGuid().ToString("N"), Nothing, 0), IName).Open(), IWorkspace)
         End Function
+    End Class
+
+    Public Class ScratchWorkspaceFactoryClass
+        Inherits ScratchWorkspaceFactory
     End Class
 
     ''' <summary>
@@ -117,6 +125,10 @@ Namespace ESRI.ArcGIS.DataSourcesGDB
         Public Function Create(ByVal parentDirectory As String, ByVal Name As String, ByVal ConnectionProperties As IPropertySet, ByVal hWnd As Integer) As IWorkspaceName Implements IWorkspaceFactory.Create
             Throw New NotSupportedException("An SDE workspace is opened from its connection properties.")
         End Function
+    End Class
+
+    Public Class SdeWorkspaceFactoryClass
+        Inherits SdeWorkspaceFactory
     End Class
 
     ''' <summary>A geodatabase workspace over a store: classes, feature datasets and annotation classes.</summary>

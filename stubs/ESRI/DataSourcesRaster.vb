@@ -22,6 +22,10 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Property Y As Double Implements IPnt.Y
     End Class
 
+    Public Class PntClass
+        Inherits Pnt
+    End Class
+
     Public Interface ISaveAs
         Function SaveAs(ByVal newName As String, ByVal outWorkspace As IWorkspace, ByVal format As String) As IDataset
     End Interface
@@ -310,6 +314,10 @@ Namespace ESRI.ArcGIS.DataSourcesRaster
             IO.Directory.CreateDirectory(p)
             Return New RasterWorkspace(p, Me)
         End Function
+    End Class
+
+    Public Class RasterWorkspaceFactoryClass
+        Inherits RasterWorkspaceFactory
     End Class
 
     ''' <summary>A folder of images, GRID folders and .img files.</summary>

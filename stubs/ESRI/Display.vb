@@ -171,6 +171,10 @@ Namespace ESRI.ArcGIS.Display
         End Function
     End Class
 
+    Public Class RubberPolygonClass
+        Inherits RubberPolygon
+    End Class
+
     Public Class RubberLine
         Inherits RubberBandBase
 
@@ -183,6 +187,10 @@ Namespace ESRI.ArcGIS.Display
         End Function
     End Class
 
+    Public Class RubberLineClass
+        Inherits RubberLine
+    End Class
+
     Public Class RubberPoint
         Inherits RubberBandBase
 
@@ -190,6 +198,10 @@ Namespace ESRI.ArcGIS.Display
             If pts.Count = 0 Then Return New Point()
             Return New Point(pts(0).X, pts(0).Y)
         End Function
+    End Class
+
+    Public Class RubberPointClass
+        Inherits RubberPoint
     End Class
 
     ''' <summary>A circle about the first point, through the second.</summary>
@@ -202,6 +214,10 @@ Namespace ESRI.ArcGIS.Display
             arc.ConstructCircle(pts(0), Math.Sqrt((pts(1).X - pts(0).X) ^ 2 + (pts(1).Y - pts(0).Y) ^ 2), True)
             Return arc
         End Function
+    End Class
+
+    Public Class RubberCircleClass
+        Inherits RubberCircle
     End Class
 
     Public Interface IColor
@@ -265,6 +281,10 @@ Namespace ESRI.ArcGIS.Display
         Implements ISimpleLineSymbol
     End Class
 
+    Public Class SimpleLineSymbolClass
+        Inherits SimpleLineSymbol
+    End Class
+
     Public Interface IFillSymbol
         Inherits ISymbol
         Property Outline As ILineSymbol
@@ -277,6 +297,10 @@ Namespace ESRI.ArcGIS.Display
     Public Class SimpleFillSymbol
         Implements ISimpleFillSymbol
         Public Property Outline As ILineSymbol = New SimpleLineSymbol() Implements IFillSymbol.Outline
+    End Class
+
+    Public Class SimpleFillSymbolClass
+        Inherits SimpleFillSymbol
     End Class
 
     Public Interface IOutputRasterSettings
@@ -346,6 +370,10 @@ Namespace ESRI.ArcGIS.Display
                 Return s
             End Get
         End Property
+    End Class
+
+    Public Class SymbolCollectionClass
+        Inherits SymbolCollection
     End Class
 
 End Namespace

@@ -69,6 +69,10 @@ Namespace ESRI.ArcGIS.Framework
         End Function
     End Class
 
+    Public Class ComPropertySheetClass
+        Inherits ComPropertySheet
+    End Class
+
 End Namespace
 
 Namespace ESRI.ArcGIS.GeoDatabaseUI
@@ -106,6 +110,10 @@ Namespace ESRI.ArcGIS.GeoDatabaseUI
         Public Sub Apply() Implements Framework.IPropertyPageContent.Apply
             m_filter.WhereClause = m_box.Text
         End Sub
+    End Class
+
+    Public Class QueryPropertyPageClass
+        Inherits QueryPropertyPage
     End Class
 
 End Namespace

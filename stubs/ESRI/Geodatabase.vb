@@ -174,6 +174,10 @@ Namespace ESRI.ArcGIS.Geodatabase
         End Function
     End Class
 
+    Public Class FieldClass
+        Inherits Field
+    End Class
+
     Public Interface IFields
         ReadOnly Property FieldCount As Integer
         ReadOnly Property Field(ByVal Index As Integer) As IField
@@ -218,6 +222,10 @@ Namespace ESRI.ArcGIS.Geodatabase
             Next
             Return c
         End Function
+    End Class
+
+    Public Class FieldsClass
+        Inherits Fields
     End Class
 
     Public Interface IGeometryDef
@@ -295,6 +303,10 @@ Namespace ESRI.ArcGIS.Geodatabase
             g.m_grids.AddRange(m_grids)
             Return g
         End Function
+    End Class
+
+    Public Class GeometryDefClass
+        Inherits GeometryDef
     End Class
 
     ' ------------------------------------------------------------------ rows and features
@@ -444,6 +456,10 @@ Namespace ESRI.ArcGIS.Geodatabase
                 m_outSr(fieldName) = value
             End Set
         End Property
+    End Class
+
+    Public Class QueryFilterClass
+        Inherits QueryFilter
     End Class
 
     Public Class SpatialFilter

@@ -440,6 +440,10 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
     End Class
 
+    Public Class PointClass
+        Inherits Point
+    End Class
+
     Public Class Envelope
         Inherits GeometryBase
         Implements IEnvelope, IArea
@@ -717,6 +721,10 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
     End Class
 
+    Public Class LineClass
+        Inherits Line
+    End Class
+
     Public Class CircularArc
         Inherits SegmentBase
         Implements ICircularArc
@@ -797,6 +805,10 @@ Namespace ESRI.ArcGIS.Geometry
             a.PutCoordsByAngle(m_center, m_fromAngle, m_centralAngle, m_radius)
             Return a
         End Function
+    End Class
+
+    Public Class CircularArcClass
+        Inherits CircularArc
     End Class
 
     ''' <summary>A sequence of vertices; between two vertices a segment that is a line unless an arc is kept.</summary>
@@ -901,6 +913,10 @@ Namespace ESRI.ArcGIS.Geometry
             Next
             Return m
         End Function
+    End Class
+
+    Public Class MultipointClass
+        Inherits Multipoint
     End Class
 
     ''' <summary>A path or ring: vertices, with an optional arc for the segment that starts at each vertex.</summary>
@@ -1074,6 +1090,10 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
     End Class
 
+    Public Class PathClass
+        Inherits Path
+    End Class
+
     Public Class Ring
         Inherits PathBase
         Implements IRing
@@ -1113,6 +1133,10 @@ Namespace ESRI.ArcGIS.Geometry
             CopyTo(r)
             Return r
         End Function
+    End Class
+
+    Public Class RingClass
+        Inherits Ring
     End Class
 
     ''' <summary>Polyline and polygon: a collection of paths or rings.</summary>
@@ -1364,6 +1388,10 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
     End Class
 
+    Public Class PolylineClass
+        Inherits Polyline
+    End Class
+
     ''' <summary>Vertices with their part and vertex indexes; as a split's result, the points cut at.</summary>
     Public Class VertexEnum
         Implements IEnumSplitPoint
@@ -1582,6 +1610,10 @@ Namespace ESRI.ArcGIS.Geometry
         End Function
     End Class
 
+    Public Class GeometryBagClass
+        Inherits GeometryBag
+    End Class
+
     ' ---------------------------------------------------------------- spatial references
 
     Public Interface ISpatialReference
@@ -1652,6 +1684,10 @@ Namespace ESRI.ArcGIS.Geometry
         Implements IGeographicCoordinateSystem
     End Class
 
+    Public Class GeographicCoordinateSystemClass
+        Inherits GeographicCoordinateSystem
+    End Class
+
     Public Class ProjectedCoordinateSystem
         Inherits SpatialReferenceBase
         Implements IProjectedCoordinateSystem
@@ -1670,6 +1706,10 @@ Namespace ESRI.ArcGIS.Geometry
         End Property
     End Class
 
+    Public Class ProjectedCoordinateSystemClass
+        Inherits ProjectedCoordinateSystem
+    End Class
+
     Public Class UnknownCoordinateSystem
         Inherits SpatialReferenceBase
 
@@ -1682,6 +1722,10 @@ Namespace ESRI.ArcGIS.Geometry
         Public Overrides Function ToWkt() As String
             Return ""
         End Function
+    End Class
+
+    Public Class UnknownCoordinateSystemClass
+        Inherits UnknownCoordinateSystem
     End Class
 
     Public Interface ISpatialReferenceFactory
@@ -1699,6 +1743,10 @@ Namespace ESRI.ArcGIS.Geometry
             If Not Known.ContainsKey(gcsType) Then Throw New ArgumentException("Unknown geographic coordinate system: " & gcsType)
             Return CType(SpatialReferenceBase.FromWkt(Known(gcsType)), IGeographicCoordinateSystem)
         End Function
+    End Class
+
+    Public Class SpatialReferenceEnvironmentClass
+        Inherits SpatialReferenceEnvironment
     End Class
 
 End Namespace

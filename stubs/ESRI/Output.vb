@@ -143,6 +143,26 @@ Namespace ESRI.ArcGIS.Output
         Protected Overrides ReadOnly Property Format As ImageFormat = ImageFormat.Tiff
     End Class
 
+    Public Class ExportBMPClass
+        Inherits ExportBMP
+    End Class
+
+    Public Class ExportGIFClass
+        Inherits ExportGIF
+    End Class
+
+    Public Class ExportJPEGClass
+        Inherits ExportJPEG
+    End Class
+
+    Public Class ExportPNGClass
+        Inherits ExportPNG
+    End Class
+
+    Public Class ExportTIFFClass
+        Inherits ExportTIFF
+    End Class
+
     ''' <summary>The vector formats, each in its plainest valid form, holding the same drawing as a picture.</summary>
     Public MustInherit Class ExportVectorBase
         Inherits ExportBase
@@ -294,6 +314,26 @@ Namespace ESRI.ArcGIS.Output
                 bw.Write(14) : bw.Write(20) : bw.Write(0) : bw.Write(16) : bw.Write(20)
             End Using
         End Sub
+    End Class
+
+    Public Class ExportAIClass
+        Inherits ExportAI
+    End Class
+
+    Public Class ExportEMFClass
+        Inherits ExportEMF
+    End Class
+
+    Public Class ExportPDFClass
+        Inherits ExportPDF
+    End Class
+
+    Public Class ExportPSClass
+        Inherits ExportPS
+    End Class
+
+    Public Class ExportSVGClass
+        Inherits ExportSVG
     End Class
 
 End Namespace

@@ -80,4 +80,8 @@ Namespace ESRI.ArcGIS.SpatialAnalyst
         End Function
     End Class
 
+    Public Class RasterExtractionOpClass
+        Inherits RasterExtractionOp
+    End Class
+
 End Namespace

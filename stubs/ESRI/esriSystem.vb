@@ -78,4 +78,8 @@ Namespace ESRI.ArcGIS.esriSystem
         Public Property Value As Object
     End Class
 
+    Public Class UIDClass
+        Inherits UID
+    End Class
+
 End Namespace
