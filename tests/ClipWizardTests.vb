@@ -50,35 +50,35 @@ Public Class ClipWizardTests
             frm.cmdOneOut1.PerformClick()
         End If
         If c.Where IsNot Nothing Then ClickItem(frm.ListBox2, "parcels", "OnDoubleClick")
-        w.PerformNext()
+        FormDriver.PressNext(w)
         If c.TypedRect IsNot Nothing Then
             frm.txtXMin.Text = CStr(c.TypedRect(0)) : frm.txtYMin.Text = CStr(c.TypedRect(1))
             frm.txtXMax.Text = CStr(c.TypedRect(2)) : frm.txtYMax.Text = CStr(c.TypedRect(3))
         End If
         If c.Buffer IsNot Nothing Then frm.txtScale.Text = c.Buffer
         If c.StopOnStep = 1 Then
-            w.PerformNext()
+            FormDriver.PressNext(w)
             c.ReachedStep = w.CurrentStepIndex
             frm.Close()
             Return
         End If
-        w.PerformNext()
+        FormDriver.PressNext(w)
         Select Case c.Kind
             Case "shp" : frm.optSHP.PerformClick()
             Case "mdb" : frm.optMDB.PerformClick()
             Case "gdb" : frm.optFileGDB.PerformClick()
         End Select
         frm.TextBox1.Text = c.Target
-        w.PerformNext()
+        FormDriver.PressNext(w)
         If c.ImageFolder IsNot Nothing Then
             ' The folder dialog opens on the box's folder, and OK keeps it.
             frm.txtImageFileName.Text = c.ImageFolder
             CType(frm.Controls.Find("ComboBox1", True)(0), ComboBox).SelectedIndex = 0
             frm.txtXStep.Text = "100"
             frm.Button6.PerformClick()
-            w.PerformNext()
+            FormDriver.PressNext(w)
         End If
-        w.PerformNext()
+        FormDriver.PressNext(w)
     End Sub
 
     ''' <summary>Selects a list item and clicks (or double-clicks) it, as the mouse does.</summary>

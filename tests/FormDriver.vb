@@ -59,6 +59,13 @@ Public Class FormDriver
         dialog.Controls.OfType(Of Button)().First(Function(b) b.Text = "Open" OrElse b.Text = "Save").PerformClick()
     End Sub
 
+    ''' <summary>Presses a wizard's Next (Finish on the last page) button, as a person would.</summary>
+    Public Shared Sub PressNext(ByVal wizard As WizardBase.WizardControl)
+        Dim texts = {wizard.NextButtonText, wizard.FinishButtonText}
+        Dim b = wizard.Controls.OfType(Of FlowLayoutPanel)().Single().Controls.OfType(Of Button)().First(Function(x) texts.Contains(x.Text))
+        If b.Enabled Then b.PerformClick()
+    End Sub
+
     ''' <summary>Closes a dialog as its Cancel button would.</summary>
     Public Shared Sub Cancel(ByVal dialog As Form)
         dialog.DialogResult = DialogResult.Cancel

@@ -98,11 +98,6 @@ Namespace WizardBase
             CurrentStepIndex = m_index - 1
         End Sub
 
-        ''' <summary>Presses Next (Finish on the last page), as the button does.</summary>
-        Public Sub PerformNext()
-            If m_next.Enabled Then m_next.PerformClick()
-        End Sub
-
         Public Property NextButtonEnabled As Boolean
             Get
                 Return m_next.Enabled
