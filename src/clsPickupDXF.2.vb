@@ -484,6 +484,7 @@ ExitHere2:
                                     pTopoOp.Simplify()
                                     pRelOpPoly = pTopoOp         'IRelationalOperator
                                     If pRelOpPoly.Touches(pInFeature.Shape) Then
+                                        CopyAttributes(pInFeature, pFeatureBuffer)
                                         pFeatureBuffer.Shape = pGeometryCopy
                                         pFeatureBuffer.Shape.Project(pNewSpatialReference)
                                         pFeatureCursor2.InsertFeature(pFeatureBuffer)

@@ -267,6 +267,7 @@ Partial Public Class clsPickupDXF
                                     pTopoOperator.Simplify()
                                     Dim rOperator As IRelationalOperator : rOperator = pTopoOperator
                                     If rOperator.Touches(pFeature.Shape) Then
+                                        Utilities.CopyAttributes(pFeature, pFeatureBuffer)
                                         pFeatureBuffer.Shape = pPolygonSource
                                         pFeatureBuffer.Shape.Project(pNewSpatialReference)
                                         pFeatureCursorInsert.InsertFeature(pFeatureBuffer)
