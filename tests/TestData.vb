@@ -1,6 +1,8 @@
 ' Small data made for the tests: shapefiles (GB2312 attributes, a UTM .prj; polygons carry their
-' area in YDMJ) and a grey image with a world file.
+' area in YDMJ), an annotation class in a personal geodatabase and a grey image with a world file.
 Imports System.Drawing
+Imports Carto = ESRI.ArcGIS.Carto
+Imports Gdb = ESRI.ArcGIS.Geodatabase
 Imports NetTopologySuite.Features
 Imports NetTopologySuite.Geometries
 Imports NetTopologySuite.IO.Esri
@@ -50,6 +52,24 @@ Public Module TestData
     Public Function Points(ByVal dir As String) As String
         Return Write(dir, "wells", {Tuple.Create(CType(F.CreatePoint(New Coordinate(X0 + 700, Y0 + 100)), Geometry), 1, "井一"),
                                     Tuple.Create(CType(F.CreatePoint(New Coordinate(X0 + 100, Y0 + 900)), Geometry), 2, "井二")})
+    End Function
+
+    ''' <summary>The annotation class labels of a personal geodatabase anno.mdb (reference scale 1000): 注记甲 in
+    ''' parcel 甲's south half, 注记乙 north of the parcels, both at X0 + 1200. Its path is anno.mdb/labels.</summary>
+    Public Function Labels(ByVal dir As String) As String
+        Dim utm = ESRI.ArcGIS.Geometry.SpatialReferenceBase.FromWkt(UtmWkt)
+        Dim ws = CType(CType(New ESRI.ArcGIS.DataSourcesGDB.AccessWorkspaceFactory().Create(dir, "anno", Nothing, 0), ESRI.ArcGIS.esriSystem.IName).Open(), Gdb.IFeatureWorkspaceAnno)
+        Dim desc As New Carto.AnnotationFeatureClassDescription()
+        Dim fields = desc.RequiredFields
+        CType(fields.Field(fields.FindField("SHAPE")).GeometryDef, Gdb.IGeometryDefEdit).SpatialReference = utm
+        Dim fc = ws.CreateAnnotationClass("labels", fields, desc.InstanceCLSID, desc.ClassExtensionCLSID, "SHAPE", "", Nothing, Nothing,
+                                          New Carto.AnnotateLayerPropertiesCollection(), New Carto.GraphicsLayerScale() With {.ReferenceScale = 1000}, Nothing, False)
+        For Each t In {Tuple.Create("注记甲", Y0 + 100), Tuple.Create("注记乙", Y0 + 2000)}
+            Dim f = fc.CreateFeature()
+            CType(f, Carto.IAnnotationFeature).Annotation = New Carto.TextElement() With {.Text = t.Item1, .Geometry = New ESRI.ArcGIS.Geometry.Point(X0 + 1200, t.Item2) With {.SpatialReference = utm}}
+            f.Store()
+        Next
+        Return IO.Path.Combine(dir, "anno.mdb", "labels")
     End Function
 
     ''' <summary>A 50 x 50 grey image of 50 m cells over (X0, Y0)-(X0 + 2500, Y0 + 2500); the value rises eastward.</summary>

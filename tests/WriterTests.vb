@@ -12,26 +12,8 @@ Public Class WriterTests
     Private Shared ReadOnly Utm As ISpatialReference = SpatialReferenceBase.FromWkt(TestData.UtmWkt)
     Private ReadOnly m_dir As String = TestData.NewFolder()
 
-    ''' <summary>注记甲 in parcel 甲's south half, 注记乙 north of the parcels, in a personal geodatabase.</summary>
-    Private Function Labels() As IFeatureClass
-        Dim ws = CType(CType(New AccessWorkspaceFactory().Create(m_dir, "anno", Nothing, 0), IName).Open(), IFeatureWorkspaceAnno)
-        Dim desc As New AnnotationFeatureClassDescription()
-        Dim fields = desc.RequiredFields
-        CType(fields.Field(fields.FindField("SHAPE")).GeometryDef, IGeometryDefEdit).SpatialReference = Utm
-        Dim fc = ws.CreateAnnotationClass("labels", fields, desc.InstanceCLSID, desc.ClassExtensionCLSID, "SHAPE", "", Nothing, Nothing,
-                                          New AnnotateLayerPropertiesCollection(), New GraphicsLayerScale() With {.ReferenceScale = 1000}, Nothing, False)
-        For Each t In {Tuple.Create("注记甲", TestData.Y0 + 100), Tuple.Create("注记乙", TestData.Y0 + 2000)}
-            Dim f = fc.CreateFeature()
-            CType(f, IAnnotationFeature).Annotation = New TextElement() With {.Text = t.Item1, .Geometry = New Point(TestData.X0 + 1200, t.Item2) With {.SpatialReference = Utm}}
-            f.Store()
-        Next
-        Return fc
-    End Function
-
     Private Function LoadMap() As Map
-        Dim map = ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir)}, {})
-        map.AddLayer(New FDOGraphicsLayer() With {.FeatureClass = Labels()})
-        Return map
+        Return ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir), TestData.Labels(m_dir)}, {})
     End Function
 
     Private Shared Function Layer(ByVal map As IMap, ByVal name As String) As IFeatureLayer

@@ -5,6 +5,7 @@ Imports System.Reflection
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Controls
 Imports ESRI.ArcGIS.DataSourcesFile
+Imports ESRI.ArcGIS.DataSourcesGDB
 Imports ESRI.ArcGIS.DataSourcesRaster
 Imports ESRI.ArcGIS.Display
 Imports ESRI.ArcGIS.Geodatabase
@@ -13,7 +14,7 @@ Imports ESRI.ArcGIS.SystemUI
 
 Public Module ArcMapHost
 
-    ''' <summary>A map of image layers under shapefile layers; the first shapefile gives the spatial reference.</summary>
+    ''' <summary>A map of image layers under feature layers (shapefiles, or a class of a personal geodatabase as db.mdb/class); the first gives the spatial reference.</summary>
     Public Function LoadMap(ByVal layers As IEnumerable(Of String), ByVal rasters As IEnumerable(Of String)) As Map
         Dim map As New Map()
         For Each img In rasters
@@ -22,10 +23,13 @@ Public Module ArcMapHost
             map.AddLayer(layer)
         Next
         For Each shp In layers
-            Dim ws = CType(New ShapefileWorkspaceFactory().OpenFromFile(IO.Path.GetDirectoryName(IO.Path.GetFullPath(shp)), 0), IFeatureWorkspace)
-            Dim fc = ws.OpenFeatureClass(IO.Path.GetFileNameWithoutExtension(shp))
+            Dim folder = IO.Path.GetDirectoryName(IO.Path.GetFullPath(shp))
+            Dim factory As IWorkspaceFactory = If(folder.EndsWith(".mdb", StringComparison.OrdinalIgnoreCase), CType(New AccessWorkspaceFactory(), IWorkspaceFactory), New ShapefileWorkspaceFactory())
+            Dim fc = CType(factory.OpenFromFile(folder, 0), IFeatureWorkspace).OpenFeatureClass(IO.Path.GetFileNameWithoutExtension(shp))
             If shp Is layers.First() Then map.SpatialReference = CType(fc, IGeoDataset).SpatialReference
-            map.AddLayer(New FeatureLayer() With {.FeatureClass = fc})
+            Dim layer = If(fc.FeatureType = esriFeatureType.esriFTAnnotation, New FDOGraphicsLayer(), New FeatureLayer())
+            layer.FeatureClass = fc
+            map.AddLayer(layer)
         Next
         Return map
     End Function
