@@ -49,7 +49,7 @@ Public NotInheritable Class CustomMapNoClip
 
 #Region "Constants"
     ''' <summary>
-    ''' Same GUIDs as the Guid and ComClass attributes above. All three places must change together.
+    ''' Same GUIDs as the ComClass attribute above. Both places must change together.
     ''' </summary>
     Public Const ClassId As String = "932c0efd-d5f5-4127-99ec-125d53a8a6fb"
     Public Const InterfaceId As String = "e6a87565-f9bb-49b7-93ad-9e94be64f944"

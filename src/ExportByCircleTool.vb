@@ -9,7 +9,7 @@ Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 ''' <summary>
 ''' COM-visible map tool. The user drags a circle on the map, and the circle itself is passed to
-''' frmDrawObjectClip as the clip shape. The GUID here must equal ClassId below.
+''' frmDrawObjectClip as the clip shape. ComClass takes its GUIDs from ClassId below.
 ''' </summary>
 <ProgId("DataPickup.ExportByCircleTool"), _
   ComClass(ExportByCircleTool.ClassId, ExportByCircleTool.InterfaceId, ExportByCircleTool.EventsId)> _

@@ -19,8 +19,8 @@ Public NotInheritable Class ExportByLineTool
 
 #Region "Class ID"
     ''' <summary>
-    ''' COM identity of this tool, distinct from the circle and point tools. These must match the
-    ''' Guid and ComClass attributes above.
+    ''' COM identity of this tool, distinct from the circle and point tools. ComClass above takes
+    ''' these GUIDs.
     ''' </summary>
     Public Const ClassId As String = "293c74ed-68f0-4f48-b402-d024cc54fbd8"
     Public Const InterfaceId As String = "25f744b9-d700-43d2-ab33-5b37f4136b85"

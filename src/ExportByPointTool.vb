@@ -19,7 +19,7 @@ Public NotInheritable Class ExportByPointTool
 
 #Region "Class ID"
     ''' <summary>
-    ''' COM identity of this tool. These must stay equal to the Guid and ComClass attributes and
+    ''' COM identity of this tool. ComClass above takes these, and they must
     ''' differ from the other tools' GUIDs.
     ''' </summary>
     Public Const ClassId As String = "118c9102-5091-48b5-b5d1-b3e3fd27e786"

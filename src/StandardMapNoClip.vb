@@ -18,7 +18,7 @@ Public NotInheritable Class StandardMapNoClip
     Inherits BaseCommand
 
     ''' <summary>
-    ''' This must equal the Guid attribute on the class. Change both together.
+    ''' ComClass on the class takes it.
     ''' </summary>
     Public Const ClassId As String = "995c224d-c2ad-479a-8aee-9811dd3896a5"
     Public Const InterfaceId As String = "fc29a563-abef-40e6-a7ca-ce6daf34f155"

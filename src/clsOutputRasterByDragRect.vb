@@ -85,8 +85,8 @@ Public NotInheritable Class clsOutputRasterByDragRect
         End Try
     End Sub
     ''' <summary>
-    ''' The only constructor that sets m_pMap. The parameterless one leaves it Nothing for the
-    ''' export form.
+    ''' The only constructor that sets m_pMap. The parameterless one leaves it Nothing;
+    ''' the export form takes the hook instead.
     ''' </summary>
     Public Sub New(ByVal pFillSymbol As ISimpleFillSymbol, ByVal pmap As IMap)
         MyBase.New()
@@ -154,8 +154,8 @@ Public NotInheritable Class clsOutputRasterByDragRect
         ' is released.
         pEnvClip = pRubberEnvelope.TrackNew(pActiveView.ScreenDisplay, Nothing)  'track a rubberenvelope
 
-        ' The envelope takes the focus map's spatial reference, while the form below receives
-        ' m_pMap.
+        ' The envelope takes the focus map's spatial reference, and the form below receives
+        ' the hook (the map control).
         pEnvClip.SpatialReference = m_hookHelper.FocusMap.SpatialReference 'set spatial reference
         ' A click without a drag gives an empty envelope, and then no dialog opens.
         If pEnvClip IsNot Nothing And Not pEnvClip.IsEmpty Then

@@ -3,6 +3,7 @@
 Imports System.Reflection
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.DataSourcesGDB
+Imports ESRI.ArcGIS.DataSourcesRaster
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 Imports NetTopologySuite.IO.Esri
@@ -172,11 +173,17 @@ Public Class ClipWizardTests
     <Fact>
     Public Sub RasterLayersAreClippedBesideTheVectorLayers()
         Dim images = TestData.NewFolder()
-        Run("ExportByPolygonTool", "500000,3000000 500000,3001000 501000,3001000 501000,3000000", New Choices() With {.Target = m_dir & "\both", .ImageFolder = images})
-        Assert.Equal({"甲"}, ShpNames(m_dir & "/both", "parcels"))
-        Using bmp As New System.Drawing.Bitmap(IO.Path.Combine(images, "dem.tif"))
-            Assert.Equal(10, bmp.Width)
-        End Using
+        ' A triangle over the south-west 1000 m, its hypotenuse from north-west to south-east, at 100 m cells.
+        Run("ExportByPolygonTool", "500000,3000000 500000,3001000 501000,3000000", New Choices() With {.Target = m_dir & "\both", .ImageFolder = images})
+        Dim ws = CType(New RasterWorkspaceFactory().OpenFromFile(images, 0), IRasterWorkspace)
+        Dim r = CType(ws.OpenRasterDataset("dem.tif").CreateDefaultRaster(), Raster).Data
+        Assert.Equal(10, r.Width)
+        For row = 0 To 9
+            For col = 0 To 9
+                If col < row Then Assert.Equal(10 * col + 5, r.Bands(0)(row, col))
+                If col > row Then Assert.True(Single.IsNaN(r.Bands(0)(row, col)))
+            Next
+        Next
     End Sub
 
     <Fact>

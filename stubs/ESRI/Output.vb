@@ -219,7 +219,7 @@ Namespace ESRI.ArcGIS.Output
         Inherits ExportVectorBase
 
         Protected Overrides Sub WriteFile(ByVal path As String)
-            IO.File.WriteAllText(path, PostScript("%!PS-Adobe-3.0 EPSF-3.0" & vbLf & "%%Creator: Adobe Illustrator(R) 8.0"))
+            IO.File.WriteAllText(path, PostScript("%!PS-Adobe-3.0 EPSF-3.0" & vbLf & "%%Creator: ExportAI stand-in (stubs/ESRI/Output.vb)"))
         End Sub
     End Class
 
