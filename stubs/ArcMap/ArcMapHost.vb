@@ -1,6 +1,7 @@
 ' Stand-in for ArcMap, the program that loads this plug-in: it loads layers into a map, selects
-' features, creates one command with the map, hooks it to a map control and clicks it (or, for a
-' tool, presses the mouse on the map, where the rubber bands find the user's track).
+' features, creates one command with the map, hands in the system database, hooks the command to a
+' map control and clicks it (or, for a tool, presses the mouse on the map, where the rubber bands
+' find the user's track).
 Imports System.Reflection
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Controls
@@ -69,6 +70,7 @@ Public Module ArcMapHost
 
     ''' <summary>Hooks the command to a map control, then clicks it, or presses a tool on the track's first point.</summary>
     Public Sub Run(ByVal cmd As ICommand, ByVal map As Map, ByVal track As IEnumerable(Of IPoint))
+        ConnectSystemDatabase()
         Dim screen = CType(CType(map, IActiveView).ScreenDisplay, ScreenDisplay)
         screen.Track = track.ToList()
         Dim hook As New MapControl(map)
@@ -81,6 +83,20 @@ Public Module ArcMapHost
         Else
             cmd.OnClick()
         End If
+    End Sub
+
+    ''' <summary>Opens the system database, the SQLite file that DATAPICKUP_SYSTEM_DB names (else
+    ''' datapickup-system.db in the temp directory), makes tbUpdateFeatures when it is missing, and
+    ''' hands the plug-in the connection, a command on it and the user, for update mode.</summary>
+    Public Sub ConnectSystemDatabase()
+        Dim file = Environment.GetEnvironmentVariable("DATAPICKUP_SYSTEM_DB")
+        If String.IsNullOrEmpty(file) Then file = IO.Path.Combine(IO.Path.GetTempPath(), "datapickup-system.db")
+        Dim conn As New ADODB.Connection()
+        conn.Open("Data Source=" & file)
+        conn.Execute("create table if not exists tbUpdateFeatures(objectid integer, tableid integer, UserID integer, ProjectName text)")
+        DataPickup.Utilities.gDBConnect = conn
+        DataPickup.Utilities.gcmdSQL = New ADODB.Command() With {.ActiveConnection = conn}
+        DataPickup.Utilities.gUserID = 1
     End Sub
 
     ''' <summary>"x1,y1 x2,y2 ..." as map points.</summary>
