@@ -17,8 +17,7 @@ Public NotInheritable Class SelectedFeaturesExportCmd
     Inherits BaseCommand
 
     ''' <summary>
-    ''' This must equal the Guid attribute on the class, because ComClass and COM registration both
-    ''' publish the class under it. Change both together.
+    ''' ComClass and COM registration both publish the class under this GUID.
     ''' </summary>
     Public Const ClassId As String = "58d26177-b417-4e13-a86a-039febfb2ebb"
     Public Const InterfaceId As String = "2bcd0151-a2c5-43f3-9991-143a24fa6954"

@@ -666,7 +666,7 @@ Public Class frmSelectedObjectClip
             ' The layer collection used by pickupData is rebuilt here from ListBox2. The Next
             ' state then depends on whether an output path is already set.
             Select Case sender.CurrentStepIndex
-                Case 0
+                Case 1
                     GetSelectedLayer()
                     If Trim(TextBox1.Text) = "" Then
                         WizardControl1.NextButtonEnabled = False

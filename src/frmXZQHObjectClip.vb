@@ -311,7 +311,7 @@ Public Class frmXZQHObjectClip
                         ' way.
                         sender.CurrentStepIndex = sender.CurrentStepIndex + 1
                     Else
-                        If Trim(TextBox1.Text) = "" Then
+                        If Trim(txtImageFileName.Text) = "" Then
                             WizardControl1.NextButtonEnabled = False
                         Else
                             WizardControl1.NextButtonEnabled = True
@@ -774,6 +774,9 @@ Public Class frmXZQHObjectClip
                 End If
                 '==================================
                 rs = New ADODB.Recordset
+                Dim cmdName As New ADODB.Command With {.ActiveConnection = gDBConnect, .CommandText = "select objectid from tbUpdateFeatures where ProjectName = ?"}
+                cmdName.Parameters.Append(cmdName.CreateParameter("ProjectName", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, g_FeatureUpdateProjectName))
+                rs.Open(cmdName, , ADODB.CursorTypeEnum.adOpenStatic)
                 If rs Is Nothing Then
                     MsgBox("系统出现错误，错误原因：得不到RS对象。", MsgBoxStyle.OkOnly Or MsgBoxStyle.Critical, "错误信息")
                     rs.Close()

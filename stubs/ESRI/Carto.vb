@@ -42,6 +42,7 @@ Namespace ESRI.ArcGIS.Carto
         Property SelectionSet As ISelectionSet
         Sub SelectFeatures(ByVal Filter As IQueryFilter, ByVal Method As esriSelectionResultEnum, ByVal justOne As Boolean)
         Sub Clear()
+        Sub SelectionChanged()
     End Interface
 
     Public Interface IRasterLayer
@@ -398,6 +399,10 @@ Namespace ESRI.ArcGIS.Carto
 
         Public Sub Clear() Implements IFeatureSelection.Clear
             m_selection = Nothing
+        End Sub
+
+        ''' <summary>Tells the listeners of the selection that it changed; no view here listens.</summary>
+        Public Sub SelectionChanged() Implements IFeatureSelection.SelectionChanged
         End Sub
 
         Public Sub Draw(ByVal g As Graphics, ByVal tr As MapToPixels, ByVal ext As IEnvelope, ByVal index As Integer) Implements IDrawableLayer.Draw

@@ -10,6 +10,7 @@ Namespace ESRI.ArcGIS.esriSystem
         esriInches = 1
         esriPoints = 2
         esriFeet = 3
+        esriYards = 4
         esriMiles = 5
         esriMillimeters = 7
         esriCentimeters = 8

@@ -36,6 +36,13 @@ Namespace WizardBase
         Inherits WizardStep
     End Class
 
+    ''' <summary>The welcome page, with its icon and left panel colour.</summary>
+    Public Class StartStep
+        Inherits WizardStep
+        Public Property Icon As Image
+        Public Property LeftPanelBackColor As Color = SystemColors.ControlDark
+    End Class
+
     Public Class WizardControl
         Inherits UserControl
 
