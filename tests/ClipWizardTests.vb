@@ -88,13 +88,13 @@ Public Class ClipWizardTests
     End Sub
 
     ''' <summary>The NAME values of a written shapefile.</summary>
-    Private Shared Function ShpNames(ByVal folder As String, ByVal layer As String) As String()
+    Friend Shared Function ShpNames(ByVal folder As String, ByVal layer As String) As String()
         Return Shapefile.ReadAllFeatures(IO.Path.Combine(folder, layer & ".shp"), New NetTopologySuite.IO.Esri.Shapefiles.Readers.ShapefileReaderOptions() With {.Encoding = System.Text.Encoding.GetEncoding("GB2312")}).
             Select(Function(f) CStr(f.Attributes("NAME"))).OrderBy(Function(n) n).ToArray()
     End Function
 
     ''' <summary>The NAME values of a class in a geodatabase, read back through its workspace factory.</summary>
-    Private Shared Function GdbNames(ByVal factory As IWorkspaceFactory, ByVal path As String, ByVal layer As String) As String()
+    Friend Shared Function GdbNames(ByVal factory As IWorkspaceFactory, ByVal path As String, ByVal layer As String) As String()
         Dim fc = CType(factory.OpenFromFile(path, 0), IFeatureWorkspace).OpenFeatureClass(layer)
         Dim names As New List(Of String)
         Dim cur = fc.Search(Nothing, False)
