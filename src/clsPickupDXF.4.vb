@@ -313,8 +313,7 @@ ExitHere:
 
     Public Sub Write2DXFEx(ByVal pLayerColl As Collection, ByVal pClipPolygon As IPolygon, ByVal pSpatialReference As ISpatialReference, ByRef sPathName As String, ByVal lstReport As ListBox, ByVal lbLayerMessage As Label, ByVal lbMainMessage As Label, ByVal ProgressBar1 As ProgressBar, ByVal ProgressBar2 As ProgressBar)
 
-        ' Any exception outside DoStrike2DXFEx, such as the progress bar exceeding its Maximum,
-        ' ends the whole run and skips the remaining layers.
+        ' Any exception outside DoStrike2DXFEx ends the whole run and skips the remaining layers.
         Try
             Dim i As Long
             Dim strWhereClause As String
@@ -324,7 +323,11 @@ ExitHere:
             ' VB Collection indexes start at 1.
             For i = 1 To pLayerColl.Count Step 1
                 pFeatureLayer = pLayerColl.Item(i)
-                ProgressBar1.Value = ProgressBar1.Value + 1
+                ' A progress bar already at its maximum (a form sets it there after each region or
+                ' sheet) is ignored, so it does not stop the export.
+                Try
+                    ProgressBar1.Value = ProgressBar1.Value + 1
+                Catch ex As Exception : End Try
                 lbMainMessage.Text = "开始进行矢量图层的数据提取：" & pFeatureLayer.Name & "..."
                 ProgressBar1.Refresh()
                 lbMainMessage.Refresh()

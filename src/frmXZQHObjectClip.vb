@@ -1142,11 +1142,11 @@ Public Class frmXZQHObjectClip
 
                         ' The DXF writers take the whole layer collection in one call and write
                         ' into a scratch workspace. The conversion below then turns that workspace
-                        ' into the file named in TextBox1.
+                        ' into the target file.
                         oPickupDXF.Write2DXFEx(m_pFeatureLayerCollection, pClipPolygon, m_pSpatialReference, sPath, lstReport, lbLayerMessage, lbMainMessage, ProgressBar1, ProgressBar2)
                         ' ~~~加入DXF转换的Code Begin~~ 
                         mpCDistConvert.StrMDB = sPath
-                        mpCDistConvert.StrFile = Me.TextBox1.Text
+                        mpCDistConvert.StrFile = sDatasetPathName
 
                         ret = mpCDistConvert.ConvertMdb2Dwg(lbMainMessage, ProgressBar2)
                         ProgressBar1.Value = ProgressBar1.Maximum
@@ -1176,7 +1176,7 @@ Public Class frmXZQHObjectClip
 
                         ' Writes the final DXF from the scratch workspace, using the template path
                         ' chosen in FrmStrikeCondition.
-                        Call Utilities.writeDXF(Wks1, sDXFpath, TextBox1.Text, lbMainMessage, ProgressBar1, lbLayerMessage, ProgressBar2)
+                        Call Utilities.writeDXF(Wks1, sDXFpath, sDatasetPathName, lbMainMessage, ProgressBar1, lbLayerMessage, ProgressBar2)
 
                         If Not (ret) Then
                             PickupByOneClipGeometry = False

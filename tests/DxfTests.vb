@@ -16,6 +16,86 @@ Public Class DxfTests
         Return IO.Path.Combine(m_dir, table & ".mdb")
     End Function
 
+    ''' <summary>Runs a command from the host on parcels, roads, wells and labels, filling its wizard, and the
+    ''' DXF dialogs with the shipped template, a conversion template and the code field NAME.</summary>
+    Private Function Run(ByVal command As String, ByVal fill As Action(Of Form)) As List(Of String)
+        Dim map = ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir), TestData.Labels(m_dir)}, {})
+        Dim template = IO.Path.Combine(AppDomain.CurrentDomain.SetupInformation.ApplicationBase, "重庆模板2004.dxf")
+        Dim conversion = ConversionTemplate("ExtendAttribute")
+        Dim cmd = ArcMap.ArcMapHost.CreateCommand("DataPickup." & command, map)
+        Dim driver As New FormDriver(Sub(f)
+                                         If TypeOf f Is frmConvertSetting Then
+                                             Dim frm = CType(f, frmConvertSetting)
+                                             frm.ButtonEdit2.Text = template
+                                             frm.ButtonEdit3.Controls.OfType(Of Button)().First().PerformClick()
+                                             frm.cmdOk.PerformClick()
+                                         ElseIf TypeOf f Is FrmStrikeCondition Then
+                                             Dim frm = CType(f, FrmStrikeCondition)
+                                             frm.btnDxf.Text = template
+                                             frm.scaleComboBox.SelectedItem = "500"
+                                             frm.CodeEdit.SelectedItem = "code"
+                                             frm.btnOK.PerformClick()
+                                         ElseIf f.Text = "选择转换模板文件" Then
+                                             FormDriver.ChooseFile(f, conversion)
+                                         ElseIf f.GetType().Name.StartsWith("frm") Then
+                                             fill(f)
+                                             If Not f.IsDisposed Then f.Close()
+                                         Else
+                                             FormDriver.Cancel(f)
+                                         End If
+                                     End Sub)
+        driver.Run(Sub() ArcMap.ArcMapHost.Run(cmd, map, {}))
+        Return driver.Messages
+    End Function
+
+    ''' <summary>A DXF's entities, sorted, each as "TYPE layer x,y ..." (a polyline with its vertices, a text
+    ''' with its string after its place), coordinates to the nearest 10 m.</summary>
+    Private Shared Function Entities(ByVal file As String) As String()
+        Dim lines = IO.File.ReadAllLines(file, Text.Encoding.GetEncoding("GB2312")).Select(Function(l) l.Trim()).ToArray()
+        Dim found As New List(Of String), type = ""
+        Dim i = Array.IndexOf(lines, "ENTITIES") + 1
+        Do Until lines(i) = "0" AndAlso lines(i + 1) = "ENDSEC"
+            Dim code = lines(i), value = lines(i + 1)
+            If code = "0" Then
+                type = value
+                If type <> "VERTEX" AndAlso type <> "SEQEND" Then found.Add(type)
+            ElseIf (code = "8" AndAlso type <> "VERTEX" AndAlso type <> "SEQEND") OrElse code = "1" Then
+                found(found.Count - 1) &= " " & value
+            ElseIf (code = "10" OrElse code = "20") AndAlso type <> "POLYLINE" Then
+                found(found.Count - 1) &= If(code = "10", " ", ",") & CInt(Double.Parse(value, Globalization.CultureInfo.InvariantCulture) / 10) * 10
+            End If
+            i += 2
+        Loop
+        Return found.OrderBy(Function(e) e, StringComparer.Ordinal).ToArray()
+    End Function
+
+    <Fact>
+    Public Sub RegionsAreConvertedEachToItsOwnDxf()
+        Dim msgs = Run("ExportByXZQHCmd", Sub(f)
+                                              Dim frm = CType(f, frmXZQHObjectClip)
+                                              For Each r In {"甲县", "乙县"}
+                                                  frm.CheckedListBox1.SetItemChecked(frm.CheckedListBox1.Items.IndexOf(r), True)
+                                                  frm.CheckedListBox1.SelectedItem = r
+                                              Next
+                                              FormDriver.PressNext(frm.WizardControl1)
+                                              frm.cmdAllIn1.PerformClick()
+                                              FormDriver.PressNext(frm.WizardControl1)
+                                              frm.chbFeatureUnion.Checked = False
+                                              FormDriver.PressNext(frm.WizardControl1)
+                                              frm.TextBox1.Text = m_dir
+                                              frm.optFileDXF.PerformClick()
+                                              frm.optCut.PerformClick()
+                                              FormDriver.PressNext(frm.WizardControl1)
+                                              FormDriver.PressNext(frm.WizardControl1)
+                                          End Sub)
+        Assert.StartsWith("数据转换完成", msgs.Single())
+        Assert.Equal({"POINT wells 500100,3000900", "POINT wells 500700,3000100", "POLYLINE parcels 500000,3000000 500000,3001000 501000,3001000 501000,3000000",
+                      "POLYLINE roads 500000,3000250 501200,3000250"}, Entities(IO.Path.Combine(m_dir, "甲县.dxf")))
+        Assert.Equal({"POLYLINE parcels 501500,3000000 501500,3001000 502500,3001000 502500,3000000", "POLYLINE roads 501300,3000250 502700,3000250"},
+                     Entities(IO.Path.Combine(m_dir, "乙县.dxf")))
+        Assert.Contains("NAME=乙", IO.File.ReadAllText(IO.Path.Combine(m_dir, "乙县.dxf"), Text.Encoding.GetEncoding("GB2312")))
+    End Sub
+
     <Fact>
     Public Sub StrikeConditionRefusesATemplateThatIsNotDxf()
         Dim frm As New FrmStrikeCondition()
