@@ -12,6 +12,8 @@ Namespace ARCSCATTERSYMBOLLib
         Public Sub doSymbolScatterEx(ByVal layer As ILayer, ByVal selectionSet As ISelectionSet, ByVal codeName As String, ByVal targetWorkspace As IWorkspace, ByVal scale As String)
             Dim source = CType(layer, IFeatureLayer).FeatureClass
             Dim target = TargetClass(source, codeName, targetWorkspace, scale)
+            ' Scattered into the workspace that holds the class itself, the shapes are there already.
+            If target Is source Then Return
             Dim codeIn = source.FindField(codeName), codeOut = target.FindField(codeName)
             Dim cursor As ICursor = Nothing
             selectionSet.Search(Nothing, False, cursor)
