@@ -829,9 +829,9 @@ Public Class frmCustomMapNoClip
                 ProgressBar1.Step = 1
                 ProgressBar1.Minimum = 0
                 ProgressBar1.Value = 0
-                ' The extra step leaves room for the raster pass, which advances the same bar.
+                ' The extra steps leave room for the raster pass, which advances the same bar.
                 If m_bHasRaster = True Then
-                    ProgressBar1.Maximum = m_pFeatureLayerCollection.Count + 1
+                    ProgressBar1.Maximum = m_pFeatureLayerCollection.Count + m_pRasterLayerCollection.Count
                 Else
                     ProgressBar1.Maximum = m_pFeatureLayerCollection.Count
                 End If
@@ -868,7 +868,7 @@ Public Class frmCustomMapNoClip
                         dirnfo = New DirectoryInfo(sDatasetPathName)
                         files = dirnfo.GetFiles()
                         For Each file In files
-                            If Path.GetFileNameWithoutExtension(file.Name) = nodeName Then
+                            If IO.Path.GetFileNameWithoutExtension(file.Name) = nodeName Then
                                 lFileSize = lFileSize + file.Length
                             End If
                         Next
@@ -952,8 +952,8 @@ Public Class frmCustomMapNoClip
                         lTotalCount = lTotalCount + recordCount
                     Next
 
-                    Dim file1 As System.IO.FileInfo = New System.IO.FileInfo(sDatasetPathName)
-                    lFileSize = file1.Length
+                    Dim file1 As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(sDatasetPathName)
+                    lFileSize = file1.GetFiles().Sum(Function(f) f.Length)
                     lFileSize = lFileSize / 1000
                     strLayerMessage = "按自定义图幅结合表裁切数据到MDB文件成功。" _
                            & "提取图层数：" & i - 1 _
@@ -1071,7 +1071,7 @@ Public Class frmCustomMapNoClip
                         dirnfo = New DirectoryInfo(txtImageFileName.Text)
                         files = dirnfo.GetFiles()
                         For Each file In files
-                            If Path.GetFileNameWithoutExtension(file.Name) = nodeName Then
+                            If IO.Path.GetFileNameWithoutExtension(file.Name) = nodeName Then
                                 lImageSize = lImageSize + file.Length
                             End If
                         Next

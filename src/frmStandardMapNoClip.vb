@@ -361,7 +361,7 @@ Public Class frmStandardMapNoClip
             pstrTemp = DxtNumConvertTool.GetNewDXTNumber(aa)
             '转换不成功的情况处理
             If pstrTemp = "" Then
-                '转换失败的提示在内部已经给出
+                pstrTemp = aa '不能转换的图号（如大比例尺图号）按输入的列出
             End If
 
         End If
@@ -369,13 +369,13 @@ Public Class frmStandardMapNoClip
         bHas = False
         For i = 0 To Me.lstMapNO.Items.Count - 1
             ' The duplicate check ignores case, so "ab12" and "AB12" count as the same sheet.
-            If UCase(Me.lstMapNO.Items.item(i)) = UCase(aa) Then
+            If UCase(Me.lstMapNO.Items.item(i)) = UCase(pstrTemp) Then
                 bHas = True
                 Exit For
             End If
         Next i
         If bHas = False Then
-            Me.lstMapNO.Items.Add(Trim(aa))
+            Me.lstMapNO.Items.Add(Trim(pstrTemp))
         Else
             MsgBox("你输入的图幅名已经在列表中！", MsgBoxStyle.Information, "错误！")
             Exit Sub
@@ -896,9 +896,9 @@ Public Class frmStandardMapNoClip
                 Me.ProgressBar1.Step = 1
                 Me.ProgressBar1.Minimum = 0
                 Me.ProgressBar1.Value = 0
-                ' One extra slot when rasters follow the feature layers.
+                ' One slot per raster when rasters follow the feature layers.
                 If Me.m_bHasRaster = True Then
-                    Me.ProgressBar1.Maximum = Me.m_pFeatureLayerCollection.Count + 1
+                    Me.ProgressBar1.Maximum = Me.m_pFeatureLayerCollection.Count + Me.m_pRasterLayerCollection.Count
                 Else
                     Me.ProgressBar1.Maximum = Me.m_pFeatureLayerCollection.Count
                 End If
@@ -965,10 +965,7 @@ Public Class frmStandardMapNoClip
                         Me.ProgressBar1.Refresh()
                         Me.lbMainMessage.Refresh()
 
-                        ' This lookup uses the feature class alias, while ListBox2_DoubleClick
-                        ' stores definitions under the layer name. A where clause is found here
-                        ' only when the two names are equal.
-                        pLayerQueryDef = GetLayerQueryDefByLayerName(Me.m_pLayerQueryDefs, pFeatureLayerTemp.FeatureClass.AliasName)
+                        pLayerQueryDef = GetLayerQueryDefByLayerName(Me.m_pLayerQueryDefs, pFeatureLayerTemp.Name)
                         If pLayerQueryDef Is Nothing Then
                             sWhereClause = ""
                         Else
@@ -1035,8 +1032,8 @@ Public Class frmStandardMapNoClip
                         nFGDBLen = nFGDBLen + nFeatureCount
                     Next i
 
-                    Dim pFileInfoTemp As FileInfo = New FileInfo(sDatasetPathName)
-                    nFGDBLen = pFileInfoTemp.Length
+                    Dim pFileInfoTemp As DirectoryInfo = New DirectoryInfo(sDatasetPathName)
+                    nFGDBLen = pFileInfoTemp.GetFiles().Sum(Function(f) f.Length)
 
                     nFGDBLen = nFGDBLen / 1000
 

@@ -39,6 +39,12 @@ Namespace ADODB
             End Get
         End Property
 
+        Public ReadOnly Property RecordCount As Integer
+            Get
+                Throw Closed()
+            End Get
+        End Property
+
         Public ReadOnly Property Fields(ByVal Index As Object) As Object
             Get
                 Throw Closed()

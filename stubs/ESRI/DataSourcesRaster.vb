@@ -43,6 +43,15 @@ Namespace ESRI.ArcGIS.Geodatabase
         RSP_BilinearInterpolation = 1
     End Enum
 
+    Public Enum rstPixelType
+        PT_U1 = 0
+        PT_UCHAR = 3
+        PT_SHORT = 6
+        PT_LONG = 8
+        PT_FLOAT = 9
+        PT_DOUBLE = 10
+    End Enum
+
     Public Interface IRasterDef
         Property Description As String
         Property SpatialReference As ISpatialReference

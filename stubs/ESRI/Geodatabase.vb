@@ -528,6 +528,7 @@ Namespace ESRI.ArcGIS.Geodatabase
         ReadOnly Property IDs As IEnumIDs
         Sub Add(ByVal OID As Integer)
         Sub Search(ByVal QueryFilter As IQueryFilter, ByVal Recycling As Boolean, ByRef Cursor As ICursor)
+        Sub Refresh()
     End Interface
 
     Public Class SelectionSet
@@ -566,6 +567,12 @@ Namespace ESRI.ArcGIS.Geodatabase
 
         Public Sub Search(ByVal QueryFilter As IQueryFilter, ByVal Recycling As Boolean, ByRef Cursor As ICursor) Implements ISelectionSet.Search
             Cursor = Owner.SearchWithin(QueryFilter, OIDs)
+        End Sub
+
+        ''' <summary>Drops the IDs whose rows are gone from the class.</summary>
+        Public Sub Refresh() Implements ISelectionSet.Refresh
+            Dim ids = New HashSet(Of Integer)(Owner.Matching(Nothing, OIDs).Select(Function(r) r.m_oid))
+            OIDs.RemoveAll(Function(id) Not ids.Contains(id))
         End Sub
     End Class
 

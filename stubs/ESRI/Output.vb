@@ -19,6 +19,8 @@ Namespace ESRI.ArcGIS.Output
         esriExportImageTypeBlackMask = 1
         esriExportImageTypeBlackWhite = 2
         esriExportImageTypePseudoColor = 8
+        esriExportImageTypeBiLevelMask = 1
+        esriExportImageTypeBiLevelThreshold = 2
     End Enum
 
     Public Interface IExport

@@ -1,0 +1,150 @@
+' Issue 10: clip and export by map-sheet numbers (StandardMapNoClip, CustomMapNoClip,
+' clsOutputRasterByMapNo), over the neighbouring 1:50,000 sheets J50E001010 and J50E001011
+' (116.25-116.5 and 116.5-116.75 E, 39 50'-40 N).
+Imports ESRI.ArcGIS.Geometry
+Imports NetTopologySuite.Features
+Imports NetTopologySuite.IO.Esri
+
+Public Class MapSheetTests
+    Private Const GkWkt As String = "PROJCS[""CGCS2000_3_Degree_GK_CM_117E"",GEOGCS[""GCS_China_Geodetic_Coordinate_System_2000"",DATUM[""D_China_2000"",SPHEROID[""CGCS2000"",6378137.0,298.257222101]],PRIMEM[""Greenwich"",0.0],UNIT[""Degree"",0.0174532925199433]],PROJECTION[""Gauss_Kruger""],PARAMETER[""False_Easting"",500000.0],PARAMETER[""False_Northing"",0.0],PARAMETER[""Central_Meridian"",117.0],PARAMETER[""Scale_Factor"",1.0],PARAMETER[""Latitude_Of_Origin"",0.0],UNIT[""Meter"",1.0]]"
+    Private Const North As Double = 40, South As Double = 40 - 1 / 6.0
+    Private Shared ReadOnly Gk As SpatialReferenceBase = CType(SpatialReferenceBase.FromWkt(GkWkt), SpatialReferenceBase)
+    Private Shared ReadOnly Geo As SpatialReferenceBase = CType(ArcMap.ArcMapHost.GeographicOf(Gk), SpatialReferenceBase)
+    Private ReadOnly m_dir As String = TestData.NewFolder()
+
+    ''' <summary>Boxes (name, west, south, east, north in degrees) as a polygon shapefile in the system sr.</summary>
+    Private Function Boxes(ByVal name As String, ByVal sr As SpatialReferenceBase, ByVal items As (n As String, w As Double, s As Double, e As Double, nn As Double)()) As String
+        Dim xy = Function(x As Double, y As Double)
+                     Dim p As New ESRI.ArcGIS.Geometry.Point(x, y) With {.SpatialReference = Geo}
+                     p.Project(sr)
+                     Return New NetTopologySuite.Geometries.Coordinate(p.X, p.Y)
+                 End Function
+        Dim ring = Function(b As (n As String, w As Double, s As Double, e As Double, nn As Double)) New NetTopologySuite.Geometries.GeometryFactory().CreatePolygon({xy(b.w, b.s), xy(b.w, b.nn), xy(b.e, b.nn), xy(b.e, b.s), xy(b.w, b.s)})
+        Dim feats = items.Select(Function(b) CType(New Feature(ring(b), New AttributesTable From {{"NAME", b.n}}), IFeature)).ToList()
+        Dim shp = IO.Path.Combine(m_dir, name & ".shp")
+        Shapefile.WriteAllFeatures(feats, shp, sr.ToWkt(), System.Text.Encoding.GetEncoding("GB2312"))
+        Return shp
+    End Function
+
+    ''' <summary>甲 inside the first sheet, 乙 inside the second, 丙 in the sheet south of the first.</summary>
+    Private Function ParcelMap(ByVal sr As SpatialReferenceBase) As ESRI.ArcGIS.Carto.Map
+        Return ArcMap.ArcMapHost.LoadMap({Boxes("parcels", sr, {("甲", 116.35, 39.9, 116.4, 39.95), ("乙", 116.6, 39.9, 116.65, 39.95), ("丙", 116.35, 39.7, 116.4, 39.75)})}, {})
+    End Function
+
+    Private Function ShpNames(ByVal folder As String) As String()
+        Return Shapefile.ReadAllFeatures(IO.Path.Combine(m_dir, folder, "parcels.shp"), New NetTopologySuite.IO.Esri.Shapefiles.Readers.ShapefileReaderOptions() With {.Encoding = System.Text.Encoding.GetEncoding("GB2312")}).
+            Select(Function(f) CStr(f.Attributes("NAME"))).ToArray()
+    End Function
+
+    ''' <summary>Answers the number box, the file dialogs (the log goes to log.txt) and the closing question.</summary>
+    Private Function Answer(ByVal f As Form, ByVal typed As Queue(Of String), ByVal txt As String) As Boolean
+        If f.Text = "输入图号" Then
+            f.Controls.OfType(Of TextBox)().Single().Text = typed.Dequeue()
+            f.Controls.OfType(Of Button)().First(Function(b) b.Text = "OK").PerformClick()
+        ElseIf f.Text.Contains("日志") Then
+            FormDriver.ChooseFile(f, IO.Path.Combine(m_dir, "log.txt"))
+        ElseIf f.Text = "加载数据" OrElse f.Text.Contains("文本文件") Then
+            FormDriver.ChooseFile(f, txt)
+        Else
+            Return False
+        End If
+        Return True
+    End Function
+
+    Private Sub Run(ByVal command As String, ByVal map As ESRI.ArcGIS.Carto.Map, ByVal fill As Action(Of Form), ByVal typed As Queue(Of String), Optional ByVal txt As String = "")
+        Dim cmd = ArcMap.ArcMapHost.CreateCommand("DataPickup." & command, map)
+        Dim driver As New FormDriver(Sub(f)
+                                         If Not Answer(f, typed, txt) Then fill(f)
+                                     End Sub)
+        driver.Run(Sub() ArcMap.ArcMapHost.Run(cmd, map, New List(Of IPoint)))
+    End Sub
+
+    ''' <summary>From the first page on: all layers, SHP into the test folder, one folder per sheet.</summary>
+    Private Sub ToShapefiles(ByVal w As WizardBase.WizardControl, ByVal allIn As Button, ByVal shp As RadioButton, ByVal target As TextBox)
+        FormDriver.PressNext(w)
+        allIn.PerformClick()
+        FormDriver.PressNext(w)
+        FormDriver.PressNext(w)
+        shp.PerformClick()
+        target.Text = m_dir
+        FormDriver.PressNext(w)
+        FormDriver.PressNext(w)
+    End Sub
+
+    <Fact>
+    Public Sub StandardSheetsTypedOldOrImportedClipOneFolderEachAndTheUnreadableIsLogged()
+        Dim txt = IO.Path.Combine(m_dir, "nos.txt")
+        IO.File.WriteAllLines(txt, {"J50E001011", "XYZ"})
+        Dim listed As String() = Nothing
+        Dim fill = Sub(f As Form)
+                       Dim frm = CType(f, frmStandardMapNoClip)
+                       frm.Button1.PerformClick()
+                       frm.Button3.PerformClick()
+                       listed = frm.lstMapNO.Items.Cast(Of String)().ToArray()
+                       ToShapefiles(frm.WizardControl1, frm.cmdAllIn1, frm.optSHP, frm.TextBox1)
+                   End Sub
+        Run("StandardMapNoClip", ParcelMap(Gk), fill, New Queue(Of String)({"J-50-5-乙"}), txt)
+        Assert.Equal({"J50E001010", "J50E001011", "XYZ"}, listed)
+        Assert.Equal({"甲"}, ShpNames("J50E001010"))
+        Assert.Equal({"乙"}, ShpNames("J50E001011"))
+        Assert.False(IO.Directory.Exists(IO.Path.Combine(m_dir, "XYZ")))
+        Assert.Contains("不能得到图号为 XYZ 的多边形数据", IO.File.ReadAllText(IO.Path.Combine(m_dir, "log.txt")))
+    End Sub
+
+    <Fact>
+    Public Sub SheetIndexLayerOfTwoPolygonsClipsOneFolderPerSheetNamedByTheField()
+        Dim index = Boxes("index", Gk, {("J50E001010", 116.25, South, 116.5, North), ("J50E001011", 116.5, South, 116.75, North)})
+        Dim fill = Sub(f As Form)
+                       Dim frm = CType(f, frmCustomMapNoClip)
+                       frm.Button1.PerformClick()
+                       frm.ComboBox2.SelectedItem = "NAME"
+                       ToShapefiles(frm.WizardControl1, frm.cmdAllIn1, frm.optSHP, frm.TextBox1)
+                   End Sub
+        Run("CustomMapNoClip", ParcelMap(Gk), fill, Nothing, index)
+        Assert.Equal({"甲"}, ShpNames("J50E001010"))
+        Assert.Equal({"乙"}, ShpNames("J50E001011"))
+    End Sub
+
+    <Fact>
+    Public Sub SheetImagesOfAGeographicMapCoverTheirSheets()
+        Dim fill = Sub(f As Form)
+                       Dim frm = CType(f, frmOutputRasterByMapNo)
+                       frm.Button1.PerformClick()
+                       frm.Button1.PerformClick()
+                       frm.TextBox1.Text = m_dir
+                       frm.RadioButton9.PerformClick()
+                       frm.OK_Button.PerformClick()
+                   End Sub
+        Run("clsOutputRasterByMapNo", ParcelMap(Geo), fill, New Queue(Of String)({"J50E001010", "J50E001011"}))
+        For Each sheet In {("J50E001010", 116.25), ("J50E001011", 116.5)}
+            Dim w = IO.File.ReadAllLines(IO.Path.Combine(m_dir, sheet.Item1 & ".pgw")).Select(Function(l) Double.Parse(l)).ToArray()
+            Using bmp As New System.Drawing.Bitmap(IO.Path.Combine(m_dir, sheet.Item1 & ".png"))
+                Dim edges = {w(4) - w(0) / 2, w(5) - w(3) / 2, w(4) + w(0) * (bmp.Width - 0.5), w(5) + w(3) * (bmp.Height - 0.5)}
+                Assert.Equal({sheet.Item2, North, sheet.Item2 + 0.25, Math.Round(South, 6)}, edges.Select(Function(v) Math.Round(v, 6)))
+            End Using
+        Next
+    End Sub
+
+    <Theory>
+    <InlineData("J50", 114, 36, 120, 40)>
+    <InlineData("J50D010010", 118.5, 36 + 2 / 3.0, 119, 37)>
+    <InlineData("J50E001011", 116.5, South, 116.75, North)>
+    <InlineData("H49H192001", 108, 28, 108 + 1 / 32.0, 28 + 1 / 48.0)>
+    Public Sub SheetCornersFollowTheNumber(ByVal no As String, ByVal west As Double, ByVal south As Double, ByVal east As Double, ByVal north As Double)
+        Dim env = Utilities.GetPolygonForMapNum(no, Geo, Geo).Envelope
+        Assert.Equal(west, env.XMin, 6) : Assert.Equal(south, env.YMin, 6)
+        Assert.Equal(east, env.XMax, 6) : Assert.Equal(north, env.YMax, 6)
+    End Sub
+
+    <Theory>
+    <InlineData("J-50-5-乙", "J50E001010")>
+    <InlineData("J-50-5-乙-3", "J50F002019")>
+    <InlineData("J-50-13", "J50D002001")>
+    <InlineData("J-50-[6]", "J50C002002")>
+    <InlineData("J-50-1-(10)", "J50G002002")>
+    <InlineData("10-50-甲", "J50B001001")>
+    <InlineData("3810.0-25.5", "")>
+    Public Sub OldNumbersConvertToNewOnes(ByVal old As String, ByVal converted As String)
+        Assert.Equal(converted, New clsDXTNumConvert().GetNewDXTNumber(old))
+    End Sub
+End Class
