@@ -649,6 +649,7 @@ Public Class frmCustomMapNoClip
                 bolExpDXF = False
             End If
             If OptionUpdate.Checked = True Then  '用于更新数据
+                g_FeatureUpdateProjectName = Trim(tbUpdateProjectName.Text)
             End If
             strMapNoPath = ""
             datasetPath = ""

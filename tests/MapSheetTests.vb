@@ -1,9 +1,12 @@
 ' Issue 10: clip and export by map-sheet numbers (StandardMapNoClip, CustomMapNoClip,
 ' clsOutputRasterByMapNo), over the neighbouring 1:50,000 sheets J50E001010 and J50E001011
 ' (116.25-116.5 and 116.5-116.75 E, 39 50'-40 N).
+Imports ESRI.ArcGIS.DataSourcesFile
+Imports ESRI.ArcGIS.DataSourcesGDB
+Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
-Imports NetTopologySuite.Features
-Imports NetTopologySuite.IO.Esri
+Imports NF = NetTopologySuite.Features
+Imports NTS = NetTopologySuite.Geometries
 
 Public Class MapSheetTests
     Private Const GkWkt As String = "PROJCS[""CGCS2000_3_Degree_GK_CM_117E"",GEOGCS[""GCS_China_Geodetic_Coordinate_System_2000"",DATUM[""D_China_2000"",SPHEROID[""CGCS2000"",6378137.0,298.257222101]],PRIMEM[""Greenwich"",0.0],UNIT[""Degree"",0.0174532925199433]],PROJECTION[""Gauss_Kruger""],PARAMETER[""False_Easting"",500000.0],PARAMETER[""False_Northing"",0.0],PARAMETER[""Central_Meridian"",117.0],PARAMETER[""Scale_Factor"",1.0],PARAMETER[""Latitude_Of_Origin"",0.0],UNIT[""Meter"",1.0]]"
@@ -17,12 +20,12 @@ Public Class MapSheetTests
         Dim xy = Function(x As Double, y As Double)
                      Dim p As New ESRI.ArcGIS.Geometry.Point(x, y) With {.SpatialReference = Geo}
                      p.Project(sr)
-                     Return New NetTopologySuite.Geometries.Coordinate(p.X, p.Y)
+                     Return New NTS.Coordinate(p.X, p.Y)
                  End Function
-        Dim ring = Function(b As (n As String, w As Double, s As Double, e As Double, nn As Double)) New NetTopologySuite.Geometries.GeometryFactory().CreatePolygon({xy(b.w, b.s), xy(b.w, b.nn), xy(b.e, b.nn), xy(b.e, b.s), xy(b.w, b.s)})
-        Dim feats = items.Select(Function(b) CType(New Feature(ring(b), New AttributesTable From {{"NAME", b.n}}), IFeature)).ToList()
+        Dim feats = items.Select(Function(b) CType(New NF.Feature(New NTS.GeometryFactory().CreatePolygon({xy(b.w, b.s), xy(b.w, b.nn), xy(b.e, b.nn), xy(b.e, b.s), xy(b.w, b.s)}),
+                                                               New NF.AttributesTable From {{"NAME", b.n}}), NF.IFeature)).ToList()
         Dim shp = IO.Path.Combine(m_dir, name & ".shp")
-        Shapefile.WriteAllFeatures(feats, shp, sr.ToWkt(), System.Text.Encoding.GetEncoding("GB2312"))
+        NetTopologySuite.IO.Esri.Shapefile.WriteAllFeatures(feats, shp, sr.ToWkt(), System.Text.Encoding.GetEncoding("GB2312"))
         Return shp
     End Function
 
@@ -31,12 +34,19 @@ Public Class MapSheetTests
         Return ArcMap.ArcMapHost.LoadMap({Boxes("parcels", sr, {("甲", 116.35, 39.9, 116.4, 39.95), ("乙", 116.6, 39.9, 116.65, 39.95), ("丙", 116.35, 39.7, 116.4, 39.75)})}, {})
     End Function
 
-    Private Function ShpNames(ByVal folder As String) As String()
-        Return Shapefile.ReadAllFeatures(IO.Path.Combine(m_dir, folder, "parcels.shp"), New NetTopologySuite.IO.Esri.Shapefiles.Readers.ShapefileReaderOptions() With {.Encoding = System.Text.Encoding.GetEncoding("GB2312")}).
-            Select(Function(f) CStr(f.Attributes("NAME"))).ToArray()
+    ''' <summary>The NAME values of the parcels written for a sheet, read back through a workspace factory.</summary>
+    Private Function Names(ByVal factory As IWorkspaceFactory, ByVal path As String) As String()
+        Dim fc = CType(factory.OpenFromFile(IO.Path.Combine(m_dir, path), 0), IFeatureWorkspace).OpenFeatureClass("parcels")
+        Dim cur = fc.Search(Nothing, False), found As New List(Of String)
+        Dim f = cur.NextFeature()
+        Do While f IsNot Nothing
+            found.Add(CStr(f.Value(fc.FindField("NAME"))))
+            f = cur.NextFeature()
+        Loop
+        Return found.ToArray()
     End Function
 
-    ''' <summary>Answers the number box, the file dialogs (the log goes to log.txt) and the closing question.</summary>
+    ''' <summary>Answers the number box and the file dialogs (the log goes to log.txt); other forms go to fill.</summary>
     Private Function Answer(ByVal f As Form, ByVal typed As Queue(Of String), ByVal txt As String) As Boolean
         If f.Text = "输入图号" Then
             f.Controls.OfType(Of TextBox)().Single().Text = typed.Dequeue()
@@ -59,13 +69,14 @@ Public Class MapSheetTests
         driver.Run(Sub() ArcMap.ArcMapHost.Run(cmd, map, New List(Of IPoint)))
     End Sub
 
-    ''' <summary>From the first page on: all layers, SHP into the test folder, one folder per sheet.</summary>
-    Private Sub ToShapefiles(ByVal w As WizardBase.WizardControl, ByVal allIn As Button, ByVal shp As RadioButton, ByVal target As TextBox)
+    ''' <summary>From the first page on: all layers, the format into the test folder, one output per sheet.</summary>
+    Private Sub Output(ByVal w As WizardBase.WizardControl, ByVal allIn As Button, ByVal format As RadioButton, ByVal target As TextBox, Optional ByVal update As Action = Nothing)
         FormDriver.PressNext(w)
         allIn.PerformClick()
         FormDriver.PressNext(w)
         FormDriver.PressNext(w)
-        shp.PerformClick()
+        format.PerformClick()
+        update?.Invoke()
         target.Text = m_dir
         FormDriver.PressNext(w)
         FormDriver.PressNext(w)
@@ -81,28 +92,33 @@ Public Class MapSheetTests
                        frm.Button1.PerformClick()
                        frm.Button3.PerformClick()
                        listed = frm.lstMapNO.Items.Cast(Of String)().ToArray()
-                       ToShapefiles(frm.WizardControl1, frm.cmdAllIn1, frm.optSHP, frm.TextBox1)
+                       Output(frm.WizardControl1, frm.cmdAllIn1, frm.optSHP, frm.TextBox1)
                    End Sub
         Run("StandardMapNoClip", ParcelMap(Gk), fill, New Queue(Of String)({"J-50-5-乙"}), txt)
         Assert.Equal({"J50E001010", "J50E001011", "XYZ"}, listed)
-        Assert.Equal({"甲"}, ShpNames("J50E001010"))
-        Assert.Equal({"乙"}, ShpNames("J50E001011"))
+        Assert.Equal({"甲"}, Names(New ShapefileWorkspaceFactory(), "J50E001010"))
+        Assert.Equal({"乙"}, Names(New ShapefileWorkspaceFactory(), "J50E001011"))
         Assert.False(IO.Directory.Exists(IO.Path.Combine(m_dir, "XYZ")))
         Assert.Contains("不能得到图号为 XYZ 的多边形数据", IO.File.ReadAllText(IO.Path.Combine(m_dir, "log.txt")))
     End Sub
 
     <Fact>
-    Public Sub SheetIndexLayerOfTwoPolygonsClipsOneFolderPerSheetNamedByTheField()
+    Public Sub SheetIndexLayerOfTwoPolygonsGivesOneDatabasePerSheetNamedByTheFieldAndRecordsTheUpdateProject()
+        Dim project = "sheets-" & IO.Path.GetFileName(m_dir)
         Dim index = Boxes("index", Gk, {("J50E001010", 116.25, South, 116.5, North), ("J50E001011", 116.5, South, 116.75, North)})
         Dim fill = Sub(f As Form)
                        Dim frm = CType(f, frmCustomMapNoClip)
                        frm.Button1.PerformClick()
                        frm.ComboBox2.SelectedItem = "NAME"
-                       ToShapefiles(frm.WizardControl1, frm.cmdAllIn1, frm.optSHP, frm.TextBox1)
+                       frm.tbUpdateProjectName.Text = project
+                       Output(frm.WizardControl1, frm.cmdAllIn1, frm.optFileGDB, frm.TextBox1, Sub() frm.OptionUpdate.Checked = True)
                    End Sub
         Run("CustomMapNoClip", ParcelMap(Gk), fill, Nothing, index)
-        Assert.Equal({"甲"}, ShpNames("J50E001010"))
-        Assert.Equal({"乙"}, ShpNames("J50E001011"))
+        Assert.Equal({"甲"}, Names(New FileGDBWorkspaceFactory(), "J50E001010.gdb"))
+        Assert.Equal({"乙"}, Names(New FileGDBWorkspaceFactory(), "J50E001011.gdb"))
+        Dim cmd As New ADODB.Command() With {.ActiveConnection = Utilities.gDBConnect, .CommandText = "select count(*) from tbUpdateFeatures where ProjectName = ?"}
+        cmd.Parameters.Append(cmd.CreateParameter("ProjectName", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, project))
+        Assert.Equal(2, CInt(cmd.Execute().Fields(0)))
     End Sub
 
     <Fact>
