@@ -3,6 +3,7 @@
 Imports ESRI.ArcGIS.DataSourcesGDB
 Imports ESRI.ArcGIS.esriSystem
 Imports ESRI.ArcGIS.Geodatabase
+Imports NF = NetTopologySuite.Features
 
 Public Class DxfTests
     Private ReadOnly m_dir As String = TestData.NewFolder()
@@ -16,42 +17,53 @@ Public Class DxfTests
         Return IO.Path.Combine(m_dir, table & ".mdb")
     End Function
 
-    ''' <summary>Runs a command from the host on parcels, roads, wells and labels, filling its wizard, and the
-    ''' DXF dialogs with the shipped template, a conversion template and the code field NAME.</summary>
+    ''' <summary>A sheet index: H1 over parcel 甲, the wells and label 注记甲 (X0 - 200 to X0 + 1300), H2 over
+    ''' parcel 乙 (X0 + 1400 to X0 + 2900), both from Y0 - 200 to Y0 + 1300.</summary>
+    Private Function Sheets() As String
+        Dim shp = IO.Path.Combine(m_dir, "sheets.shp")
+        NetTopologySuite.IO.Esri.Shapefile.WriteAllFeatures({"H1", "H2"}.Select(Function(n, i) CType(New NF.Feature(TestData.Square(TestData.X0 - 200 + 1600 * i, TestData.Y0 - 200, 1500),
+                                                                                                   New NF.AttributesTable From {{"NAME", n}}), NF.IFeature)), shp, TestData.UtmWkt)
+        Return shp
+    End Function
+
+    ''' <summary>Runs a command from the host on parcels, roads, wells and labels, filling its wizard; the DXF
+    ''' dialogs get the shipped template, a conversion template with ExtendAttribute, 1:500 and the code
+    ''' field, and the data loader the sheet index.</summary>
     Private Function Run(ByVal command As String, ByVal fill As Action(Of Form)) As List(Of String)
         Dim map = ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir), TestData.Labels(m_dir)}, {})
         Dim template = IO.Path.Combine(AppDomain.CurrentDomain.SetupInformation.ApplicationBase, "重庆模板2004.dxf")
         Dim conversion = ConversionTemplate("ExtendAttribute")
         Dim cmd = ArcMap.ArcMapHost.CreateCommand("DataPickup." & command, map)
-        Dim driver As New FormDriver(Sub(f)
-                                         If TypeOf f Is frmConvertSetting Then
-                                             Dim frm = CType(f, frmConvertSetting)
-                                             frm.ButtonEdit2.Text = template
-                                             frm.ButtonEdit3.Controls.OfType(Of Button)().First().PerformClick()
-                                             frm.cmdOk.PerformClick()
-                                         ElseIf TypeOf f Is FrmStrikeCondition Then
-                                             Dim frm = CType(f, FrmStrikeCondition)
-                                             frm.btnDxf.Text = template
-                                             frm.scaleComboBox.SelectedItem = "500"
-                                             frm.CodeEdit.SelectedItem = "code"
-                                             frm.btnOK.PerformClick()
-                                         ElseIf f.Text = "选择转换模板文件" Then
-                                             FormDriver.ChooseFile(f, conversion)
-                                         ElseIf f.GetType().Name.StartsWith("frm") Then
-                                             fill(f)
-                                             If Not f.IsDisposed Then f.Close()
-                                         Else
-                                             FormDriver.Cancel(f)
-                                         End If
-                                     End Sub)
+        Dim driver As New FormDriver(
+            Sub(f)
+                If TypeOf f Is frmConvertSetting Then
+                    Dim frm = CType(f, frmConvertSetting)
+                    frm.ButtonEdit2.Text = template
+                    frm.ButtonEdit3.Controls.OfType(Of Button)().First().PerformClick()
+                    frm.cmdOk.PerformClick()
+                ElseIf TypeOf f Is FrmStrikeCondition Then
+                    Dim frm = CType(f, FrmStrikeCondition)
+                    frm.btnDxf.Text = template
+                    frm.scaleComboBox.SelectedItem = "500"
+                    frm.CodeEdit.SelectedItem = "code"
+                    frm.btnOK.PerformClick()
+                ElseIf f.Text = "选择转换模板文件" OrElse f.Text = "加载数据" Then
+                    FormDriver.ChooseFile(f, If(f.Text = "加载数据", Sheets(), conversion))
+                ElseIf f.GetType().Name.StartsWith("frm") Then
+                    fill(f)
+                    If Not f.IsDisposed Then f.Close()
+                Else
+                    FormDriver.Cancel(f)
+                End If
+            End Sub)
         driver.Run(Sub() ArcMap.ArcMapHost.Run(cmd, map, {}))
         Return driver.Messages
     End Function
 
-    ''' <summary>A DXF's entities, sorted, each as "TYPE layer x,y ..." (a polyline with its vertices, a text
-    ''' with its string after its place), coordinates to the nearest 10 m.</summary>
-    Private Shared Function Entities(ByVal file As String) As String()
-        Dim lines = IO.File.ReadAllLines(file, Text.Encoding.GetEncoding("GB2312")).Select(Function(l) l.Trim()).ToArray()
+    ''' <summary>The entities of a DXF written to the test folder, sorted, each as "TYPE layer x,y ..." (a polyline
+    ''' with its vertices, a text with its place and string), in metres from (X0, Y0) to the nearest 10.</summary>
+    Private Function Entities(ByVal name As String) As String()
+        Dim lines = IO.File.ReadAllLines(IO.Path.Combine(m_dir, name), Text.Encoding.GetEncoding("GB2312")).Select(Function(l) l.Trim()).ToArray()
         Dim found As New List(Of String), type = ""
         Dim i = Array.IndexOf(lines, "ENTITIES") + 1
         Do Until lines(i) = "0" AndAlso lines(i + 1) = "ENDSEC"
@@ -62,7 +74,8 @@ Public Class DxfTests
             ElseIf (code = "8" AndAlso type <> "VERTEX" AndAlso type <> "SEQEND") OrElse code = "1" Then
                 found(found.Count - 1) &= " " & value
             ElseIf (code = "10" OrElse code = "20") AndAlso type <> "POLYLINE" Then
-                found(found.Count - 1) &= If(code = "10", " ", ",") & CInt(Double.Parse(value, Globalization.CultureInfo.InvariantCulture) / 10) * 10
+                Dim v = Double.Parse(value, Globalization.CultureInfo.InvariantCulture) - If(code = "10", TestData.X0, TestData.Y0)
+                found(found.Count - 1) &= If(code = "10", " ", ",") & CInt(v / 10) * 10
             End If
             i += 2
         Loop
@@ -71,41 +84,63 @@ Public Class DxfTests
 
     <Fact>
     Public Sub RegionsAreConvertedEachToItsOwnDxf()
-        Dim msgs = Run("ExportByXZQHCmd", Sub(f)
-                                              Dim frm = CType(f, frmXZQHObjectClip)
-                                              For Each r In {"甲县", "乙县"}
-                                                  frm.CheckedListBox1.SetItemChecked(frm.CheckedListBox1.Items.IndexOf(r), True)
-                                                  frm.CheckedListBox1.SelectedItem = r
-                                              Next
-                                              FormDriver.PressNext(frm.WizardControl1)
-                                              frm.cmdAllIn1.PerformClick()
-                                              FormDriver.PressNext(frm.WizardControl1)
-                                              frm.chbFeatureUnion.Checked = False
-                                              FormDriver.PressNext(frm.WizardControl1)
-                                              frm.TextBox1.Text = m_dir
-                                              frm.optFileDXF.PerformClick()
-                                              frm.optCut.PerformClick()
-                                              FormDriver.PressNext(frm.WizardControl1)
-                                              FormDriver.PressNext(frm.WizardControl1)
-                                          End Sub)
+        Dim msgs = Run("ExportByXZQHCmd",
+            Sub(f)
+                Dim frm = CType(f, frmXZQHObjectClip)
+                For Each r In {"甲县", "乙县"}
+                    frm.CheckedListBox1.SetItemChecked(frm.CheckedListBox1.Items.IndexOf(r), True)
+                    frm.CheckedListBox1.SelectedItem = r
+                Next
+                FormDriver.PressNext(frm.WizardControl1)
+                frm.cmdAllIn1.PerformClick()
+                FormDriver.PressNext(frm.WizardControl1)
+                FormDriver.PressNext(frm.WizardControl1)
+                frm.TextBox1.Text = m_dir
+                frm.optFileDXF.PerformClick()
+                frm.optCut.PerformClick()
+                FormDriver.PressNext(frm.WizardControl1)
+                FormDriver.PressNext(frm.WizardControl1)
+            End Sub)
         Assert.StartsWith("数据转换完成", msgs.Single())
-        Assert.Equal({"POINT wells 500100,3000900", "POINT wells 500700,3000100", "POLYLINE parcels 500000,3000000 500000,3001000 501000,3001000 501000,3000000",
-                      "POLYLINE roads 500000,3000250 501200,3000250"}, Entities(IO.Path.Combine(m_dir, "甲县.dxf")))
-        Assert.Equal({"POLYLINE parcels 501500,3000000 501500,3001000 502500,3001000 502500,3000000", "POLYLINE roads 501300,3000250 502700,3000250"},
-                     Entities(IO.Path.Combine(m_dir, "乙县.dxf")))
+        Assert.Equal({"POINT wells 100,900", "POINT wells 700,100", "POLYLINE parcels 0,0 0,1000 1000,1000 1000,0", "POLYLINE roads 0,250 1200,250"}, Entities("甲县.dxf"))
+        Assert.Equal({"POLYLINE parcels 1500,0 1500,1000 2500,1000 2500,0", "POLYLINE roads 1300,250 2700,250"}, Entities("乙县.dxf"))
         Assert.Contains("NAME=乙", IO.File.ReadAllText(IO.Path.Combine(m_dir, "乙县.dxf"), Text.Encoding.GetEncoding("GB2312")))
+    End Sub
+
+    <Fact>
+    Public Sub SheetsAreExplodedEachToItsOwnDxf()
+        Dim msgs = Run("CustomMapNoClip",
+            Sub(f)
+                Dim frm = CType(f, frmCustomMapNoClip)
+                frm.Button1.PerformClick()
+                frm.ComboBox2.SelectedItem = "NAME"
+                FormDriver.PressNext(frm.WizardControl1)
+                frm.cmdAllIn1.PerformClick()
+                FormDriver.PressNext(frm.WizardControl1)
+                FormDriver.PressNext(frm.WizardControl1)
+                frm.TextBox1.Text = m_dir
+                frm.optFileDXF.PerformClick()
+                frm.optOut.PerformClick()
+                FormDriver.PressNext(frm.WizardControl1)
+                FormDriver.PressNext(frm.WizardControl1)
+            End Sub)
+        Assert.StartsWith("数据转换完成", msgs.Single())
+        Assert.Equal({"POINT wells 100,900", "POINT wells 700,100", "POLYLINE parcels 0,0 0,1000 1000,1000 1000,0", "POLYLINE roads 0,250 1300,250",
+                      "TEXT labels 1200,100 注记甲"}, Entities("H1.dxf"))
+        Assert.Equal({"POLYLINE parcels 1500,0 1500,1000 2500,1000 2500,0", "POLYLINE roads 1400,250 2900,250"}, Entities("H2.dxf"))
     End Sub
 
     <Fact>
     Public Sub StrikeConditionRefusesATemplateThatIsNotDxf()
         Dim frm As New FrmStrikeCondition()
-        Dim driver As New FormDriver(Sub(f)
-                                         frm.btnDxf.Text = IO.Path.Combine(m_dir, "模板.txt")
-                                         frm.scaleComboBox.SelectedIndex = 0
-                                         frm.CodeEdit.SelectedIndex = 0
-                                         frm.btnOK.PerformClick()
-                                         frm.Close()
-                                     End Sub)
+        Dim driver As New FormDriver(
+            Sub(f)
+                frm.btnDxf.Text = IO.Path.Combine(m_dir, "模板.txt")
+                frm.scaleComboBox.SelectedIndex = 0
+                frm.CodeEdit.SelectedIndex = 0
+                frm.btnOK.PerformClick()
+                frm.Close()
+            End Sub)
         driver.Run(Sub() frm.ShowDialog())
         Assert.Equal({"请确认选择的是DXF文件？"}, driver.Messages)
         Assert.False(frm.diaglogResult)
@@ -117,14 +152,15 @@ Public Class DxfTests
         Dim convert As New CDistConvert()
         Dim frm As New frmConvertSetting()
         frm.InitForm(convert)
-        Dim driver As New FormDriver(Sub(f)
-                                         If f Is frm Then
-                                             frm.ButtonEdit3.Controls.OfType(Of Button)().First().PerformClick()
-                                             frm.Close()
-                                         Else
-                                             FormDriver.ChooseFile(f, mdb)
-                                         End If
-                                     End Sub)
+        Dim driver As New FormDriver(
+            Sub(f)
+                If f IsNot frm Then
+                    FormDriver.ChooseFile(f, mdb)
+                    Return
+                End If
+                frm.ButtonEdit3.Controls.OfType(Of Button)().First().PerformClick()
+                frm.Close()
+            End Sub)
         driver.Run(Sub() frm.ShowDialog())
         Assert.Equal({"打开扩展属性表错误,请检查转换模板数据库！"}, driver.Messages)
         Assert.Null(convert.m_ipTable)
