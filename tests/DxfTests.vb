@@ -60,6 +60,21 @@ Public Class DxfTests
         Return driver.Messages
     End Function
 
+    ''' <summary>From the region or sheet page on: every layer, then DXF output one way into the test folder.</summary>
+    Private Sub DxfOutput(ByVal frm As Form, ByVal way As RadioButton)
+        Dim find = Function(name As String) frm.Controls.Find(name, True)(0)
+        Dim w = CType(find("WizardControl1"), WizardBase.WizardControl)
+        FormDriver.PressNext(w)
+        CType(find("cmdAllIn1"), Button).PerformClick()
+        FormDriver.PressNext(w)
+        FormDriver.PressNext(w)
+        find("TextBox1").Text = m_dir
+        CType(find("optFileDXF"), RadioButton).PerformClick()
+        way.PerformClick()
+        FormDriver.PressNext(w)
+        FormDriver.PressNext(w)
+    End Sub
+
     ''' <summary>The entities of a DXF written to the test folder, sorted, each as "TYPE layer x,y ..." (a polyline
     ''' with its vertices, a text with its place and string), in metres from (X0, Y0) to the nearest 10.</summary>
     Private Function Entities(ByVal name As String) As String()
@@ -91,15 +106,7 @@ Public Class DxfTests
                     frm.CheckedListBox1.SetItemChecked(frm.CheckedListBox1.Items.IndexOf(r), True)
                     frm.CheckedListBox1.SelectedItem = r
                 Next
-                FormDriver.PressNext(frm.WizardControl1)
-                frm.cmdAllIn1.PerformClick()
-                FormDriver.PressNext(frm.WizardControl1)
-                FormDriver.PressNext(frm.WizardControl1)
-                frm.TextBox1.Text = m_dir
-                frm.optFileDXF.PerformClick()
-                frm.optCut.PerformClick()
-                FormDriver.PressNext(frm.WizardControl1)
-                FormDriver.PressNext(frm.WizardControl1)
+                DxfOutput(frm, frm.optCut)
             End Sub)
         Assert.StartsWith("数据转换完成", msgs.Single())
         Assert.Equal({"POINT wells 100,900", "POINT wells 700,100", "POLYLINE parcels 0,0 0,1000 1000,1000 1000,0", "POLYLINE roads 0,250 1200,250"}, Entities("甲县.dxf"))
@@ -114,15 +121,7 @@ Public Class DxfTests
                 Dim frm = CType(f, frmCustomMapNoClip)
                 frm.Button1.PerformClick()
                 frm.ComboBox2.SelectedItem = "NAME"
-                FormDriver.PressNext(frm.WizardControl1)
-                frm.cmdAllIn1.PerformClick()
-                FormDriver.PressNext(frm.WizardControl1)
-                FormDriver.PressNext(frm.WizardControl1)
-                frm.TextBox1.Text = m_dir
-                frm.optFileDXF.PerformClick()
-                frm.optOut.PerformClick()
-                FormDriver.PressNext(frm.WizardControl1)
-                FormDriver.PressNext(frm.WizardControl1)
+                DxfOutput(frm, frm.optOut)
             End Sub)
         Assert.StartsWith("数据转换完成", msgs.Single())
         Assert.Equal({"POINT wells 100,900", "POINT wells 700,100", "POLYLINE parcels 0,0 0,1000 1000,1000 1000,0", "POLYLINE roads 0,250 1300,250",
