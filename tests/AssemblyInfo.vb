@@ -1,1 +1,2 @@
 <Assembly: Xunit.CollectionBehavior(DisableTestParallelization:=True)>
+<Assembly: DataPickup.Tests.DesktopFolder>

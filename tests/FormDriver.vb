@@ -76,3 +76,13 @@ Public Class FormDriver
         target.GetType().GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).SetValue(target, value)
     End Sub
 End Class
+
+''' <summary>Mono's file dialog opens on the desktop folder, and where there is none (a fresh machine) it stops on a message box:
+''' the tests give it the temp folder, before any form is made.</summary>
+Public Class DesktopFolderAttribute
+    Inherits Xunit.Sdk.BeforeAfterTestAttribute
+
+    Public Overrides Sub Before(ByVal methodUnderTest As MethodInfo)
+        Environment.SetEnvironmentVariable("XDG_DESKTOP_DIR", IO.Path.GetTempPath())
+    End Sub
+End Class
