@@ -617,7 +617,7 @@ Public Class frmCustomMapNoClip
                     If m_bHasFeatureLayer And Not m_bHasRaster Then
                         sender.CurrentStepIndex = sender.CurrentStepIndex + 1
                     Else
-                        If Trim(TextBox1.Text) = "" Then
+                        If Trim(txtImageFileName.Text) = "" Then
                             WizardControl1.NextButtonEnabled = False
                         Else
                             WizardControl1.NextButtonEnabled = True
@@ -1028,7 +1028,9 @@ Public Class frmCustomMapNoClip
             Dim pRasterLayer As ESRI.ArcGIS.Carto.IRasterLayer
             For i = 1 To m_pRasterLayerCollection.Count     '裁所有栅格图层
                 pRasterLayer = m_pRasterLayerCollection(i)
-                ProgressBar1.Value = ProgressBar1.Value + 1      '进度条加1
+                Try
+                    ProgressBar1.Value = ProgressBar1.Value + 1      '进度条加1
+                Catch ex As Exception : End Try
                 lbMainMessage.Text = "开始进行栅格图层数据的提取..."    '刷新状态
                 ProgressBar1.Refresh()
                 lbMainMessage.Refresh()

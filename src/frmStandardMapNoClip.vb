@@ -634,7 +634,7 @@ Public Class frmStandardMapNoClip
                     If m_bHasFeatureLayer = True And m_bHasRaster = False Then
                         sender.CurrentStepIndex = sender.CurrentStepIndex + 1
                     Else
-                        If Trim(Me.TextBox1.Text) = "" Then
+                        If Trim(Me.txtImageFileName.Text) = "" Then
                             Me.WizardControl1.NextButtonEnabled = False
                         Else
                             Me.WizardControl1.NextButtonEnabled = True

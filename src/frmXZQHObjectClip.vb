@@ -771,6 +771,7 @@ Public Class frmXZQHObjectClip
                 g_FeatureUpdateProjectName = Trim(Me.tbUpdateProjectName.Text)
                 If g_FeatureUpdateProjectName = "" Then
                     System.Windows.Forms.MessageBox.Show("请输入更新工程名称", "提示", Windows.Forms.MessageBoxButtons.OK, Windows.Forms.MessageBoxIcon.Information)
+                    Exit Sub
                 End If
                 '==================================
                 rs = New ADODB.Recordset
@@ -1192,7 +1193,9 @@ Public Class frmXZQHObjectClip
             For i = 1 To m_pRasterLayerCollection.Count
 
                 pRasterLayer = m_pRasterLayerCollection.Item(i)
-                Me.ProgressBar1.Value = Me.ProgressBar1.Value + 1
+                Try
+                    Me.ProgressBar1.Value = Me.ProgressBar1.Value + 1
+                Catch ex As Exception : End Try
                 Me.ProgressBar1.Refresh()
 
                 sFormat = ""

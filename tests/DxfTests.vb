@@ -29,8 +29,8 @@ Public Class DxfTests
     ''' <summary>Runs a command from the host on parcels, roads, wells and labels, filling its wizard; the DXF
     ''' dialogs get the shipped template, a conversion template with ExtendAttribute, 1:500 and the code
     ''' field, and the data loader the sheet index.</summary>
-    Private Function Run(ByVal command As String, ByVal fill As Action(Of Form)) As List(Of String)
-        Dim map = ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir), TestData.Labels(m_dir)}, {})
+    Private Function Run(ByVal command As String, ByVal fill As Action(Of Form), Optional ByVal rasters As String() = Nothing) As List(Of String)
+        Dim map = ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir), TestData.Labels(m_dir)}, If(rasters, {}))
         Dim template = IO.Path.Combine(AppDomain.CurrentDomain.SetupInformation.ApplicationBase, "重庆模板2004.dxf")
         Dim conversion = ConversionTemplate("ExtendAttribute")
         Dim cmd = ArcMap.ArcMapHost.CreateCommand("DataPickup." & command, map)
@@ -60,8 +60,9 @@ Public Class DxfTests
         Return driver.Messages
     End Function
 
-    ''' <summary>From the region or sheet page on: every layer, then DXF output one way into the test folder.</summary>
-    Private Sub DxfOutput(ByVal frm As Form, ByVal way As RadioButton)
+    ''' <summary>From the region or sheet page on: every layer, then DXF output one way into the test folder
+    ''' (and the images there too, if asked).</summary>
+    Private Sub DxfOutput(ByVal frm As Form, ByVal way As RadioButton, Optional ByVal images As Boolean = False)
         Dim find = Function(name As String) frm.Controls.Find(name, True)(0)
         Dim w = CType(find("WizardControl1"), WizardBase.WizardControl)
         FormDriver.PressNext(w)
@@ -72,6 +73,11 @@ Public Class DxfTests
         CType(find("optFileDXF"), RadioButton).PerformClick()
         way.PerformClick()
         FormDriver.PressNext(w)
+        If images Then
+            find("txtImageFileName").Text = m_dir
+            CType(find("Button6"), Button).PerformClick()
+            FormDriver.PressNext(w)
+        End If
         FormDriver.PressNext(w)
     End Sub
 
@@ -106,12 +112,13 @@ Public Class DxfTests
                     frm.CheckedListBox1.SetItemChecked(frm.CheckedListBox1.Items.IndexOf(r), True)
                     frm.CheckedListBox1.SelectedItem = r
                 Next
-                DxfOutput(frm, frm.optCut)
-            End Sub)
+                DxfOutput(frm, frm.optCut, images:=True)
+            End Sub, {TestData.Image(m_dir)})
         Assert.StartsWith("数据转换完成", msgs.Single())
         Assert.Equal({"POINT wells 100,900", "POINT wells 700,100", "POLYLINE parcels 0,0 0,1000 1000,1000 1000,0", "POLYLINE roads 0,250 1200,250"}, Entities("甲县.dxf"))
         Assert.Equal({"POLYLINE parcels 1500,0 1500,1000 2500,1000 2500,0", "POLYLINE roads 1300,250 2700,250"}, Entities("乙县.dxf"))
         Assert.Contains("NAME=乙", IO.File.ReadAllText(IO.Path.Combine(m_dir, "乙县.dxf"), Text.Encoding.GetEncoding("GB2312")))
+        Assert.True(IO.File.Exists(IO.Path.Combine(m_dir, "dem_甲县.tif")) AndAlso IO.File.Exists(IO.Path.Combine(m_dir, "dem_乙县.tif")))
     End Sub
 
     <Fact>

@@ -102,6 +102,32 @@ Public Class MapSheetTests
         Assert.Contains("不能得到图号为 XYZ 的多边形数据", IO.File.ReadAllText(IO.Path.Combine(m_dir, "log.txt")))
     End Sub
 
+    <Theory>
+    <InlineData("StandardMapNoClip")>
+    <InlineData("CustomMapNoClip")>
+    Public Sub SheetWizardImagePageKeepsNextOffWithoutAFolder(ByVal command As String)
+        Dim map = ArcMap.ArcMapHost.LoadMap({Boxes("parcels", Gk, {("甲", 116.35, 39.9, 116.4, 39.95)})}, {TestData.Image(m_dir)})
+        Dim index = Boxes("index", Gk, {("J50E001010", 116.25, South, 116.5, North)})
+        Dim nextOn = True
+        Dim fill = Sub(f As Form)
+                       Dim find = Function(name As String) f.Controls.Find(name, True)(0)
+                       Dim w = CType(find("WizardControl1"), WizardBase.WizardControl)
+                       CType(find("Button1"), Button).PerformClick()
+                       If command = "CustomMapNoClip" Then CType(find("ComboBox2"), ComboBox).SelectedItem = "NAME"
+                       FormDriver.PressNext(w)
+                       CType(find("cmdAllIn1"), Button).PerformClick()
+                       FormDriver.PressNext(w)
+                       FormDriver.PressNext(w)
+                       CType(find("optSHP"), RadioButton).PerformClick()
+                       find("TextBox1").Text = m_dir
+                       FormDriver.PressNext(w)
+                       nextOn = w.NextButtonEnabled
+                       f.Close()
+                   End Sub
+        Run(command, map, fill, New Queue(Of String)({"J50E001010"}), index)
+        Assert.False(nextOn)
+    End Sub
+
     <Fact>
     Public Sub SheetIndexLayerOfTwoPolygonsGivesOneDatabasePerSheetNamedByTheFieldAndRecordsTheUpdateProject()
         Dim project = "sheets-" & IO.Path.GetFileName(m_dir)

@@ -112,7 +112,7 @@ Public Class RegionWizardTests
     End Function
 
     <Fact>
-    Public Sub UpdateModeCopiesWholeFeaturesRecordsEachAndRefusesAUsedProjectName()
+    Public Sub UpdateModeCopiesWholeFeaturesRecordsEachAndRefusesAnEmptyOrUsedProjectName()
         Dim mdb = IO.Path.Combine(m_dir, "update.mdb")
         RunRegions({"甲县"}, "MDB", mdb, project:="P1")
         Dim roads = CType(New AccessWorkspaceFactory().OpenFromFile(mdb, 0), IFeatureWorkspace).OpenFeatureClass("roads")
@@ -121,5 +121,8 @@ Public Class RegionWizardTests
         Dim msgs = RunRegions({"甲县"}, "MDB", IO.Path.Combine(m_dir, "again.mdb"), project:="P1")
         Assert.Equal("已经存在相同名称的要素工程名称，请输入一个不同的要素工程名称。", msgs.Single())
         Assert.Equal(4, Recorded("P1"))
+        Assert.Equal("请输入更新工程名称", RunRegions({"甲县"}, "MDB", IO.Path.Combine(m_dir, "unnamed.mdb"), project:="").Single())
+        Assert.False(IO.File.Exists(IO.Path.Combine(m_dir, "unnamed.mdb")))
+        Assert.Equal(0, Recorded(""))
     End Sub
 End Class
