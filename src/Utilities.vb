@@ -310,7 +310,6 @@ ErrorHandler:
                 Dim pTable As ESRI.ArcGIS.Geodatabase.ITable = pFeatureWorkspace.OpenTable(strName)
                 bResult = True
             Catch ex As Exception
-                bResult = False
                 Return bResult
             End Try
         Catch ex1 As Exception

@@ -97,12 +97,12 @@ Public NotInheritable Class clsOutputRasterByDragRect
         m_name = "通过在屏幕上画矩形输出栅格" 'unique id, non-localizable (e.g. "MyCategory_MyCommand") 
 
         Try
-            m_pFillSymbol = pFillSymbol
-            m_pMap = pmap
             Dim bitmapResourceName As String = Me.GetType().Name & ".bmp"
             m_bitmap = New Bitmap(Me.GetType(), bitmapResourceName)
             Dim cursorResourceName As String = Me.GetType.Name & ".cur"
             Me.m_cursor = New System.Windows.Forms.Cursor(Me.GetType, cursorResourceName)
+            m_pFillSymbol = pFillSymbol
+            m_pMap = pmap
         Catch ex As Exception
             System.Diagnostics.Trace.WriteLine(ex.Message, "Invalid Bitmap")
         End Try

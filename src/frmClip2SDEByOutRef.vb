@@ -2,24 +2,19 @@ Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.Geodatabase
 Imports ESRI.ArcGIS.Geometry
 
-''' <summary>
-''' Clips the map's layers into ArcSDE by each polygon of a reference layer from outside the map:
-''' one feature dataset per polygon and layer, named after the dataset name, the polygon's value
-''' of the naming field and the layer.
-''' </summary>
+''' <summary>Clips the map's layers into ArcSDE by each polygon of a reference layer from outside the map: one feature
+''' dataset per polygon and layer, named after the dataset name, the polygon's naming field value and the layer.</summary>
 Public Class frmClip2SDEByOutRef
     Public m_pMap As IMap
     Dim m_pSpatialReference As ISpatialReference
     Dim m_pRefFeatureClass As IFeatureClass
     Dim m_ClipgeometryCollection As New Collection
     Dim m_ClipMapNoCollection As New Collection
-    Dim m_pLayers As New List(Of IFeatureLayer)
-    Dim m_pFeatureLayerCollection As New Collection
+    Dim m_pFeatureLayerCollection As New Collection     '地图中可见的矢量图层，与CheckedListBox1同序
     Dim m_pSDEWorkSpace As IFeatureWorkspace
     Dim m_sDSName As String
 
     Public Sub New(ByVal pmap As IMap, ByVal pGCS As ISpatialReference)
-        MyBase.New()
         InitializeComponent()
         m_pMap = pmap
         m_pSpatialReference = m_pMap.SpatialReference
@@ -29,7 +24,7 @@ Public Class frmClip2SDEByOutRef
         Dim i As Integer
         For i = 0 To m_pMap.LayerCount - 1
             If m_pMap.Layer(i).Visible = True And TypeOf m_pMap.Layer(i) Is IFeatureLayer Then
-                m_pLayers.Add(m_pMap.Layer(i))
+                m_pFeatureLayerCollection.Add(m_pMap.Layer(i))
                 CheckedListBox1.Items.Add(m_pMap.Layer(i).Name)
             End If
         Next
@@ -41,7 +36,9 @@ Public Class frmClip2SDEByOutRef
         Dim pDataLoader As DIST.DDP.DataLoader.IDataLoader
         pDataLoader = New DIST.DDP.DataLoader.DataLoader
         If pDataLoader.ShowFrame() = False Then Exit Sub
+        ComboBox2.Text = ""
         ComboBox2.Items.Clear()
+        WizardControl1.NextButtonEnabled = False
         pDataLoader.Reset()
         Try
             Dim pFL As IFeatureLayer = pDataLoader.Next
@@ -63,6 +60,7 @@ Public Class frmClip2SDEByOutRef
     '选择命名字段，取出各参考多边形及其名称
     Private Sub ComboBox2_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboBox2.SelectedIndexChanged
         WizardControl1.NextButtonEnabled = False
+        If ComboBox2.Text = "" Then Exit Sub
         m_ClipgeometryCollection.Clear()
         m_ClipMapNoCollection.Clear()
         Dim iFldNo As Integer = m_pRefFeatureClass.FindField(ComboBox2.Text)
@@ -85,7 +83,7 @@ Public Class frmClip2SDEByOutRef
     End Sub
 
     Private Sub CheckedListBox1_ItemCheck(ByVal sender As Object, ByVal e As System.Windows.Forms.ItemCheckEventArgs) Handles CheckedListBox1.ItemCheck
-        WizardControl1.NextButtonEnabled = e.NewValue = CheckState.Checked Or CheckedListBox1.CheckedItems.Count > 1
+        If e.NewValue = CheckState.Checked Or CheckedListBox1.CheckedItems.Count > 1 Then WizardControl1.NextButtonEnabled = True Else WizardControl1.NextButtonEnabled = False
     End Sub
 
     'SDE连接及新要素集名
@@ -95,21 +93,17 @@ Public Class frmClip2SDEByOutRef
             m_pSDEWorkSpace = frm.m_pSDEWorkSpace
             m_sDSName = frm.txtFDName.Text
             TextBox1.Text = frm.txtSDEServer.Text & " : " & m_sDSName
+            WizardControl1.NextButtonEnabled = True
         End If
-        WizardControl1.NextButtonEnabled = Not m_pSDEWorkSpace Is Nothing
     End Sub
 
     Private Sub WizardControl1_NextButtonClick(ByVal sender As WizardBase.WizardControl, ByVal args As WizardBase.WizardNextButtonClickEventArgs) Handles WizardControl1.NextButtonClick
         ' CurrentStepIndex is the page being left: 0 reference layer, 1 layers, 2 SDE, 3 finish.
         Select Case sender.CurrentStepIndex
             Case 0
-                WizardControl1.NextButtonEnabled = CheckedListBox1.CheckedItems.Count > 0
+                If CheckedListBox1.CheckedItems.Count = 0 Then WizardControl1.NextButtonEnabled = False Else WizardControl1.NextButtonEnabled = True
             Case 1
-                m_pFeatureLayerCollection.Clear()
-                For Each i As Integer In CheckedListBox1.CheckedIndices
-                    m_pFeatureLayerCollection.Add(m_pLayers(i))
-                Next
-                WizardControl1.NextButtonEnabled = Not m_pSDEWorkSpace Is Nothing
+                If m_pSDEWorkSpace Is Nothing Then WizardControl1.NextButtonEnabled = False Else WizardControl1.NextButtonEnabled = True
         End Select
     End Sub
 
@@ -118,7 +112,9 @@ Public Class frmClip2SDEByOutRef
     End Sub
 
     Private Sub WizardControl1_CancelButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles WizardControl1.CancelButtonClick
-        If MsgBox("确定要退出吗?", MsgBoxStyle.Question + MsgBoxStyle.YesNo, "确认退出") = MsgBoxResult.Yes Then Me.Close()
+        If MsgBox("你真的要退出数据提取系统吗？", MsgBoxStyle.YesNo + MsgBoxStyle.Question, "确认退出") = MsgBoxResult.Yes Then
+            Me.Close()
+        End If
     End Sub
 
     Private Sub WizardControl1_FinishButtonClick(ByVal sender As Object, ByVal e As System.EventArgs) Handles WizardControl1.FinishButtonClick
@@ -135,11 +131,12 @@ Public Class frmClip2SDEByOutRef
         Try
             ProgressBar1.Minimum = 0
             ProgressBar1.Value = 0
-            ProgressBar1.Maximum = m_ClipgeometryCollection.Count * m_pFeatureLayerCollection.Count
+            ProgressBar1.Maximum = m_ClipgeometryCollection.Count * CheckedListBox1.CheckedItems.Count
             For i = 1 To m_ClipgeometryCollection.Count
                 sMapNo = m_ClipMapNoCollection(i)
                 lstReport.Items.Add("***********************开始进行编号为 " & sMapNo & " 数据提取...")
                 For j = 1 To m_pFeatureLayerCollection.Count
+                    If Not CheckedListBox1.GetItemChecked(j - 1) Then Continue For
                     pFeatureLayer = m_pFeatureLayerCollection(j)
                     ProgressBar1.Value = ProgressBar1.Value + 1
                     lbMainMessage.Text = "总的进度：    正在进行编号为 " & sMapNo & " 的图层 " & pFeatureLayer.Name & " 数据提取..."
@@ -158,8 +155,8 @@ Public Class frmClip2SDEByOutRef
             SaveFileDialog1.FileName = ""
             If SaveFileDialog1.ShowDialog = Windows.Forms.DialogResult.OK Then
                 Dim sw As System.IO.StreamWriter = My.Computer.FileSystem.OpenTextFileWriter(SaveFileDialog1.FileName, False)
-                For Each item As Object In lstReport.Items
-                    sw.WriteLine(item)
+                For i = 0 To lstReport.Items.Count - 1
+                    sw.WriteLine(lstReport.Items.Item(i))
                 Next
                 sw.Close()
             End If

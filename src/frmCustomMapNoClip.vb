@@ -954,7 +954,10 @@ Public Class frmCustomMapNoClip
                     Next
 
                     Dim file1 As System.IO.DirectoryInfo = New System.IO.DirectoryInfo(sDatasetPathName)
-                    lFileSize = file1.GetFiles().Sum(Function(f) f.Length)
+                    lFileSize = 0
+                    For Each file In file1.GetFiles()
+                        lFileSize = lFileSize + file.Length
+                    Next
                     lFileSize = lFileSize / 1000
                     strLayerMessage = "按自定义图幅结合表裁切数据到MDB文件成功。" _
                            & "提取图层数：" & i - 1 _

@@ -1033,7 +1033,11 @@ Public Class frmStandardMapNoClip
                     Next i
 
                     Dim pFileInfoTemp As DirectoryInfo = New DirectoryInfo(sDatasetPathName)
-                    nFGDBLen = pFileInfoTemp.GetFiles().Sum(Function(f) f.Length)
+                    Dim pFileInfo As FileInfo
+                    nFGDBLen = 0
+                    For Each pFileInfo In pFileInfoTemp.GetFiles
+                        nFGDBLen = nFGDBLen + pFileInfo.Length
+                    Next
 
                     nFGDBLen = nFGDBLen / 1000
 

@@ -775,7 +775,9 @@ Public Class frmXZQHObjectClip
                 End If
                 '==================================
                 rs = New ADODB.Recordset
-                Dim cmdName As New ADODB.Command With {.ActiveConnection = gDBConnect, .CommandText = "select objectid from tbUpdateFeatures where ProjectName = ?"}
+                Dim cmdName As New ADODB.Command
+                cmdName.ActiveConnection = gDBConnect
+                cmdName.CommandText = "select objectid from tbUpdateFeatures where ProjectName = ?"
                 cmdName.Parameters.Append(cmdName.CreateParameter("ProjectName", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, g_FeatureUpdateProjectName))
                 rs.Open(cmdName, , ADODB.CursorTypeEnum.adOpenStatic)
                 If rs Is Nothing Then

@@ -39,10 +39,16 @@ Public Class PublishTests
                                     New NTS.Feature(TestData.Square(TestData.X0 + 1400, TestData.Y0 - 100, 1200), New NTS.AttributesTable From {{"TFH", "H2"}})},
                                    sheets, TestData.UtmWkt)
         Dim cmd = ArcMap.ArcMapHost.CreateCommand("DataPickup.clsExportForBSPublish", map)
+        ' The parcels are picked first as the reference layer, with a field; the sheets then replace them.
+        Dim references As New Queue(Of String)({TestData.Polygons(TestData.NewFolder()), sheets})
+        Dim nextOnNewLayer = True
         Dim driver As New FormDriver(Sub(f)
                                          If TypeOf f Is frmClip2SDEByOutRef Then
                                              Dim frm = CType(f, frmClip2SDEByOutRef)
                                              frm.Button1.PerformClick()
+                                             frm.ComboBox2.SelectedItem = "NAME"
+                                             frm.Button1.PerformClick()
+                                             nextOnNewLayer = frm.WizardControl1.NextButtonEnabled
                                              frm.ComboBox2.SelectedItem = "TFH"
                                              FormDriver.PressNext(frm.WizardControl1)
                                              frm.CheckedListBox1.SetItemChecked(0, True)
@@ -54,13 +60,14 @@ Public Class PublishTests
                                          ElseIf TypeOf f Is frmSDEParam Then
                                              Connect(CType(f, frmSDEParam), "pub")
                                          ElseIf f.Text = "加载数据" Then
-                                             FormDriver.ChooseFile(f, sheets)
+                                             FormDriver.ChooseFile(f, references.Dequeue())
                                          Else
                                              FormDriver.Cancel(f)
                                          End If
                                      End Sub)
         driver.Run(Sub() ArcMap.ArcMapHost.Run(cmd, map, {}))
         Assert.StartsWith("数据转换完成", driver.Messages.Single())
+        Assert.False(nextOnNewLayer)
 
         Dim ws = Sde()
         Dim names = Function(cls As String, dataset As String)

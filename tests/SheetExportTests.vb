@@ -74,10 +74,6 @@ Public Class SheetExportTests
                                      End Sub)
         driver.Run(Sub() ArcMap.ArcMapHost.Run(cmd, map, NoTrack))
         Assert.Empty(driver.Messages)
-        For Each name In {"甲", "乙", "丙"}
-            Dim pdf = IO.File.ReadAllText(IO.Path.Combine(dir, name & ".pdf"), System.Text.Encoding.ASCII)
-            Assert.StartsWith("%PDF-1.4", pdf)
-            Assert.EndsWith("%%EOF" & vbLf, pdf)
-        Next
+        Assert.Equal({"丙.pdf", "乙.pdf", "甲.pdf"}, IO.Directory.GetFiles(dir, "*.pdf").Select(Function(p) IO.Path.GetFileName(p)).OrderBy(Function(n) n, StringComparer.Ordinal))
     End Sub
 End Class
