@@ -167,7 +167,7 @@ Public Class CDistConvert
                     Do Until ip_NextDataset Is Nothing
                         strDataName = ip_NextDataset.Name
                         pLable.Text = "正在转换要素集" & strDataName
-                        ip_FeatureClass = ip_NextDataset
+                        ip_FeatureClass = TryCast(ip_NextDataset, IFeatureClass)
                         ' Progress advances once per class written, matching one count from the
                         ' first pass.
                         If Not ip_FeatureClass Is Nothing Then
