@@ -122,6 +122,7 @@ Public NotInheritable Class CustomMapNoClip
         ' ShowDialog blocks until the form closes. Nothing here catches errors from the form.
         Dim pfrmCustomMapNoClip As New frmCustomMapNoClip(Me.m_pMap, Me.m_pGCS)
         pfrmCustomMapNoClip.ShowDialog()
+        pfrmCustomMapNoClip.Dispose()
     End Sub
 
 End Class
