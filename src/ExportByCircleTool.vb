@@ -169,13 +169,14 @@ Public NotInheritable Class ExportByCircleTool
             ' polygon.
             Dim pCol As New Collection
             pCol.Add(pCircleBuff)
-            Dim filfrmDoEtlCtrl As New frmDrawObjectClip
+            Using filfrmDoEtlCtrl As New frmDrawObjectClip
 
             ' False here, where the shape already has area. The line and point tools pass True.
             ' The dialog opens modally only when InitForm reports True.
             If filfrmDoEtlCtrl.InitForm(m_pMap, pCol, Nothing, False) Then
                 filfrmDoEtlCtrl.ShowDialog()
             End If
+            End Using
 
         Catch ex As Exception
             MsgBox("运行按根据选择圆图形(缓冲)提取数据时出错。错误原因：" & ex.Message, MsgBoxStyle.Information, "提示")
