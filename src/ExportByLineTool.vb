@@ -152,12 +152,13 @@ Public NotInheritable Class ExportByLineTool
             AddCreateElement(pPath, pActiveView, m_pFillSymbol)
             Dim pCol As New Collection
             pCol.Add(pPath)
-            Dim filfrmDoEtlCtrl As New frmDrawObjectClip
-            ' True is passed because a polyline has no area, unlike the circle tool, which passes
-            ' False. The dialog opens only if InitForm succeeds.
-            If filfrmDoEtlCtrl.InitForm(m_pMap, pCol, Nothing, True) Then
-                filfrmDoEtlCtrl.ShowDialog()
-            End If
+            Using filfrmDoEtlCtrl As New frmDrawObjectClip
+                ' True is passed because a polyline has no area, unlike the circle tool, which passes
+                ' False. The dialog opens only if InitForm succeeds.
+                If filfrmDoEtlCtrl.InitForm(m_pMap, pCol, Nothing, True) Then
+                    filfrmDoEtlCtrl.ShowDialog()
+                End If
+            End Using
 
         Catch ex As Exception
             MsgBox("运行按根据选择线图形缓冲提取数据时出错。错误原因：" & ex.Message, MsgBoxStyle.Information, "提示")
