@@ -151,13 +151,14 @@ Public NotInheritable Class ExportByPolygonTool
                 ' m_pMap is the map passed to the two-argument constructor. With the parameterless
                 ' constructor it stays Nothing, and that is what InitForm receives, while drawing
                 ' uses m_hookHelper.FocusMap.
-                Dim newFrmClipByGeometry As New frmDrawObjectClip
+                Using newFrmClipByGeometry As New frmDrawObjectClip
                 ' The geometry travels in a one-based Collection. Nothing stands where the
                 ' selection command passes feature OIDs. The dialog opens only when InitForm
                 ' returns True.
                 If newFrmClipByGeometry.InitForm(m_pMap, pCol, Nothing, False) Then
                     newFrmClipByGeometry.ShowDialog()
                 End If
+                End Using
             End If
         Catch ex As Exception
             ' Any failure, including a cleared hook helper, ends up in this message box instead of
