@@ -136,7 +136,7 @@ Public NotInheritable Class ExportByRectTool
             ' is drawn or the dialog opens.
             pEnvelope = pRubberBand.TrackNew(pAv.ScreenDisplay, Nothing)
 
-            If Not pEnvelope Is Nothing And Not pEnvelope.IsEmpty Then
+            If Not pEnvelope Is Nothing AndAlso Not pEnvelope.IsEmpty Then
                 pEnvelope.SpatialReference = m_hookHelper.FocusMap.SpatialReference
                 Dim pPolygon As IPolygon = GetPolygon(pEnvelope)
                 ' The polygon built by GetPolygon is a new object, so it gets the map's spatial
@@ -157,6 +157,7 @@ Public NotInheritable Class ExportByRectTool
                 If newFrmClipByGeometry.InitForm(m_pMap, pCol, Nothing, False) Then
                     newFrmClipByGeometry.ShowDialog()
                 End If
+                newFrmClipByGeometry.Dispose()
             End If
         Catch ex As Exception
             ' Failures, including a cleared hook helper, end in this message box instead of
