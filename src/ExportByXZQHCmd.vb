@@ -133,6 +133,7 @@ Public NotInheritable Class ExportByXZQHCmd
         If pfrmXZQHClipobj.InitForm(m_pMap) = True Then
             pfrmXZQHClipobj.ShowDialog()
         End If
+        pfrmXZQHClipobj.Dispose()
         pfrmXZQHClipobj = Nothing
     End Sub
 
