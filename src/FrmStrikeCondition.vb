@@ -12,14 +12,14 @@ Public Class FrmStrikeCondition
     Public sCode As String
 
     Private Sub btnDxf_ButtonClick(ByVal sender As System.Object, ByVal e As DevExpress.XtraEditors.Controls.ButtonPressedEventArgs) Handles btnDxf.ButtonClick
-        Dim sfd As SaveFileDialog = New SaveFileDialog
+        Dim sfd As OpenFileDialog = New OpenFileDialog
         sfd.Filter = "dxf文件 (*.dxf) | *.dxf"
         sfd.Title = "选择打散输出dxf模板"
         sfd.ValidateNames = True
         sfd.FileName = "未命名"
 
         If Not btnDxf.Text.Length = 0 Then
-            sfd.InitialDirectory = btnDxf.Text
+            sfd.InitialDirectory = IO.Path.GetDirectoryName(btnDxf.Text)
         End If
 
         If sfd.ShowDialog() = DialogResult.OK Then
