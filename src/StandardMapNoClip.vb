@@ -110,8 +110,9 @@ Public NotInheritable Class StandardMapNoClip
 
     Public Overrides Sub OnClick()
         ' The dialog is modal and gets m_pMap as set by the constructor, not the hook's focus map.
-        Dim frm As New frmStandardMapNoClip(m_pMap)
-        frm.ShowDialog()
+        Using frm As New frmStandardMapNoClip(m_pMap)
+            frm.ShowDialog()
+        End Using
 
     End Sub
 
