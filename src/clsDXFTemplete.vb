@@ -22,9 +22,9 @@ Public Class clsDXFTemplete
         ' Earlier mappings are cleared only once the command is built, so a failure above keeps
         ' the previous list.
         m_pFC2DXFs.Clear()
+        Dim pr As OdbcDataReader = Nothing
         Try
             pConn.Open()
-            Dim pr As OdbcDataReader
             pr = pd.ExecuteReader
             While pr.Read
                 pFC2DXF = New clsFC2DXF
@@ -64,7 +64,15 @@ Public Class clsDXFTemplete
                 m_pFC2DXFs.Add(pFC2DXF)
             End While
             pr.Close()
+            Return True
         Catch ex As Exception
+            m_pFC2DXFs.Clear()
+            MsgBox(ex.Message, MsgBoxStyle.Critical, "错误")
+            Return False
+        Finally
+            If pr IsNot Nothing AndAlso Not pr.IsClosed Then pr.Close()
+            pd.Dispose()
+            pConn.Dispose()
         End Try
     End Function
 
