@@ -91,9 +91,9 @@ Public Class clsDXTNumConvert
         If InfoSeg(1) < 1 Or InfoSeg(1) > 60 Then
             GoTo L10
         Else
-            ' InfoSeg(1) now holds the numeric value, so a leading zero is dropped: "05" is
-            ' appended as "5".
-            GetNewDXTNumber = GetNewDXTNumber + Trim(CStr(InfoSeg(1)))
+            ' InfoSeg(1) now holds the numeric value and is appended as two digits: "5" is
+            ' appended as "05".
+            GetNewDXTNumber = GetNewDXTNumber + Format(CInt(InfoSeg(1)), "00")
         End If
 
         ' bSegNum is the index of the last segment, so cases 1 to 4 mean two to five segments.
@@ -173,6 +173,7 @@ Public Class clsDXTNumConvert
                         GetNewDXTNumber = GetNewDXTNumber + "G" + MapNum
                         Exit Function
                     End If
+                    GoTo L10
                 End If
                 '第五段
             Case 4
@@ -712,6 +713,14 @@ L10:
                 GetOldMapNumber = itmpOldMapNum + "-" + CStr(lOldRowColNum)
                 Exit Function
             Case "G"
+                '每幅1:10万图内再分8*8的1:1万图，递归得到1:10万旧图号
+                lOldCol = (lNewCol - 1) \ 8 + 1
+                lOldRow = (lNewRow - 1) \ 8 + 1
+                lOldRowColNum = (lNewCol - 8 * (lOldCol - 1) - 1) * 8 + (lNewRow - 8 * (lOldRow - 1))
+                sOldNumber = inew250KMapNum + ilatitude + "D" + Format(lOldCol, "000") + Format(lOldRow, "000")
+                itmpOldMapNum = GetOldMapNumber(sOldNumber)
+                GetOldMapNumber = itmpOldMapNum + "-(" + CStr(lOldRowColNum) + ")"
+                Exit Function
         End Select
         Exit Function
 L0:
