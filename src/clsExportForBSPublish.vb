@@ -147,6 +147,7 @@ Public NotInheritable Class clsExportForBSPublish
 		Dim pform As New frmClip2SDEByOutRef(m_pMap, m_pGCS)
 		' Modal, so OnClick returns only after the dialog closes.
 		pform.ShowDialog()
+		pform.Dispose()
         pform = Nothing
 	End Sub
 
