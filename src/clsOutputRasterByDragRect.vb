@@ -156,9 +156,9 @@ Public NotInheritable Class clsOutputRasterByDragRect
 
         ' The envelope takes the focus map's spatial reference, and the form below receives
         ' the hook (the map control).
-        pEnvClip.SpatialReference = m_hookHelper.FocusMap.SpatialReference 'set spatial reference
         ' A click without a drag gives an empty envelope, and then no dialog opens.
-        If pEnvClip IsNot Nothing And Not pEnvClip.IsEmpty Then
+        If pEnvClip IsNot Nothing AndAlso Not pEnvClip.IsEmpty Then
+            pEnvClip.SpatialReference = m_hookHelper.FocusMap.SpatialReference 'set spatial reference
             Dim pform As New frmDataExoprt(m_hookHelper.Hook, pEnvClip)
             pform.ShowDialog()
             pform = Nothing
