@@ -118,6 +118,7 @@ Partial Public Class clsPickupDXF
                                     PrintLine(1, "SEQEND")
                                     PrintLine(1, CStr(8))           'Layername
                                     PrintLine(1, strCurrentDXFLayerName)
+                                    plfirstPt = True
                                 End If
 
                             ' An arc is not written as a POLYLINE vertex. Any open POLYLINE is
@@ -166,6 +167,13 @@ Partial Public Class clsPickupDXF
                                 plfirstPt = True
                         End Select
                     Next
+                    If Not plfirstPt Then
+                        'write polyline last segment codes
+                        PrintLine(1, CStr(0))
+                        PrintLine(1, "SEQEND")
+                        PrintLine(1, CStr(8))           'Layername
+                        PrintLine(1, strCurrentDXFLayerName)
+                    End If
                 Next
             ElseIf pShape.GeometryType = esriGeometryType.esriGeometryPath Then
 
@@ -277,7 +285,9 @@ Partial Public Class clsPickupDXF
                             PrintLine(1, 20)                                      'Center Point Y
                             PrintLine(1, pPt.Y)
                             PrintLine(1, 40)                                      'Radius
-                            PrintLine(1, ptCircleArc.Radius)
+                            Dim pArcPt As IPoint = ptCircleArc.FromPoint
+                            pArcPt.Project(m_pMap.SpatialReference)
+                            PrintLine(1, Sqrt((pArcPt.X - pPt.X) ^ 2 + (pArcPt.Y - pPt.Y) ^ 2))
                             ' Clockwise arcs swap their angles because DXF arcs run
                             ' counterclockwise. Radians are converted to degrees.
                             If ptCircleArc.IsCounterClockwise Then
