@@ -178,15 +178,18 @@ Partial Public Class clsPickupDXF
             ' The map is set to the reference scale so that FromPoints converts the symbol's point
             ' size into map units at that scale. The user's scale is restored afterwards.
             pMap2.MapScale = pAnnoCls.ReferenceScale
-            Dim pAV As IActiveView
-            pAV = pMap2
-            Dim pSD As IScreenDisplay
-            pSD = pAV.ScreenDisplay
-            dScale = pAnnoCls.ReferenceScale / pMap2.MapScale
-            ' For example, if FromPoints(10) returns 20 map units, the height is 20 / 1.333 ≈
-            ' 15.0.
-            dNewSize = (pSD.DisplayTransformation.FromPoints(pTextEl.Symbol.Size)) / 1.333
-            pMap2.MapScale = dCurrScale
+            Try
+                Dim pAV As IActiveView
+                pAV = pMap2
+                Dim pSD As IScreenDisplay
+                pSD = pAV.ScreenDisplay
+                dScale = pAnnoCls.ReferenceScale / pMap2.MapScale
+                ' For example, if FromPoints(10) returns 20 map units, the height is 20 / 1.333 ≈
+                ' 15.0.
+                dNewSize = (pSD.DisplayTransformation.FromPoints(pTextEl.Symbol.Size)) / 1.333
+            Finally
+                pMap2.MapScale = dCurrScale
+            End Try
 
             If TypeOf pElement Is ITextElement Then
                 pTextEl = pElement
@@ -249,9 +252,9 @@ Partial Public Class clsPickupDXF
                     dAngle = 90
                 End If
             Else
-                ' Atan only returns -90 to 90 degrees. For dX=1, dY=1 the result is 0.7854 rad,
+                ' Atan2 keeps the quadrant. For dX=1, dY=1 the result is 0.7854 rad,
                 ' about 45.0°.
-                dAngle = Math.Atan(dY / dX)
+                dAngle = Math.Atan2(dY, dX)
                 dAngle = dAngle * 180 / 3.14159
 
             End If
@@ -273,7 +276,7 @@ Partial Public Class clsPickupDXF
             PrintLine(1, 73)
             PrintLine(1, CStr(0))
             PrintLine(1, 50)
-            ' When dY > 0 the sign is dropped. For dX=-1, dY=1, Atan gives -45 and 45 is written.
+            ' When dY > 0 the angle is already positive. For dX=-1, dY=1, 135 is written.
             If dY > 0 Then
                 PrintLine(1, CStr(Math.Abs(dAngle)))
             Else
@@ -355,14 +358,6 @@ Partial Public Class clsPickupDXF
             PrintLine(1, pPoint.X)
             PrintLine(1, 20)
             PrintLine(1, pPoint.Y)
-            PrintLine(1, 39)
-            PrintLine(1, CStr(3))
-
-            ' A colour of 0 skips the repeated 62 group. The first 62 group is always written.
-            If pCADLayerColor <> 0 Then
-                PrintLine(1, CStr(62))
-                PrintLine(1, pCADLayerColor)
-            End If
 
         Catch ex As Exception
             MsgBox("Write_Point: " & ex.Message)
@@ -402,13 +397,6 @@ Partial Public Class clsPickupDXF
                 PrintLine(1, pPointColl.Point(i).X)
                 PrintLine(1, 20)
                 PrintLine(1, pPointColl.Point(i).Y)
-                PrintLine(1, 39)
-                PrintLine(1, CStr(3))
-
-                If pCADLayerColor <> 0 Then
-                    PrintLine(1, CStr(62))
-                    PrintLine(1, pCADLayerColor)
-                End If
             Next i
 
         Catch ex As Exception
