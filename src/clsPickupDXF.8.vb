@@ -37,7 +37,7 @@ Partial Public Class clsPickupDXF
         PrintLine(1, "   70")
         PrintLine(1, "0")
         PrintLine(1, "   62")
-        PrintLine(1, 7)
+        PrintLine(1, Color)
         PrintLine(1, "   6")
         PrintLine(1, LineType)
     End Sub
