@@ -275,11 +275,12 @@ Partial Public Class clsPickupDXF
                                     End If
                                 Catch ex As Exception
                                     ' If the intersection throws, the uncut line is written. Any
-                                    ' error from that write is ignored, so the feature still
-                                    ' counts as processed.
+                                    ' error from that write is passed on, so the feature is
+                                    ' reported as not extracted.
                                     Try
                                         Write_Feature(pInFeatureLayer, pInFeature, pInFeature.Shape)
                                     Catch ex1 As Exception
+                                        Throw
                                     End Try
                                 End Try
 
@@ -307,7 +308,7 @@ Partial Public Class clsPickupDXF
                                     If pArea.Area > dblThreshold Then
                                         Write_Feature(pInFeatureLayer, pInFeature, pNewPolygon)
                                     End If
-                                Else
+                                ElseIf Not CType(pPolygon, IRelationalOperator).Touches(pUsedGeometry) Then
                                     Write_Feature(pInFeatureLayer, pInFeature, pInFeature.ShapeCopy)
 
                                 End If
