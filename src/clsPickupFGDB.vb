@@ -697,6 +697,7 @@ Public Class clsPickupFGDB
                 Loop
             End If
 
+            pInsertCursor.Flush()
             pFeatureBuffer = Nothing
             pInsertCursor = Nothing
             pSpatialFilter = Nothing
@@ -886,6 +887,7 @@ Public Class clsPickupFGDB
                 pFeature = pFeatureCursor.NextFeature
             Loop
 
+            pInsertCursor.Flush()
             pFeatureBuffer = Nothing
             pInsertCursor = Nothing
             pDestinationFeatureClass = Nothing

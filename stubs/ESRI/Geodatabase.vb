@@ -481,6 +481,7 @@ Namespace ESRI.ArcGIS.Geodatabase
     Public Interface IFeatureCursor
         Function NextFeature() As IFeature
         Function InsertFeature(ByVal buffer As IFeatureBuffer) As Object
+        Sub Flush()
     End Interface
 
     ''' <summary>A cursor over a snapshot of features, or an insert cursor on a class.</summary>
@@ -515,6 +516,10 @@ Namespace ESRI.ArcGIS.Geodatabase
         Public Function InsertFeature(ByVal buffer As IFeatureBuffer) As Object Implements IFeatureCursor.InsertFeature
             Return m_class.InsertFrom(CType(buffer, IRowBuffer))
         End Function
+
+        ''' <summary>InsertFeature stores each row at once, so no rows wait here.</summary>
+        Public Sub Flush() Implements IFeatureCursor.Flush
+        End Sub
     End Class
 
     ' ------------------------------------------------------------------ selection
