@@ -543,6 +543,7 @@ Public Class clsPickupSHP
                 End While
 
             End If
+            pFeatureCursor.Flush()
             pFeatureBuffer = Nothing
             pFeatureCursor = Nothing
 
@@ -679,6 +680,8 @@ Public Class clsPickupSHP
                 End Try
                 pFeature = pCursorSelect.NextFeature()
             End While
+            lReturnFeaCount = i
+            pFeatureCursor.Flush()
             ' The references are dropped and a collection is forced, so the COM wrappers of the
             ' cursors and the class become collectable.
             pFeatureBuffer = Nothing
