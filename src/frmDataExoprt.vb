@@ -165,9 +165,12 @@ Public Class frmDataExoprt
             ' The exporter supplies the device context that Output draws into; FinishExporting
             ' writes the file and Cleanup releases the exporter, in that order.
             hDC = pExport.StartExporting
-            m_pActiveView.Output(hDC, fExportResolution, pNewDevRect, m_pEnv, Nothing)
-            pExport.FinishExporting()
-            pExport.Cleanup()
+            Try
+                m_pActiveView.Output(hDC, fExportResolution, pNewDevRect, m_pEnv, Nothing)
+                pExport.FinishExporting()
+            Finally
+                pExport.Cleanup()
+            End Try
             pOutputRasterSetting = Nothing
             MsgBox("操作完成", MsgBoxStyle.Information, "提示")
 
