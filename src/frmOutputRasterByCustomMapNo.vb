@@ -48,6 +48,12 @@ Public Class frmOutputRasterByCustomMapNo
             lngFieldIndex = m_pFeature.Fields.FindField(Me.ComboBox2.Text)
             ' The field value becomes the file name, so two features with the same value resolve
             ' to the same path.
+            If IsDBNull(m_pFeature.Value(lngFieldIndex)) Then
+                Me.lstReport.Items.Add("==========图号字段值为空，跳过该要素。")
+                Me.lstReport.Items.Add("")
+                m_pFeature = m_pFeatureCursor.NextFeature
+                Continue Do
+            End If
             strMapNo = m_pFeature.Value(lngFieldIndex)
 
             strPath = Trim(Me.TextBox1.Text) & "\" & strMapNo
@@ -245,11 +251,16 @@ Public Class frmOutputRasterByCustomMapNo
             ' StartExporting must come before Output and FinishExporting after it; Cleanup then
             ' releases the exporter's resources.
             hDC = m_exporter.StartExporting()
-            'Output the map 输出地图数据
-            m_pActiveView.Output(hDC, nNewResolution, pix, m_pEnv, Nothing)
-
-            m_exporter.FinishExporting()
-            m_exporter.Cleanup()
+            Try
+                'Output the map 输出地图数据
+                m_pActiveView.Output(hDC, nNewResolution, pix, m_pEnv, Nothing)
+            Finally
+                Try
+                    m_exporter.FinishExporting()
+                Finally
+                    m_exporter.Cleanup()
+                End Try
+            End Try
             '完成
             Me.lstReport.Items.Add("          保存图号为 " & strMapNo & " 的栅格数据完成。")
             Me.lstReport.Items.Add("")
@@ -320,6 +331,9 @@ Public Class frmOutputRasterByCustomMapNo
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
         ' The cursor is cleared first, so a cancelled or failed pick leaves OK refusing to run.
         m_pFeatureCursor = Nothing
+        Me.ComboBox2.Items.Clear()
+        Me.ComboBox2.Text = ""
+        Me.OK_Button.Enabled = False
         Dim dl As DIST.DDP.DataLoader.IDataLoader = New DIST.DDP.DataLoader.DataLoaderClass
         If Not dl.ShowFrame Then Return
         dl.Reset()
