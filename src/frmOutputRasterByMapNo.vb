@@ -50,7 +50,7 @@ Public Class frmOutputRasterByMapNo
         Dim bIsExists As Boolean = False
         Dim i As Integer
         For i = 0 To lstMapNO.Items.Count - 1
-            If UCase(lstMapNO.Items(i)) = UCase(strName) Then
+            If UCase(lstMapNO.Items(i)) = UCase(Trim(strName)) Then
                 bIsExists = True
                 Exit For
             End If
@@ -91,7 +91,7 @@ Public Class frmOutputRasterByMapNo
                     strName = sr.ReadLine()
                     bIsExists = False
                     For i = 0 To lstMapNO.Items.Count - 1
-                        If UCase(lstMapNO.Items(i)) = UCase(strName) Then
+                        If UCase(lstMapNO.Items(i)) = UCase(Trim(strName)) Then
                             bIsExists = True
                             Exit For
                         End If
@@ -410,11 +410,14 @@ Public Class frmOutputRasterByMapNo
             '开始输出
             m_Hdc = m_ExportFile.StartExporting
             ' The order matters: StartExporting supplies the device context that Output draws
-            ' into, and Finish then Cleanup must follow. If Output throws, both are skipped and
+            ' into, and Finish then Cleanup must follow. If Output throws, both still run and
             ' the Catch logs the sheet.
-            m_pActiveView.Output(m_Hdc, m_Resolution, m_printRect, m_pEnv, Nothing)
-            m_ExportFile.FinishExporting()
-            m_ExportFile.Cleanup()
+            Try
+                m_pActiveView.Output(m_Hdc, m_Resolution, m_printRect, m_pEnv, Nothing)
+            Finally
+                m_ExportFile.FinishExporting()
+                m_ExportFile.Cleanup()
+            End Try
 
             lstReport.Items.Add("          保存图号为 " & strMapNo & " 的栅格数据完成。")
             lstReport.Items.Add("")
