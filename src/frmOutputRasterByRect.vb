@@ -15,6 +15,7 @@ Public Class frmOutputRasterByRect
     Private m_pMap As ESRI.ArcGIS.Carto.IMap
 
     Public m_strPath As String
+    Private m_ExportFailed As Boolean
 
     Private Sub OK_Button_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles OK_Button.Click
         ' TextBox1 is read-only, so a non-empty name means Button6 set it and m_FilterIndex is
@@ -34,8 +35,8 @@ Public Class frmOutputRasterByRect
                 Exit Sub
             End If
 
-            ' t1 to t4 are set by the TextChanged handlers and stored as Integer, so fractions are
-            ' rounded before this comparison. Equal minimum and maximum pass the check.
+            ' t1 to t4 are set by the TextChanged handlers and stored as Double, so fractions are
+            ' kept in this comparison. Equal minimum and maximum pass the check.
             If t1 > t3 Or t2 > t4 Then
                 MsgBox("最小最比最大值大，请重新输入", MsgBoxStyle.Information, "错误")
                 Exit Sub
@@ -50,8 +51,10 @@ Public Class frmOutputRasterByRect
 
             ' ExportFile catches and reports its own errors, so this line does not throw from the
             ' export.
+            m_ExportFailed = False
             Me.ExportFile(Trim(TextBox1.Text))
             Me.Cursor = Cursors.Default
+            If m_ExportFailed Then Exit Sub
 
             Me.DialogResult = DialogResult.OK
             MessageBox.Show("操作完成！", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
@@ -189,13 +192,15 @@ Public Class frmOutputRasterByRect
                 pWFSettings.OutputWorldFile = True
             End If
             Dim printHDC As Long = pExport.StartExporting()
-
-            m_pActiveView.Output(printHDC, CInt(CustomResolution), exportRect, Me.m_pEnv, Nothing)
-
-            pExport.FinishExporting()
-            pExport.Cleanup()
+            Try
+                m_pActiveView.Output(printHDC, CInt(CustomResolution), exportRect, Me.m_pEnv, Nothing)
+            Finally
+                pExport.FinishExporting()
+                pExport.Cleanup()
+            End Try
             pROSettings = Nothing
         Catch ex As Exception
+            m_ExportFailed = True
             MsgBox("保存图象时出现错误。错误原因：" & ex.Message, MsgBoxStyle.Critical, "错误！")
         End Try
     End Sub
@@ -287,10 +292,11 @@ Public Class frmOutputRasterByRect
         ElseIf IsNumber(txtXMin.Text) = False Then
             MsgBox("输入值不是数字,请重新输入", MsgBoxStyle.Information, "提示")
         Else
-            t1 = Convert.ToDouble(txtXMin.Text)
+            Dim v As Double
+            If Double.TryParse(txtXMin.Text, v) Then t1 = v
         End If
     End Sub
-    Dim t1 As Integer, t2 As Integer, t3 As Integer, t4 As Integer
+    Dim t1 As Double, t2 As Double, t3 As Double, t4 As Double
 
     Private Sub txtYMin_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles txtYMin.TextChanged
         If txtYMin.Text = "" Then
@@ -298,7 +304,8 @@ Public Class frmOutputRasterByRect
         ElseIf IsNumber(txtYMin.Text) = False Then
             MsgBox("输入值不是数字,请重新输入", MsgBoxStyle.Information, "提示")
         Else
-            t2 = Convert.ToDouble(txtYMin.Text)
+            Dim v As Double
+            If Double.TryParse(txtYMin.Text, v) Then t2 = v
         End If
     End Sub
 
@@ -308,7 +315,8 @@ Public Class frmOutputRasterByRect
         ElseIf IsNumber(txtXMax.Text) = False Then
             MsgBox("输入值不是数字,请重新输入", MsgBoxStyle.Information, "提示")
         Else
-            t3 = Convert.ToDouble(txtXMax.Text)
+            Dim v As Double
+            If Double.TryParse(txtXMax.Text, v) Then t3 = v
         End If
     End Sub
 
@@ -318,7 +326,8 @@ Public Class frmOutputRasterByRect
         ElseIf IsNumber(txtYMax.Text) = False Then
             MsgBox("输入值不是数字,请重新输入", MsgBoxStyle.Information, "提示")
         Else
-            t4 = Convert.ToDouble(txtYMax.Text)
+            Dim v As Double
+            If Double.TryParse(txtYMax.Text, v) Then t4 = v
         End If
     End Sub
     ''' <summary>
