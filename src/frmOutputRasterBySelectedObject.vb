@@ -260,10 +260,13 @@ Public Class frmOutputRasterBySelectedObject
             ' the exporter.
             hDC = pExport.StartExporting
 
-            Call m_pActiveView.Output(hDC, userRes, bbox, m_pEnv, Nothing)
+            Try
+                Call m_pActiveView.Output(hDC, userRes, bbox, m_pEnv, Nothing)
 
-            pExport.FinishExporting()
-            pExport.Cleanup()
+                pExport.FinishExporting()
+            Finally
+                pExport.Cleanup()
+            End Try
 
             lstReport.Items.Add("          保存图号为 " + strMapNo + " 的栅格数据完成。")
             lstReport.Items.Add("")
