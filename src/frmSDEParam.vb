@@ -87,7 +87,7 @@ Public Class frmSDEParam
 
             MyReader.Close()
         Catch ex As Exception
-
+            MessageBox.Show("读取参数文件错误：" & ex.Message, "信息", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
 
