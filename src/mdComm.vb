@@ -150,8 +150,16 @@ Public Module mdComm
                 pPolyline2.FromPoint = pPtFrom2
                 pPolyline2.ToPoint = pPtTo2
 
-                pEleLine1 = AddCreateElement(pPolyline, pAV, pSymbol)
-                pEleLine2 = AddCreateElement(pPolyline2, pAV, pSymbol)
+                pEleLine1 = New LineElement
+                pEleLine1.Geometry = pPolyline
+                pLineEle = pEleLine1
+                pLineEle.Symbol = pSymbol.Outline
+                pGraphicsContainer.AddElement(pEleLine1, 0)
+                pEleLine2 = New LineElement
+                pEleLine2.Geometry = pPolyline2
+                pLineEle = pEleLine2
+                pLineEle.Symbol = pSymbol.Outline
+                pGraphicsContainer.AddElement(pEleLine2, 0)
 
                 GroupElements(pAV, pEleLine1, pEleLine2)
             End If
