@@ -106,7 +106,7 @@ Module mdRaster
                     lComx = 1
 
                 Case "JPEG2000"
-                    lComx = 4
+                    lComx = ESRI.ArcGIS.Geodatabase.esriRasterCompressionType.esriRasterCompressionJPEG2000
             End Select
 
             ' Only the compression comes from the source dataset; pyramids and tiling always use

@@ -36,7 +36,8 @@ Namespace ESRI.ArcGIS.Geodatabase
     End Interface
 
     Public Enum esriRasterCompressionType
-        esriRasterCompressionPackBits = 3
+        esriRasterCompressionJPEG2000 = 3
+        esriRasterCompressionPackBits = 4
     End Enum
 
     Public Enum rstResamplingTypes
