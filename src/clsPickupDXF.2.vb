@@ -259,6 +259,7 @@ Partial Public Class clsPickupDXF
                 End Try
                 pInFeature = pFeatureCursor.NextFeature
             Loop
+            pCloneCursor.Flush()
 
             ' Symbols are scattered over the temporary class with no target workspace.
             DoScatterFea(pLayFeaCls, Nothing)
@@ -498,6 +499,7 @@ ExitHere2:
                 End Try
                 pInFeature = pFeatureCursor.NextFeature
             Loop
+            pFeatureCursor2.Flush()
             ' Here symbols are scattered into the caller's target workspace.
             DoScatterFea(pLayFeaCls, targeWS)
 

@@ -284,6 +284,7 @@ Partial Public Class clsPickupDXF
                 pFeature = pFeatureCursor.NextFeature
             Loop
 
+            pFeatureCursorInsert.Flush()
             pFeatureBuffer = Nothing
             pFeatureCursorInsert = Nothing
             pSpaceFilter = Nothing

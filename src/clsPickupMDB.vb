@@ -609,6 +609,7 @@ Public Class clsPickupMDB
                     pFeature = pFeatureCursor.NextFeature
                 End While
             End If
+            pFeatureCursor1.Flush()
             pFeatureBuffer = Nothing
             pFeatureCursor1 = Nothing
             pSpatialFilter = Nothing
@@ -756,6 +757,7 @@ Public Class clsPickupMDB
                 End Try
                 pFeature = pInFeatureCursor.NextFeature
             End While
+            pFeatureCursor1.Flush()
             pFeatureBuffer = Nothing
             pFeatureCursor1 = Nothing
             pF2FeatureClass = Nothing

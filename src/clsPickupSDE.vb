@@ -537,6 +537,7 @@ Public Class clsPickupSDE
                 End Try
                 pInFClass = pInFeatureCursor.NextFeature
             Loop
+            pInsertCursor.Flush()
 
             ' Dropping the references and forcing a collection lets the runtime release the
             ' COM cursors before the next layer is processed.
@@ -691,6 +692,7 @@ Public Class clsPickupSDE
                 pInFClass = pInFeatureCursor.NextFeature
             Loop
 
+            pInsertCursor.Flush()
             pFeatureBuffer = Nothing
             pInsertCursor = Nothing
             pOutFeatureClass = Nothing
