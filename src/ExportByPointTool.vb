@@ -158,6 +158,7 @@ Public NotInheritable Class ExportByPointTool
             If filfrmDoEtlCtrl.InitForm(m_pMap, pCol, Nothing, True) Then
                 filfrmDoEtlCtrl.ShowDialog()
             End If
+            filfrmDoEtlCtrl.Dispose()
 
         Catch ex As Exception
             MsgBox("运行按根据选择点图形缓冲提取数据时出错。错误原因：" & ex.Message, MsgBoxStyle.Information, "提示")

@@ -175,6 +175,7 @@ Public NotInheritable Class ExportBySelectFeaturesCmd
             If newFrmClipByGeometry.InitForm(m_pMap, pCol, pColOid, False) Then
                 newFrmClipByGeometry.ShowDialog()
             End If
+            newFrmClipByGeometry.Dispose()
 
         Catch ex As Exception
             ' Any failure, including a cleared hook helper or a failed projection, ends in

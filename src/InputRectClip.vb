@@ -109,6 +109,7 @@ Public NotInheritable Class InputRectClip
         If pfrmClipobj.InitForm(m_pMap, Nothing, Nothing, False) = True Then
             pfrmClipobj.ShowDialog()
         End If
+        pfrmClipobj.Dispose()
     End Sub
 
 End Class

@@ -117,6 +117,7 @@ Public NotInheritable Class SelectedFeaturesExportCmd
         ' to the constructor. That map stays Nothing after the parameterless New.
         frmSelectedObjectTemp = New frmSelectedObjectClip(m_pMap)
         frmSelectedObjectTemp.ShowDialog()
+        frmSelectedObjectTemp.Dispose()
 
     End Sub
 

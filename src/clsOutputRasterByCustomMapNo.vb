@@ -147,6 +147,7 @@ Public NotInheritable Class clsOutputRasterByCustomMapNo
         Dim pform As New frmOutputRasterByCustomMapNo(m_pMap, m_pGCS)
         ' Blocks until the user closes the dialog.
         pform.ShowDialog()
+        pform.Dispose()
         pform = Nothing
 	End Sub
 

@@ -161,6 +161,7 @@ Public NotInheritable Class clsOutputRasterByDragRect
             pEnvClip.SpatialReference = m_hookHelper.FocusMap.SpatialReference 'set spatial reference
             Dim pform As New frmDataExoprt(m_hookHelper.Hook, pEnvClip)
             pform.ShowDialog()
+            pform.Dispose()
             pform = Nothing
         End If
     End Sub

@@ -149,6 +149,7 @@ Public NotInheritable Class clsOutputRasterByMapNo
         Dim pform As New frmOutputRasterByMapNo(m_pMap, m_pGCS)
         ' Modal: control returns after the dialog closes.
         pform.ShowDialog()
+        pform.Dispose()
         pform = Nothing
 	End Sub
 

@@ -106,6 +106,7 @@ Public NotInheritable Class clsOutputRasterByRect
         Dim pform As New frmOutputRasterByRect(m_pMap)
         ' Blocks until the dialog is closed.
         pform.ShowDialog()
+        pform.Dispose()
         pform = Nothing
 	End Sub
 

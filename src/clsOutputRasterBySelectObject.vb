@@ -177,6 +177,7 @@ Public NotInheritable Class clsOutputRasterBySelectObject
         pForm = New frmOutputRasterBySelectedObject(m_pMap, lCount)
         pForm.Init(pCol)
         pForm.ShowDialog()
+        pForm.Dispose()
         pForm = Nothing
     End Sub
 #End Region
