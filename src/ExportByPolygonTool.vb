@@ -143,7 +143,7 @@ Public NotInheritable Class ExportByPolygonTool
             ' the dialog use the same coordinate system.
             pPoly.SpatialReference = m_hookHelper.FocusMap.SpatialReference
             AddCreateElement(pPoly, pAv, m_pFillSymbol)
-            If Not pPoly Is Nothing And Not pPoly.IsEmpty Then
+            If Not pPoly Is Nothing AndAlso Not pPoly.IsEmpty Then
                 pPoly.SpatialReference = m_hookHelper.FocusMap.SpatialReference
                 Dim pCol As New Collection
                 pCol.Add(pPoly)
