@@ -369,7 +369,7 @@ Public Class frmStandardMapNoClip
         bHas = False
         For i = 0 To Me.lstMapNO.Items.Count - 1
             ' The duplicate check ignores case, so "ab12" and "AB12" count as the same sheet.
-            If UCase(Me.lstMapNO.Items.item(i)) = UCase(pstrTemp) Then
+            If UCase(Me.lstMapNO.Items.item(i)) = UCase(Trim(pstrTemp)) Then
                 bHas = True
                 Exit For
             End If
@@ -423,7 +423,7 @@ Public Class frmStandardMapNoClip
                     pstrTemp = truckFile.ReadLine
                     bHas = False
                     For j = 0 To Me.lstMapNO.Items.Count - 1
-                        If UCase(Me.lstMapNO.Items.Item(j)) = UCase(pstrTemp) Then
+                        If UCase(Me.lstMapNO.Items.Item(j)) = UCase(Trim(pstrTemp)) Then
                             bHas = True
                             Exit For
                         End If
