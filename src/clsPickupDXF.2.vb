@@ -240,10 +240,9 @@ Partial Public Class clsPickupDXF
                                         pCloneBuffer.Shape.Project(pNewSpatialReference)
                                         pCloneCursor.InsertFeature(pCloneBuffer)
                                     End If
-                                Else
+                                ElseIf Not CType(pPolygon, IRelationalOperator).Touches(pGeometryCopy) Then
                                     ' A polygon whose intersection with the clip area is empty is
-                                    ' still copied whole, so every polygon the filter returns
-                                    ' gives one output feature.
+                                    ' still copied whole, unless it only touches the clip area.
                                     pCloneBuffer.Shape = pInFeature.ShapeCopy
                                     pCloneBuffer.Shape.Project(pNewSpatialReference)
                                     pCloneCursor.InsertFeature(pCloneBuffer)
