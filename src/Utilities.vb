@@ -1739,7 +1739,7 @@ ErrHandle:
                     With pEFClass
                         Do While Not pFClass2 Is Nothing
                             lbMainMessage.Text = String.Format("正在转换要素集{0}...", pFClass2.Name)
-                            pFClass = pFClass2
+                            pFClass = TryCast(pFClass2, ESRI.ArcGIS.Geodatabase.IFeatureClass)
                             If pFClass Is Nothing = False Then
                                 DwgWriter.FeatureClass2DwgFile(pFClass)
                             End If
