@@ -41,6 +41,37 @@ Public Class MapExportTests
     End Sub
 
     <Fact>
+    Public Sub TypedRectangleRefusesCornersReversedByTenthsAndStaysOpenAfterAFailedExport()
+        Dim dir = TestData.NewFolder()
+        Dim map = LoadMap(dir)
+        Dim outFile = IO.Path.Combine(dir, "out.png")
+        Dim cmd = ArcMap.ArcMapHost.CreateCommand("DataPickup.clsOutputRasterByRect", map)
+        Dim driver As New FormDriver(Sub(f)
+                                         Dim frm = CType(f, frmOutputRasterByRect)
+                                         FormDriver.SetField(frm, "m_FilterIndex", 4L)
+                                         frm.TextBox1.Text = outFile
+                                         ' A negative number starts with its minus sign alone.
+                                         frm.txtXMin.Text = "-"
+                                         frm.txtXMin.Text = CStr(TestData.X0 + 0.4)
+                                         frm.txtYMin.Text = CStr(TestData.Y0)
+                                         frm.txtXMax.Text = CStr(TestData.X0 + 0.3)
+                                         frm.txtYMax.Text = CStr(TestData.Y0 + 1000)
+                                         frm.OK_Button.PerformClick()
+                                         frm.txtXMax.Text = CStr(TestData.X0 + 2500)
+                                         frm.TextBox2.Text = "高"
+                                         frm.OK_Button.PerformClick()
+                                         frm.TextBox2.Text = "96"
+                                         frm.OK_Button.PerformClick()
+                                     End Sub)
+        driver.Run(Sub() ArcMap.ArcMapHost.Run(cmd, map, New List(Of IPoint)))
+        Assert.Equal(3, driver.Messages.Count)
+        Assert.Equal("最小最比最大值大，请重新输入", driver.Messages(0))
+        Assert.StartsWith("保存图象时出现错误。", driver.Messages(1))
+        Assert.Equal("操作完成！", driver.Messages(2))
+        Assert.True(IO.File.Exists(outFile))
+    End Sub
+
+    <Fact>
     Public Sub DraggedRectangleExportsThroughTheToolAndRefusesAnEmptyName()
         Dim dir = TestData.NewFolder()
         Dim map = LoadMap(dir)

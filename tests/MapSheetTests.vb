@@ -180,6 +180,8 @@ Public Class MapSheetTests
 
     <Theory>
     <InlineData("J-50-5-乙", "J50E001010")>
+    <InlineData("J-5-5-乙", "J05E001010")>
+    <InlineData("J-50-5-X", "")>
     <InlineData("J-50-5-乙-3", "J50F002019")>
     <InlineData("J-50-13", "J50D002001")>
     <InlineData("J-50-[6]", "J50C002002")>

@@ -58,10 +58,16 @@ Public Class SheetExportTests
         Dim map = ParcelMap(dir)
         Dim index = TestData.Polygons(TestData.NewFolder())
         Dim cmd = ArcMap.ArcMapHost.CreateCommand("DataPickup.clsOutputRasterByCustomMapNo", map)
+        ' The layer is picked twice: the second pick lists its own fields only and waits for one.
+        Dim okOnNewLayer = True, fields As String() = {}
         Dim driver As New FormDriver(Sub(f)
                                          If TypeOf f Is frmOutputRasterByCustomMapNo Then
                                              Dim frm = CType(f, frmOutputRasterByCustomMapNo)
                                              frm.Button1.PerformClick()
+                                             frm.ComboBox2.SelectedItem = "NAME"
+                                             frm.Button1.PerformClick()
+                                             okOnNewLayer = frm.OK_Button.Enabled
+                                             fields = frm.ComboBox2.Items.Cast(Of String)().ToArray()
                                              frm.ComboBox2.SelectedItem = "NAME"
                                              frm.TextBox1.Text = dir
                                              frm.RadioButton3.PerformClick()
@@ -74,6 +80,9 @@ Public Class SheetExportTests
                                      End Sub)
         driver.Run(Sub() ArcMap.ArcMapHost.Run(cmd, map, NoTrack))
         Assert.Empty(driver.Messages)
+        Assert.False(okOnNewLayer)
+        Assert.Contains("NAME", fields)
+        Assert.Equal(fields.Distinct().Count(), fields.Length)
         Assert.Equal({"丙.pdf", "乙.pdf", "甲.pdf"}, IO.Directory.GetFiles(dir, "*.pdf").Select(Function(p) IO.Path.GetFileName(p)).OrderBy(Function(n) n, StringComparer.Ordinal))
     End Sub
 End Class
