@@ -1,4 +1,4 @@
-' Issue 5: clip by a drawn shape, a typed rectangle or selected features, through frmDrawObjectClip
+' Clip by a drawn shape, a typed rectangle or selected features, through frmDrawObjectClip
 ' and its seven entry points, into shapefiles, personal and file geodatabases.
 Imports System.Reflection
 Imports ESRI.ArcGIS.Carto

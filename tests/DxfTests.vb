@@ -1,4 +1,4 @@
-' Issue 11: DXF output of the region and map-sheet wizards, converted (optCut) and exploded (optOut),
+' DXF output of the region and map-sheet wizards, converted (optCut) and exploded (optOut),
 ' and the template checks of their two setting dialogs.
 Imports ESRI.ArcGIS.DataSourcesGDB
 Imports ESRI.ArcGIS.esriSystem

@@ -1,4 +1,4 @@
-' Issue 2: the map drawn into an image through a typed rectangle (clsOutputRasterByRect) and a
+' The map drawn into an image through a typed rectangle (clsOutputRasterByRect) and a
 ' dragged one (clsOutputRasterByDragRect), from the host's start.
 Imports System.Drawing
 Imports ESRI.ArcGIS.Geometry

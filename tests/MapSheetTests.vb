@@ -1,4 +1,4 @@
-' Issue 10: clip and export by map-sheet numbers (StandardMapNoClip, CustomMapNoClip,
+' Clip and export by map-sheet numbers (StandardMapNoClip, CustomMapNoClip,
 ' clsOutputRasterByMapNo), over the neighbouring 1:50,000 sheets J50E001010 and J50E001011
 ' (116.25-116.5 and 116.5-116.75 E, 39 50'-40 N).
 Imports ESRI.ArcGIS.DataSourcesFile

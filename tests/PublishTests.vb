@@ -1,4 +1,4 @@
-' Issue 12: extract data for the publishing system: clsExportForBSPublish clips the map's layers by
+' Extract data for the publishing system: clsExportForBSPublish clips the map's layers by
 ' each polygon of an outside reference layer into the SDE stand-in, through frmClip2SDEByOutRef and frmSDEParam.
 Imports ESRI.ArcGIS.DataSourcesGDB
 Imports ESRI.ArcGIS.esriSystem

@@ -1,4 +1,4 @@
-' Issue 6: mdlRasterPickup.ClipRaster as the clip wizard's raster page calls it, on the test image
+' mdlRasterPickup.ClipRaster as the clip wizard's raster page calls it, on the test image
 ' (50 m cells, the value 5 x column) loaded through the host, read back through the raster workspace.
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.DataSourcesRaster

@@ -1,4 +1,4 @@
-' Issue 9: clip by the regions of SystemData\HN_DLG_BOU_PY (甲县 holds parcel 甲 and both wells,
+' Clip by the regions of SystemData\HN_DLG_BOU_PY (甲县 holds parcel 甲 and both wells,
 ' 乙县 parcel 乙, 丙县 parcel 丙), export the selected features, and update mode.
 Imports ESRI.ArcGIS.DataSourcesGDB
 Imports ESRI.ArcGIS.Geodatabase

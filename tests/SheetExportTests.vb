@@ -1,4 +1,4 @@
-' Issue 3: the map drawn sheet by sheet, by the selected features (clsOutputRasterBySelectObject)
+' The map drawn sheet by sheet, by the selected features (clsOutputRasterBySelectObject)
 ' and by the features of a custom sheet-index layer (clsOutputRasterByCustomMapNo).
 Imports System.Drawing
 Imports ESRI.ArcGIS.Geometry

@@ -1,4 +1,4 @@
-' Issue 4: the vector writers (clsPickupSHP/MDB/FGDB/SDE), driven as the clip forms call them, one
+' The vector writers (clsPickupSHP/MDB/FGDB/SDE), driven as the clip forms call them, one
 ' layer at a time, on a map of parcels, roads, wells and an annotation class.
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.DataSourcesGDB
