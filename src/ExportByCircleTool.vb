@@ -171,11 +171,11 @@ Public NotInheritable Class ExportByCircleTool
             pCol.Add(pCircleBuff)
             Using filfrmDoEtlCtrl As New frmDrawObjectClip
 
-            ' False here, where the shape already has area. The line and point tools pass True.
-            ' The dialog opens modally only when InitForm reports True.
-            If filfrmDoEtlCtrl.InitForm(m_pMap, pCol, Nothing, False) Then
-                filfrmDoEtlCtrl.ShowDialog()
-            End If
+                ' False here, where the shape already has area. The line and point tools pass True.
+                ' The dialog opens modally only when InitForm reports True.
+                If filfrmDoEtlCtrl.InitForm(m_pMap, pCol, Nothing, False) Then
+                    filfrmDoEtlCtrl.ShowDialog()
+                End If
             End Using
 
         Catch ex As Exception

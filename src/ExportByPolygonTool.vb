@@ -152,12 +152,12 @@ Public NotInheritable Class ExportByPolygonTool
                 ' constructor it stays Nothing, and that is what InitForm receives, while drawing
                 ' uses m_hookHelper.FocusMap.
                 Using newFrmClipByGeometry As New frmDrawObjectClip
-                ' The geometry travels in a one-based Collection. Nothing stands where the
-                ' selection command passes feature OIDs. The dialog opens only when InitForm
-                ' returns True.
-                If newFrmClipByGeometry.InitForm(m_pMap, pCol, Nothing, False) Then
-                    newFrmClipByGeometry.ShowDialog()
-                End If
+                    ' The geometry travels in a one-based Collection. Nothing stands where the
+                    ' selection command passes feature OIDs. The dialog opens only when InitForm
+                    ' returns True.
+                    If newFrmClipByGeometry.InitForm(m_pMap, pCol, Nothing, False) Then
+                        newFrmClipByGeometry.ShowDialog()
+                    End If
                 End Using
             End If
         Catch ex As Exception
