@@ -277,11 +277,7 @@ Partial Public Class clsPickupDXF
                                     ' If the intersection throws, the uncut line is written. Any
                                     ' error from that write is passed on, so the feature is
                                     ' reported as not extracted.
-                                    Try
-                                        Write_Feature(pInFeatureLayer, pInFeature, pInFeature.Shape)
-                                    Catch ex1 As Exception
-                                        Throw
-                                    End Try
+                                    Write_Feature(pInFeatureLayer, pInFeature, pInFeature.Shape)
                                 End Try
 
                             Case esriGeometryType.esriGeometryPolygon
