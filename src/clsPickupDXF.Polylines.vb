@@ -255,6 +255,7 @@ Partial Public Class clsPickupDXF
                                 PrintLine(1, "SEQEND")
                                 PrintLine(1, CStr(8))           'Layername
                                 PrintLine(1, strCurrentDXFLayerName)
+                                plfirstPt = True
                             End If
 
                         ' Any open POLYLINE is closed before the ARC entity, as in the polyline
@@ -306,6 +307,13 @@ Partial Public Class clsPickupDXF
                             plfirstPt = True
                     End Select
                 Next
+                If Not plfirstPt Then
+                    'write polyline last segment codes
+                    PrintLine(1, CStr(0))
+                    PrintLine(1, "SEQEND")
+                    PrintLine(1, CStr(8))           'Layername
+                    PrintLine(1, strCurrentDXFLayerName)
+                End If
 
             End If
 
