@@ -170,9 +170,9 @@ Public NotInheritable Class ExportBySelectFeaturesCmd
             Next
 
             Dim newFrmClipByGeometry As New frmDrawObjectClip
-            ' m_pMap comes from the one-argument constructor and is Nothing with the
-            ' parameterless one, while the selection is read from m_hookHelper.FocusMap.
-            If newFrmClipByGeometry.InitForm(m_pMap, pCol, pColOid, False) Then
+            ' The form gets the focus map the selection was read from, which is set after either
+            ' constructor.
+            If newFrmClipByGeometry.InitForm(pMap, pCol, pColOid, False) Then
                 newFrmClipByGeometry.ShowDialog()
             End If
             newFrmClipByGeometry.Dispose()

@@ -113,9 +113,9 @@ Public NotInheritable Class SelectedFeaturesExportCmd
             Exit Sub
         End If
 
-        ' The selection check reads the hook's focus map, but the dialog is given the map passed
-        ' to the constructor. That map stays Nothing after the parameterless New.
-        frmSelectedObjectTemp = New frmSelectedObjectClip(m_pMap)
+        ' The dialog gets the map whose selection was just checked, so it also works after the
+        ' parameterless New, which leaves m_pMap Nothing.
+        frmSelectedObjectTemp = New frmSelectedObjectClip(pMap)
         frmSelectedObjectTemp.ShowDialog()
         frmSelectedObjectTemp.Dispose()
 

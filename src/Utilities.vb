@@ -1077,6 +1077,7 @@ ErrorHandler:
             End If
             '定义空间参照系
             If pNewSpatialReference Is Nothing Then
+                GetCoordinateForMapNum = True
             Else
                 '投影转换
                 pLeftTopPoint.Project(pNewSpatialReference)
@@ -1091,7 +1092,6 @@ ErrorHandler:
                     pRightTopPoint.PutCoords(CDbl(Format(pRightTopPoint.X, "#########0.000")), CDbl(Format(pRightTopPoint.Y, "#########0.000")))
                     pRightBottomPoint.PutCoords(CDbl(Format(pRightBottomPoint.X, "#########0.000")), CDbl(Format(pRightBottomPoint.Y, "#########0.000")))
                 End If
-                ' This is the only path that sets the result to True.
                 GetCoordinateForMapNum = True
                 Exit Function
             End If
@@ -1228,6 +1228,7 @@ ErrorHandler:
             strDB = "TBMETA_MAP_" & strDB
             Dim InVf1, InVf2, InVf3, InVf4, InVf5, InVf6, InVf7, InVf8, InVf9, InVf10, InVf11, InVf12, InVf13, InVf14 As Object
             strsql = "select * from " & strDB & " where F103='" & strMapNo & "'"
+            recSet.Open(strsql, gDBConnect, ADODB.CursorTypeEnum.adOpenStatic)
             ' With no current row, this exits before any file is created.
             If recSet.EOF = True Then
                 recSet = Nothing

@@ -330,8 +330,9 @@ Partial Public Class clsPickupDXF
                                ByVal pCADLayerColor As String, _
                                ByVal pCADLineType As String, _
                                ByVal strCODEValue As String)
-        ' Writes a single LWPOLYLINE record. Expects file number 1 to be open, and the shape must
-        ' be usable as an IPointCollection, or the cast fails into the handler below.
+        ' Writes one LWPOLYLINE record per part. Expects file number 1 to be open, and the shape
+        ' must be a geometry collection of point collections, or the cast fails into the handler
+        ' below.
         Try
             Dim blnFirst As Boolean = True
             Dim lngCount As Long
@@ -340,31 +341,35 @@ Partial Public Class clsPickupDXF
             ' Projection happens before any point is read, so the vertices are in the map's
             ' reference system.
             pShape.Project(m_pMap.SpatialReference)
-            Dim pPointCol As IPointCollection = pShape
+            Dim pGeomColl As IGeometryCollection = pShape
+            Dim lngPart As Long
+            For lngPart = 0 To pGeomColl.GeometryCount - 1
+                Dim pPointCol As IPointCollection = pGeomColl.Geometry(lngPart)
 
-            PrintLine(1, CStr(0))
-            PrintLine(1, "LWPOLYLINE")
-            PrintLine(1, CStr(8))           'Layername
-            PrintLine(1, strCurrentDXFLayerName)
+                PrintLine(1, CStr(0))
+                PrintLine(1, "LWPOLYLINE")
+                PrintLine(1, CStr(8))           'Layername
+                PrintLine(1, strCurrentDXFLayerName)
 
-            PrintLine(1, CStr(62))          'Color
-            PrintLine(1, pCADLayerColor)
-            PrintLine(1, CStr(6))           'Linetype
-            PrintLine(1, pCADLineType)
-            PrintLine(1, CStr(39))          'Thickness
-            PrintLine(1, strCODEValue)
+                PrintLine(1, CStr(62))          'Color
+                PrintLine(1, pCADLayerColor)
+                PrintLine(1, CStr(6))           'Linetype
+                PrintLine(1, pCADLineType)
+                PrintLine(1, CStr(39))          'Thickness
+                PrintLine(1, strCODEValue)
 
-            ' Group 90 must equal the number of X/Y pairs that follow. LWPOLYLINE has no VERTEX or
-            ' SEQEND records. An empty shape writes a count of 0 and no vertices.
-            PrintLine(1, CStr(90))      'Number of vertices
-            PrintLine(1, pPointCol.PointCount)
+                ' Group 90 must equal the number of X/Y pairs that follow. LWPOLYLINE has no
+                ' VERTEX or SEQEND records. An empty shape has no parts and writes nothing.
+                PrintLine(1, CStr(90))      'Number of vertices
+                PrintLine(1, pPointCol.PointCount)
 
-            For lngCount = 0 To pPointCol.PointCount - 1
-                pVertex = pPointCol.Point(lngCount)
-                PrintLine(1, 10)                              'Point X
-                PrintLine(1, pVertex.X)
-                PrintLine(1, 20)                              'Point Y
-                PrintLine(1, pVertex.Y)
+                For lngCount = 0 To pPointCol.PointCount - 1
+                    pVertex = pPointCol.Point(lngCount)
+                    PrintLine(1, 10)                              'Point X
+                    PrintLine(1, pVertex.X)
+                    PrintLine(1, 20)                              'Point Y
+                    PrintLine(1, pVertex.Y)
+                Next
             Next
 
         Catch ex As Exception

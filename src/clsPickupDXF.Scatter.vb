@@ -33,9 +33,16 @@ Partial Public Class clsPickupDXF
         Dim pLayFeaCls As IFeatureClass
         Dim pCloneCursor As IFeatureCursor
         Dim pCloneBuffer As IFeatureBuffer
-        pLayFeaCls = CreateFeatureClassFromFC(pInFeatureLayer, sParentPath & sTmpMdbName, sTmpFeaClsName, pNewSpatialReference, False, lstReport)
-        ' The cursor and buffer are created before the Try. A failure to create the class or open
-        ' the cursor escapes this function instead of being reported in the list.
+        ' Annotation needs an annotation class, as in DoStrike2DXF, for its features to take their
+        ' elements.
+        If pInFeatureLayer.FeatureClass.FeatureType = esriFeatureType.esriFTAnnotation Then
+            pLayFeaCls = Me.CreateAnnoFeatureClassFromFDOAnnoFC(pInFeatureLayer, sParentPath & sTmpMdbName, sTmpFeaClsName, pNewSpatialReference, False, lstReport)
+        Else
+            pLayFeaCls = CreateFeatureClassFromFC(pInFeatureLayer, sParentPath & sTmpMdbName, sTmpFeaClsName, pNewSpatialReference, False, lstReport)
+        End If
+        ' The creators report their own failures. The cursor and buffer are created before the
+        ' Try, so a failure to open the cursor escapes this function.
+        If pLayFeaCls Is Nothing Then GoTo ExitHere2
         pCloneCursor = pLayFeaCls.Insert(True)
         pCloneBuffer = pLayFeaCls.CreateFeatureBuffer()
         Try
@@ -124,7 +131,7 @@ Partial Public Class clsPickupDXF
                         pAnnoFeature = pInFeature
                         pClonePolygon = pAnnoFeature.Annotation
                         pElement = pClonePolygon.Clone
-                        If pElement Is Nothing Then Continue Do
+                        If pElement Is Nothing Then pInFeature = pFeatureCursor.NextFeature : Continue Do
 
                         Dim pOutFeature As IFeature
                         Dim pOutAnnoFeature As IAnnotationFeature
@@ -137,9 +144,7 @@ Partial Public Class clsPickupDXF
                         pInGeometry.SpatialReference = pdInSpatialReference
                         pInGeometry.Project(pNewSpatialReference)
 
-                        pCloneBuffer.Shape = pInGeometry
-                        pCloneBuffer.Shape.Project(pNewSpatialReference)
-                        pCloneCursor.InsertFeature(pCloneBuffer)
+                        pOutFeature.Store()
 
                     Else
                         Select Case (pInFeatureClass.ShapeType)
@@ -393,7 +398,7 @@ ExitHere2:
                         pAnnoFeature = pInFeature
                         pClonePolygon = pAnnoFeature.Annotation
                         pElement = pClonePolygon.Clone
-                        If pElement Is Nothing Then Continue Do
+                        If pElement Is Nothing Then pInFeature = pFeatureCursor.NextFeature : Continue Do
 
                         Dim pOutFeature As IFeature
                         Dim pOutAnnoFeature As IAnnotationFeature

@@ -177,6 +177,7 @@ Partial Public Class clsPickupDXF
                         pNewElement = pClone.Clone
 
                         If pNewElement Is Nothing Then
+                            pFeature = pFeatureCursor.NextFeature
                             Continue Do
                         End If
 

@@ -1022,9 +1022,6 @@ Public Class frmCustomMapNoClip
                         If bOK = False Then
                             bResult = False
                         End If
-                        ' Returns here in the strike branch, so the raster loop below never runs
-                        ' for this output and raster layers chosen with it are not clipped.
-                        Exit Function
                     End If
                 End If
             End If
@@ -1067,7 +1064,7 @@ Public Class frmCustomMapNoClip
                 End Select
 
                 ' CDbl throws on non-numeric resolution text, and the outer Catch then ends this
-                ' polygon with no message.
+                ' polygon and logs the error.
                 pRasterDS = ClipRaster(pRasterLayer, pClipPolygon, nodeName, sImageFormat, CDbl(Me.txtXStep.Text), m_pSpatialReference, lstReport)            '执行栅格裁切
                 If Not pRasterDS Is Nothing Then
                     If sImageFormat = "TIFF" Or sImageFormat = "IMAGINE Image" Then
@@ -1095,6 +1092,7 @@ Public Class frmCustomMapNoClip
                 End If
             Next
         Catch ex As Exception
+            lstReport.Items.Add("          出现错误，本图层提取时被中断。错误原因： " & ex.Message)
         End Try
     End Function
     ''' <summary>
@@ -1183,7 +1181,7 @@ Public Class frmCustomMapNoClip
         Dim pFeature As IFeature
         Dim iFldNo As Long
         m_pSel.Refresh()
-        m_pSel.Search(Nothing, True, m_pFeatureCursor)
+        m_pSel.Search(Nothing, False, m_pFeatureCursor)
         pFeature = m_pFeatureCursor.NextFeature
         Dim strErroeMapNo As String
         While Not pFeature Is Nothing

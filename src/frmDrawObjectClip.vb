@@ -734,9 +734,9 @@ Public Class frmDrawObjectClip
                         ProgressBar1.Value = 0
                         ProgressBar1.Step = 1
                         ProgressBar1.Minimum = 0
-                        ' Every clip object runs every feature layer, so feature steps are
-                        ' multiplied by the object count. Rasters are counted once.
-                        ProgressBar1.Maximum = m_pFeatureLayerCollection.Count * m_ClipgeometryCollection.Count + m_pRasterLayerCollection.Count
+                        ' Every clip object runs every feature and raster layer, so the steps
+                        ' are multiplied by the object count.
+                        ProgressBar1.Maximum = (m_pFeatureLayerCollection.Count + m_pRasterLayerCollection.Count) * m_ClipgeometryCollection.Count
                         ' Each clip object gets its own output, named by its OID inside the folder
                         ' chosen on the vector step. Shapefiles get a sub-folder and the databases
                         ' or DXF get a file.
@@ -1043,7 +1043,9 @@ Public Class frmDrawObjectClip
             Dim nLayerBoundary As Long, Pl As Long
             For Pl = 1 To m_pRasterLayerCollection.Count Step 1
                 pRasterLayer = m_pRasterLayerCollection.Item(Pl)
-                ProgressBar1.Value = ProgressBar1.Value + 1
+                Try
+                    ProgressBar1.Value = ProgressBar1.Value + 1
+                Catch ex As Exception : End Try
                 lbMainMessage.Text = "开始进行栅格图层数据的提取..."
                 ProgressBar1.Refresh()
                 lbMainMessage.Refresh()
@@ -1103,6 +1105,7 @@ Public Class frmDrawObjectClip
                 End If
             Next
         Catch ex As Exception
+            lstReport.Items.Add("          出现错误，本图层提取时被中断。错误原因： " & ex.Message)
             PickupByOneClipGeometry = False
         End Try
     End Function
@@ -1323,7 +1326,9 @@ Public Class frmDrawObjectClip
             Dim nLayerBoundary As Long, Pl As Long
             For Pl = 1 To m_pRasterLayerCollection.Count Step 1
                 pRasterLayer = m_pRasterLayerCollection.Item(Pl)
-                ProgressBar1.Value = ProgressBar1.Value + 1
+                Try
+                    ProgressBar1.Value = ProgressBar1.Value + 1
+                Catch ex As Exception : End Try
                 lbMainMessage.Text = "开始进行栅格图层数据的提取..."
                 ProgressBar1.Refresh()
                 lbMainMessage.Refresh()
@@ -1377,6 +1382,7 @@ Public Class frmDrawObjectClip
                 End If
             Next
         Catch ex As Exception
+            lstReport.Items.Add("          出现错误，本图层提取时被中断。错误原因： " & ex.Message)
             PickupByOneClipGeometry = False
         End Try
     End Function

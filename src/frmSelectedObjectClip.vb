@@ -365,6 +365,11 @@ Public Class frmSelectedObjectClip
                     Dim lngModelCount As Long
                     Dim rsGet As ADODB.Recordset
                     rsGet = New ADODB.Recordset
+                    Dim cmdGet As New ADODB.Command
+                    cmdGet.ActiveConnection = gDBConnect
+                    cmdGet.CommandText = "select count(*) from tbUpdateFeatures where UserID = ?"
+                    cmdGet.Parameters.Append(cmdGet.CreateParameter("UserID", ADODB.DataTypeEnum.adInteger, ADODB.ParameterDirectionEnum.adParamInput, 4, gUserID))
+                    rsGet.Open(cmdGet, , ADODB.CursorTypeEnum.adOpenStatic)
                     If Not rsGet Is Nothing Then
                         lngModelCount = rsGet.Fields(0).Value
                         rsGet.Close()
@@ -569,10 +574,9 @@ Public Class frmSelectedObjectClip
                             Dim featClass As IFeatureClass
                             featClass = pFeatureLayer.FeatureClass
                             Dim selFeas As ISelectionSet
-                            ' A null filter selects every row of the feature class, so the count
-                            ' and the scatter below work on the whole class. The layer's own
-                            ' selection set is not used in this branch.
-                            selFeas = featClass.Select(Nothing, ESRI.ArcGIS.Geodatabase.esriSelectionType.esriSelectionTypeIDSet, esriSelectionOption.esriSelectionOptionNormal, Nothing)
+                            ' The layer's own selection set is scattered, so only the selected
+                            ' features are exported, as in the other branch.
+                            selFeas = pFeas.SelectionSet
                             ' A scatter failure is reported for that layer only, and the loop goes
                             ' on with the next layer.
                             Try

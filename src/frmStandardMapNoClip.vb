@@ -679,7 +679,11 @@ Public Class frmStandardMapNoClip
                     MessageBox.Show("请输入更新工程名称", "提示", MessageBoxButtons.OK, MessageBoxIcon.Information)
                 End If
                 objTable = New ADODB.Recordset
-
+                Dim cmdName As New ADODB.Command
+                cmdName.ActiveConnection = gDBConnect
+                cmdName.CommandText = "select objectid from tbUpdateFeatures where ProjectName = ?"
+                cmdName.Parameters.Append(cmdName.CreateParameter("ProjectName", ADODB.DataTypeEnum.adVarWChar, ADODB.ParameterDirectionEnum.adParamInput, 255, g_FeatureUpdateProjectName))
+                objTable.Open(cmdName, , ADODB.CursorTypeEnum.adOpenStatic)
 
                 If objTable Is Nothing Then
                     MsgBox("系统出现错误，错误原因：得不到RS对象。", MsgBoxStyle.Critical, "错误信息")
@@ -1096,7 +1100,6 @@ Public Class frmStandardMapNoClip
                         If Not bSucced Then
                             PickupByOneClipGeometry = False
                         End If
-                        Exit Function
                     End If
 
                 End If
@@ -1111,7 +1114,9 @@ Public Class frmStandardMapNoClip
                 Dim clipRaster As String
                 Dim pClipRasterDateSet As ESRI.ArcGIS.Geodatabase.IRasterDataset
                 Dim longfilesize As Long
-                Me.ProgressBar1.Value = Me.ProgressBar1.Value + 1
+                Try
+                    Me.ProgressBar1.Value = Me.ProgressBar1.Value + 1
+                Catch ex As Exception : End Try
 
                 Me.lbMainMessage.Text = "开始进行栅格图层数据的提取..."
                 Me.ProgressBar1.Refresh()
@@ -1166,6 +1171,7 @@ Public Class frmStandardMapNoClip
                 End If
             Next i
         Catch ex As Exception
+            Me.lstReport.Items.Add("          出现错误，本图层提取时被中断。错误原因： " & ex.Message)
         End Try
     End Function
 

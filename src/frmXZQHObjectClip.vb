@@ -859,6 +859,7 @@ Public Class frmXZQHObjectClip
                             If sMsg = MsgBoxResult.Cancel Then
                                 Exit Sub
                             End If
+                            pClipGeometry = pGeometry
                         End If
                     Else
                         pClipGeometry = pGeometry
@@ -1184,9 +1185,6 @@ Public Class frmXZQHObjectClip
                         If Not (ret) Then
                             PickupByOneClipGeometry = False
                         End If
-                        ' Leaves the function straight after the template DXF export, so the
-                        ' raster loop below does not run on this path.
-                        GoTo Lab
 
                     End If
                 End If
@@ -1236,6 +1234,7 @@ Public Class frmXZQHObjectClip
             Next i
 
         Catch ex As Exception
+            Me.lstReport.Items.Add("          出现错误，本图层提取时被中断。错误原因： " & ex.Message)
             Return False
         End Try
 Lab:

@@ -22,11 +22,13 @@ Public Class ClipWizardTests
         Public StopOnStep As Integer = -1
         Public ReachedStep As Integer
         Public ImageFolder As String
+        Public CellSize As String = "100"
+        Public Report As String()
     End Class
 
-    ''' <summary>Runs a command from the host and fills the wizard; returns the message boxes seen.</summary>
-    Private Function Run(ByVal command As String, ByVal track As String, ByVal c As Choices) As List(Of String)
-        Dim cmd = ArcMap.ArcMapHost.CreateCommand("DataPickup." & command, m_map)
+    ''' <summary>Runs a command from the host (or one made by the framework) and fills the wizard; returns the message boxes seen.</summary>
+    Private Function Run(ByVal command As String, ByVal track As String, ByVal c As Choices, Optional ByVal cmd As ESRI.ArcGIS.SystemUI.ICommand = Nothing) As List(Of String)
+        cmd = If(cmd, ArcMap.ArcMapHost.CreateCommand("DataPickup." & command, m_map))
         Dim driver As New FormDriver(Sub(f)
                                          If TypeOf f Is frmDrawObjectClip Then
                                              Fill(CType(f, frmDrawObjectClip), c)
@@ -75,11 +77,12 @@ Public Class ClipWizardTests
             ' The folder dialog opens on the box's folder, and OK keeps it.
             frm.txtImageFileName.Text = c.ImageFolder
             CType(frm.Controls.Find("ComboBox1", True)(0), ComboBox).SelectedIndex = 0
-            frm.txtXStep.Text = "100"
+            frm.txtXStep.Text = c.CellSize
             frm.Button6.PerformClick()
             FormDriver.PressNext(w)
         End If
         FormDriver.PressNext(w)
+        c.Report = frm.lstReport.Items.Cast(Of Object)().Select(Function(o) CStr(o)).ToArray()
     End Sub
 
     ''' <summary>Selects a list item and clicks (or double-clicks) it, as the mouse does.</summary>
@@ -155,10 +158,14 @@ Public Class ClipWizardTests
     <Fact>
     Public Sub SelectedFeaturesClipTogether()
         ArcMap.ArcMapHost.SelectFeatures(m_map, "parcels.shp", "TYPE <= 2")
-        Run("ExportBySelectFeaturesCmd", "", New Choices() With {.Target = m_dir & "\sel"})
-        Assert.Equal({"乙", "甲"}, ShpNames(m_dir & "/sel", "parcels"))
-        Assert.Equal({"井一", "井二"}, ShpNames(m_dir & "/sel", "wells"))
-        Assert.Equal({"东路"}, ShpNames(m_dir & "/sel", "roads"))
+        ' Made by the host with the map, then as the framework makes it, with no arguments.
+        For Each made In {Nothing, New ExportBySelectFeaturesCmd()}
+            Dim folder = m_dir & "/sel" & If(made Is Nothing, "", "2")
+            Run("ExportBySelectFeaturesCmd", "", New Choices() With {.Target = folder}, made)
+            Assert.Equal({"乙", "甲"}, ShpNames(folder, "parcels"))
+            Assert.Equal({"井一", "井二"}, ShpNames(folder, "wells"))
+            Assert.Equal({"东路"}, ShpNames(folder, "roads"))
+        Next
     End Sub
 
     <Fact>
@@ -184,6 +191,9 @@ Public Class ClipWizardTests
                 If col > row Then Assert.True(Single.IsNaN(r.Bands(0)(row, col)))
             Next
         Next
+        Dim wrong As New Choices() With {.Target = m_dir & "\wrong", .ImageFolder = images, .CellSize = "x"}
+        Run("ExportByPolygonTool", "500000,3000000 500000,3001000 501000,3000000", wrong)
+        Assert.Contains(wrong.Report, Function(l) l.Contains("错误原因"))
     End Sub
 
     <Fact>

@@ -128,9 +128,10 @@ Public Class DxfTests
                 Dim frm = CType(f, frmCustomMapNoClip)
                 frm.Button1.PerformClick()
                 frm.ComboBox2.SelectedItem = "NAME"
-                DxfOutput(frm, frm.optOut)
-            End Sub)
+                DxfOutput(frm, frm.optOut, images:=True)
+            End Sub, {TestData.Image(m_dir)})
         Assert.StartsWith("数据转换完成", msgs.Single())
+        Assert.True(IO.File.Exists(IO.Path.Combine(m_dir, "dem_H1.tif")) AndAlso IO.File.Exists(IO.Path.Combine(m_dir, "dem_H2.tif")))
         Assert.Equal({"POINT wells 100,900", "POINT wells 700,100", "POLYLINE parcels 0,0 0,1000 1000,1000 1000,0", "POLYLINE roads 0,250 1300,250",
                       "TEXT labels 1200,100 注记甲"}, Entities("H1.dxf"))
         Assert.Equal({"POLYLINE parcels 1500,0 1500,1000 2500,1000 2500,0", "POLYLINE roads 1400,250 2900,250"}, Entities("H2.dxf"))

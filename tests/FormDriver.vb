@@ -39,7 +39,9 @@ Public Class FormDriver
             m_seen.Add(f)
             If f.GetType().Name = "MessageBoxForm" Then
                 Messages.Add(MessageText(f))
-                f.BeginInvoke(New Action(Sub() f.Close()))
+                ' OK where the box has it, as a person reading on would; else the box is closed.
+                Dim ok = f.Controls.OfType(Of Button)().FirstOrDefault(Function(b) b.Text = "OK")
+                f.BeginInvoke(New Action(Sub() If ok IsNot Nothing Then ok.PerformClick() Else f.Close()))
             Else
                 ' Later, so that this tick returns and the timer goes on answering the dialogs the handler opens.
                 f.BeginInvoke(New Action(Sub() m_handler(f)))

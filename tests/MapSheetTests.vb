@@ -105,11 +105,16 @@ Public Class MapSheetTests
     <Theory>
     <InlineData("StandardMapNoClip")>
     <InlineData("CustomMapNoClip")>
-    Public Sub SheetWizardImagePageKeepsNextOffWithoutAFolder(ByVal command As String)
+    Public Sub SheetWizardImagePageKeepsNextOffWithoutAFolderAndLogsAWrongCellSize(ByVal command As String)
         Dim map = ArcMap.ArcMapHost.LoadMap({Boxes("parcels", Gk, {("甲", 116.35, 39.9, 116.4, 39.95)})}, {TestData.Image(m_dir)})
         Dim index = Boxes("index", Gk, {("J50E001010", 116.25, South, 116.5, North)})
         Dim nextOn = True
+        Dim report As String() = Nothing
         Dim fill = Sub(f As Form)
+                       If Not f.GetType().Name.StartsWith("frm") Then
+                           FormDriver.Cancel(f)
+                           Return
+                       End If
                        Dim find = Function(name As String) f.Controls.Find(name, True)(0)
                        Dim w = CType(find("WizardControl1"), WizardBase.WizardControl)
                        CType(find("Button1"), Button).PerformClick()
@@ -122,10 +127,18 @@ Public Class MapSheetTests
                        find("TextBox1").Text = m_dir
                        FormDriver.PressNext(w)
                        nextOn = w.NextButtonEnabled
+                       find("txtImageFileName").Text = m_dir
+                       CType(find("Button6"), Button).PerformClick()
+                       find("txtXStep").Text = "x"
+                       FormDriver.PressNext(w)
+                       FormDriver.PressNext(w)
+                       Dim items = If(TypeOf f Is frmCustomMapNoClip, CType(f, frmCustomMapNoClip).lstReport.Items, CType(f, frmStandardMapNoClip).lstReport.Items)
+                       report = items.Cast(Of Object)().Select(Function(o) CStr(o)).ToArray()
                        f.Close()
                    End Sub
         Run(command, map, fill, New Queue(Of String)({"J50E001010"}), index)
         Assert.False(nextOn)
+        Assert.Contains(report, Function(l) l.Contains("错误原因"))
     End Sub
 
     <Fact>

@@ -6,14 +6,15 @@ Imports ESRI.ArcGIS.Geodatabase
 Public Class RegionWizardTests
     Private ReadOnly m_dir As String = TestData.NewFolder()
     Private ReadOnly m_map As ESRI.ArcGIS.Carto.Map = ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir)}, {TestData.Image(m_dir)})
+    Private m_report As String()
 
     Public Sub New()
         Environment.SetEnvironmentVariable("DATAPICKUP_SYSTEM_DB", IO.Path.Combine(m_dir, "system.db"))
     End Sub
 
-    ''' <summary>Runs a command from the host, filling its wizard; returns the message boxes seen.</summary>
-    Private Function Run(ByVal command As String, ByVal fill As Action(Of Form)) As List(Of String)
-        Dim cmd = ArcMap.ArcMapHost.CreateCommand("DataPickup." & command, m_map)
+    ''' <summary>Runs a command from the host (or one made by the framework), filling its wizard; returns the message boxes seen.</summary>
+    Private Function Run(ByVal command As String, ByVal fill As Action(Of Form), Optional ByVal cmd As ESRI.ArcGIS.SystemUI.ICommand = Nothing) As List(Of String)
+        cmd = If(cmd, ArcMap.ArcMapHost.CreateCommand("DataPickup." & command, m_map))
         Dim driver As New FormDriver(Sub(f)
                                          If Not (TypeOf f Is frmXZQHObjectClip OrElse TypeOf f Is frmSelectedObjectClip) Then
                                              FormDriver.Cancel(f)
@@ -26,12 +27,14 @@ Public Class RegionWizardTests
         Return driver.Messages
     End Function
 
-    ''' <summary>Ticks regions, takes every layer, and writes the vectors (for update if a project is named) and the image.</summary>
-    Private Function RunRegions(ByVal regions As String(), ByVal kind As String, ByVal target As String, Optional ByVal union As Boolean = False, Optional ByVal project As String = Nothing) As List(Of String)
-        Return Run("ExportByXZQHCmd", Sub(f) FillRegions(CType(f, frmXZQHObjectClip), regions, kind, target, union, project))
+    ''' <summary>Ticks regions, takes every layer, and writes the vectors (for update if a project is named, with a buffer if
+    ''' one is typed) and the image (at a typed cell size if one is given); the report is kept.</summary>
+    Private Function RunRegions(ByVal regions As String(), ByVal kind As String, ByVal target As String, Optional ByVal union As Boolean = False, Optional ByVal project As String = Nothing,
+                                Optional ByVal buffer As String = Nothing, Optional ByVal cellSize As String = Nothing) As List(Of String)
+        Return Run("ExportByXZQHCmd", Sub(f) FillRegions(CType(f, frmXZQHObjectClip), regions, kind, target, union, project, buffer, cellSize))
     End Function
 
-    Private Sub FillRegions(ByVal frm As frmXZQHObjectClip, ByVal regions As String(), ByVal kind As String, ByVal target As String, ByVal union As Boolean, ByVal project As String)
+    Private Sub FillRegions(ByVal frm As frmXZQHObjectClip, ByVal regions As String(), ByVal kind As String, ByVal target As String, ByVal union As Boolean, ByVal project As String, ByVal buffer As String, ByVal cellSize As String)
         Dim w = frm.WizardControl1
         For Each r In regions
             frm.CheckedListBox1.SetItemChecked(frm.CheckedListBox1.Items.IndexOf(r), True)
@@ -41,6 +44,9 @@ Public Class RegionWizardTests
         frm.cmdAllIn1.PerformClick()
         FormDriver.PressNext(w)
         frm.chbFeatureUnion.Checked = union
+        ' Typed before the box is ticked, the buffer is not checked until the run.
+        If buffer IsNot Nothing Then frm.txtScale.Text = buffer
+        frm.chkScale.Checked = buffer IsNot Nothing
         FormDriver.PressNext(w)
         CType(frm.Controls.Find("opt" & kind, True)(0), RadioButton).PerformClick()
         frm.OptionUpdate.Checked = project IsNot Nothing
@@ -49,8 +55,10 @@ Public Class RegionWizardTests
         FormDriver.PressNext(w)
         frm.txtImageFileName.Text = m_dir
         frm.Button6.PerformClick()
+        If cellSize IsNot Nothing Then frm.txtXStep.Text = cellSize
         FormDriver.PressNext(w)
         FormDriver.PressNext(w)
+        m_report = frm.lstReport.Items.Cast(Of Object)().Select(Function(o) CStr(o)).ToArray()
     End Sub
 
     Private Shared Function Names(ByVal path As String, ByVal layer As String) As String()
@@ -74,6 +82,15 @@ Public Class RegionWizardTests
     End Sub
 
     <Fact>
+    Public Sub AWrongBufferLeftOutOnOkClipsByTheRegionAndAWrongCellSizeIsLogged()
+        Dim target = IO.Path.Combine(m_dir, "wrong.gdb")
+        Dim msgs = RunRegions({"乙县"}, "FileGDB", target, buffer:="x", cellSize:="y")
+        Assert.StartsWith("输入外扩范围错误", msgs.First())
+        Assert.Equal({"乙"}, Names(target, "parcels"))
+        Assert.Contains(m_report, Function(l) l.Contains("错误原因"))
+    End Sub
+
+    <Fact>
     Public Sub UnitedRegionsGiveOneOutput()
         Dim target = IO.Path.Combine(m_dir, "union.gdb")
         RunRegions({"甲县", "乙县"}, "FileGDB", target, union:=True)
@@ -85,21 +102,25 @@ Public Class RegionWizardTests
     Public Sub SelectedFeaturesOfTheChosenLayersAreWrittenWhole()
         ArcMap.ArcMapHost.SelectFeatures(m_map, "parcels.shp", "TYPE >= 2")
         ArcMap.ArcMapHost.SelectFeatures(m_map, "wells.shp", "TYPE = 2")
-        Dim offered As Object() = Nothing
-        Run("SelectedFeaturesExportCmd", Sub(f)
-                                             Dim frm = CType(f, frmSelectedObjectClip)
-                                             FormDriver.PressNext(frm.WizardControl1)
-                                             offered = frm.ListBox1.Items.Cast(Of Object)().ToArray()
-                                             frm.cmdAllIn1.PerformClick()
-                                             FormDriver.PressNext(frm.WizardControl1)
-                                             frm.optSHP.PerformClick()
-                                             frm.TextBox1.Text = m_dir & "\sel"
-                                             FormDriver.PressNext(frm.WizardControl1)
-                                             FormDriver.PressNext(frm.WizardControl1)
-                                         End Sub)
-        Assert.Equal({"wells", "parcels"}, offered)
-        Assert.Equal({"丙", "乙"}, Names(m_dir & "/sel", "parcels"))
-        Assert.Equal({"井二"}, Names(m_dir & "/sel", "wells"))
+        ' Made by the host with the map, then as the framework makes it, with no arguments.
+        For Each made In {Nothing, New SelectedFeaturesExportCmd()}
+            Dim offered As Object() = Nothing
+            Dim folder = m_dir & "\sel" & If(made Is Nothing, "", "2")
+            Run("SelectedFeaturesExportCmd", Sub(f)
+                                                 Dim frm = CType(f, frmSelectedObjectClip)
+                                                 FormDriver.PressNext(frm.WizardControl1)
+                                                 offered = frm.ListBox1.Items.Cast(Of Object)().ToArray()
+                                                 frm.cmdAllIn1.PerformClick()
+                                                 FormDriver.PressNext(frm.WizardControl1)
+                                                 frm.optSHP.PerformClick()
+                                                 frm.TextBox1.Text = folder
+                                                 FormDriver.PressNext(frm.WizardControl1)
+                                                 FormDriver.PressNext(frm.WizardControl1)
+                                             End Sub, made)
+            Assert.Equal({"wells", "parcels"}, offered)
+            Assert.Equal({"丙", "乙"}, Names(folder.Replace("\", "/"), "parcels"))
+            Assert.Equal({"井二"}, Names(folder.Replace("\", "/"), "wells"))
+        Next
     End Sub
 
     ''' <summary>The number of tbUpdateFeatures rows of a project.</summary>

@@ -12,6 +12,7 @@ Namespace ADODB
     End Enum
 
     Public Enum DataTypeEnum
+        adInteger = 3
         adVarWChar = 202
     End Enum
 
@@ -99,8 +100,9 @@ Namespace ADODB
             m_cursor = cursor
         End Sub
 
-        ''' <summary>Opens the rows of a command, run with its parameters on its connection.</summary>
+        ''' <summary>Opens the rows of a command, run with its parameters on its connection, or of an SQL text run on the connection given.</summary>
         Public Sub Open(ByVal Source As Object, Optional ByVal ActiveConnection As Object = Nothing, Optional ByVal CursorType As CursorTypeEnum = CursorTypeEnum.adOpenForwardOnly)
+            If TypeOf Source Is String Then Source = New Command() With {.ActiveConnection = ActiveConnection, .CommandText = Source}
             Load(CType(Source, Command).Run(), CursorType)
         End Sub
 
