@@ -571,8 +571,6 @@ Public Class frmSelectedObjectClip
                             Dim pFeas As IFeatureSelection
                             pFeatureLayer = m_pFeatureLayerCollection.Item(lngItem)
                             pFeas = pFeatureLayer
-                            Dim featClass As IFeatureClass
-                            featClass = pFeatureLayer.FeatureClass
                             Dim selFeas As ISelectionSet
                             ' The layer's own selection set is scattered, so only the selected
                             ' features are exported, as in the other branch.

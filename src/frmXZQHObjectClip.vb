@@ -1237,7 +1237,6 @@ Public Class frmXZQHObjectClip
             Me.lstReport.Items.Add("          出现错误，本图层提取时被中断。错误原因： " & ex.Message)
             Return False
         End Try
-Lab:
     End Function
 
 #Region "---------------选择按钮事件-----------------------"
