@@ -1718,7 +1718,7 @@ ErrHandle:
 
             Dim lngFeatureClassCount As Integer
             ' The count sets ProgressBar2's maximum. The first loop advances once per feature
-            ' dataset rather than per class, so the bar can end short of it.
+            ' dataset rather than per class, so the bar can end short of it, and stops at it.
             lngFeatureClassCount = GetFeatureClassCount(targetWorkspace)    '空间数据文件要素类个数.
 
             Dim pDataset As ESRI.ArcGIS.Geodatabase.IDataset, pEnumFeatureClass As ESRI.ArcGIS.Geodatabase.IEnumDataset
@@ -1731,7 +1731,7 @@ ErrHandle:
             Dim pFClass As ESRI.ArcGIS.Geodatabase.IFeatureClass
             Dim pFClass2 As ESRI.ArcGIS.Geodatabase.IDataset
             While pDataset Is Nothing = False
-                ProgressBar2.Value = ProgressBar2.Value + 1
+                If ProgressBar2.Value < ProgressBar2.Maximum Then ProgressBar2.Value = ProgressBar2.Value + 1
                 pFD = pDataset
                 If pFD Is Nothing = False Then
                     Dim pEFClass As ESRI.ArcGIS.Geodatabase.IEnumDataset
@@ -1773,6 +1773,7 @@ ErrHandle:
             System.Runtime.InteropServices.Marshal.ReleaseComObject(pEnumFeatureClass)
             System.Runtime.InteropServices.Marshal.ReleaseComObject(targetWorkspace)
             targetWorkspace = Nothing
+            writeDXF = True
 
         Catch ex As Exception
 

@@ -431,6 +431,19 @@ ExitHere2:
                                     pFeatureBuffer.Shape.Project(pNewSpatialReference)
                                     pFeatureCursor2.InsertFeature(pFeatureBuffer)
                                 End If
+                            Case esriGeometryType.esriGeometryMultipoint
+                                ' Only the points inside the polygon are written.
+                                pTopoOp = pPolygon
+                                pTopoOp.Simplify()
+                                pInterGeometry = pTopoOp.Intersect(pInFeature.Shape, esriGeometryDimension.esriGeometry0Dimension)
+                                If Not pInterGeometry.IsEmpty Then
+                                    If CopyAttributes(pInFeature, pFeatureBuffer) = False Then
+                                        lstReport.Items.Add("          源图层中对象ID为 " & CStr(pInFeature.OID) & " 的要素属性复制时出现错误，其属性丢失。")
+                                    End If
+                                    pFeatureBuffer.Shape = pInterGeometry
+                                    pFeatureBuffer.Shape.Project(pNewSpatialReference)
+                                    pFeatureCursor2.InsertFeature(pFeatureBuffer)
+                                End If
                             Case esriGeometryType.esriGeometryPolyline
                                 Dim sError As String = ""
                                 ' SplitAndGetLineFeature writes into the insert cursor itself.

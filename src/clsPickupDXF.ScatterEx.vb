@@ -207,6 +207,19 @@ Partial Public Class clsPickupDXF
                                     pFeatureBuffer.Shape.Project(pNewSpatialReference)
                                     pFeatureCursorInsert.InsertFeature(pFeatureBuffer)
                                 End If
+                            Case esriGeometryType.esriGeometryMultipoint
+                                ' Only the points inside the polygon are written.
+                                pTopoOperator = pPolygon
+                                pTopoOperator.Simplify()
+                                pSplittedGeom = pTopoOperator.Intersect(pFeature.Shape, esriGeometryDimension.esriGeometry0Dimension)
+                                If pSplittedGeom.IsEmpty = False Then
+                                    If Not Utilities.CopyAttributes(pFeature, pFeatureBuffer) Then
+                                        lstReport.Items.Add("          源图层中对象ID为 " & CStr(pFeature.OID) & " 的要素属性复制时出现错误，其属性丢失。")
+                                    End If
+                                    pFeatureBuffer.Shape = pSplittedGeom
+                                    pFeatureBuffer.Shape.Project(pNewSpatialReference)
+                                    pFeatureCursorInsert.InsertFeature(pFeatureBuffer)
+                                End If
                             Case esriGeometryType.esriGeometryPolyline
                                 Dim strLineToPolygonInfo As String = ""
                                 Dim lLineToPolygonResult As Integer

@@ -625,6 +625,19 @@ Public Class clsPickupFGDB
                                             pFeatureBuffer.Shape.Project(pNewSpatialReference)
                                             pInsertCursor.InsertFeature(pFeatureBuffer)
                                         End If
+                                    Case esriGeometryType.esriGeometryMultipoint
+                                        ' Only the points inside the polygon are written.
+                                        pTopoOperator = CType(pPolygon, ITopologicalOperator3)
+                                        pTopoOperator.Simplify()
+                                        pGeom = pTopoOperator.Intersect(pFeature.Shape, esriGeometryDimension.esriGeometry0Dimension)
+                                        If Not (pGeom.IsEmpty) Then
+                                            If Not CopyAttributes(pFeature, pFeatureBuffer) Then
+                                                lstReport.Items.Add("          源图层中对象ID为 " & CStr(pFeature.OID) & " 的要素属性复制时出现错误，其属性丢失。")
+                                            End If
+                                            pFeatureBuffer.Shape = pGeom
+                                            pFeatureBuffer.Shape.Project(pNewSpatialReference)
+                                            pInsertCursor.InsertFeature(pFeatureBuffer)
+                                        End If
                                     Case esriGeometryType.esriGeometryPolyline
                                         Dim strErrMsg As String = ""
                                         ' Return codes as handled here: 10 reports lost

@@ -529,6 +529,20 @@ Public Class clsPickupMDB
                                         pFeatureBuffer.Shape.Project(pNewSpatialReference)
                                         pFeatureCursor1.InsertFeature(pFeatureBuffer)
                                     End If
+                                Case esriGeometryType.esriGeometryMultipoint
+                                    ' Only the points inside the polygon are written.
+                                    pTopOper = pPolygon
+                                    pTopOper.Simplify()
+                                    Dim pGeo As ESRI.ArcGIS.Geometry.IGeometry
+                                    pGeo = pTopOper.Intersect(pFeature.Shape, esriGeometryDimension.esriGeometry0Dimension)
+                                    If Not pGeo.IsEmpty Then
+                                        pFeatureBuffer.Shape = pGeo
+                                        If Not Utilities.CopyAttributes(pFeature, pFeatureBuffer) Then
+                                            lstReport.Items.Add("          源图层中对象ID为 " + CStr(pFeature.OID) + " 的要素属性复制时出现错误，其属性丢失。")
+                                        End If
+                                        pFeatureBuffer.Shape.Project(pNewSpatialReference)
+                                        pFeatureCursor1.InsertFeature(pFeatureBuffer)
+                                    End If
                                 Case esriGeometryType.esriGeometryPolyline
                                     'Polyline
                                     Dim Strerror As String, LReturn As Integer

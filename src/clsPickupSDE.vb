@@ -480,6 +480,19 @@ Public Class clsPickupSDE
                                     pFeatureBuffer.Shape.Project(pNewSpatialReference)
                                     pInsertCursor.InsertFeature(pFeatureBuffer)
                                 End If
+                            Case esriGeometryType.esriGeometryMultipoint
+                                ' Only the points inside the polygon are written.
+                                pTopoOperator = pPolygon
+                                pTopoOperator.Simplify()
+                                pFeatureGeometry = pTopoOperator.Intersect(pInFClass.Shape, esriGeometryDimension.esriGeometry0Dimension)
+                                If pFeatureGeometry.IsEmpty = False Then
+                                    If Utilities.CopyAttributes(pInFClass, pFeatureBuffer) = False Then
+                                        lstReport.Items.Add("          源图层中对象ID为 " & pInFClass.OID & " 的要素属性复制时出现错误，其属性丢失。")
+                                    End If
+                                    pFeatureBuffer.Shape = pFeatureGeometry
+                                    pFeatureBuffer.Shape.Project(pNewSpatialReference)
+                                    pInsertCursor.InsertFeature(pFeatureBuffer)
+                                End If
                             Case esriGeometryType.esriGeometryPolyline   '如果是线状要素则分割不相交部分，其他部分提取
                                 Dim strReason As String = ""
                                 Dim iResult As Integer

@@ -477,6 +477,21 @@ Public Class clsPickupSHP
                                         pFeatureBuffer.Shape.Project(pNewSpatialReference)
                                         pFeatureCursor.InsertFeature(pFeatureBuffer)
                                     End If
+                                Case esriGeometryType.esriGeometryMultipoint
+                                    ' Only the points inside the polygon are written.
+                                    Dim pTopoOper As ITopologicalOperator3
+                                    pTopoOper = pPolygon
+                                    pTopoOper.Simplify()
+                                    Dim pGeoReturn As IGeometry
+                                    pGeoReturn = pTopoOper.Intersect(pFeature.Shape, esriGeometryDimension.esriGeometry0Dimension)
+                                    If Not pGeoReturn.IsEmpty Then
+                                        If Utilities.CopyAttributes(pFeature, pFeatureBuffer) = False Then
+                                            lstReport.Items.Add("          源图层中对象ID为 " & pFeature.OID & " 的要素的属性设置时出现错误。但是该对象还是被提取出。")
+                                        End If
+                                        pFeatureBuffer.Shape = pGeoReturn
+                                        pFeatureBuffer.Shape.Project(pNewSpatialReference)
+                                        pFeatureCursor.InsertFeature(pFeatureBuffer)
+                                    End If
                                 Case esriGeometryType.esriGeometryPolyline
                                     Dim ErrInf As String = ""
                                     Dim intReturn As Integer = Utilities.SplitAndGetLineFeature(pFeature, pPolygon, pFeatureBuffer, pFeatureCursor, pNewSpatialReference, ErrInf)

@@ -1018,7 +1018,7 @@ Public Class frmCustomMapNoClip
                         '执行DXF文件输出
 
                         '实施打散PloyLine和pPoint
-                        Call Utilities.writeDXF(pWorkspacePoly, sDXFpath, sDatasetPathName, lbMainMessage, ProgressBar1, lbLayerMessage, ProgressBar2)
+                        bOK = Utilities.writeDXF(pWorkspacePoly, sDXFpath, sDatasetPathName, lbMainMessage, ProgressBar1, lbLayerMessage, ProgressBar2)
                         If bOK = False Then
                             bResult = False
                         End If

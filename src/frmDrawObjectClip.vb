@@ -996,7 +996,7 @@ Public Class frmDrawObjectClip
                         Call pWriteDXF.Write2DXFEx(m_pFeatureLayerCollection, pClipPolygon, m_pSpatialReference, pstr, lstReport, Me.lbLayerMessage, Me.lbMainMessage, ProgressBar1, ProgressBar2)
 
                         mpCDistConvert.StrMDB = pstr
-                        mpCDistConvert.StrFile = Me.TextBox1.Text
+                        mpCDistConvert.StrFile = sDatasetPathName
                         bIsOK = mpCDistConvert.ConvertMdb2Dwg(Me.lbMainMessage, Me.ProgressBar2)
                         ' The conversion ends the progress for this pass, whatever the steps
                         ' already counted.
@@ -1023,7 +1023,7 @@ Public Class frmDrawObjectClip
                         pWriteDXF.sScale = sScale
                         pWriteDXF.sCodeName = sCode
                         Me.ProgressBar1.Maximum = Me.ProgressBar1.Maximum + 1
-                        Call writeDXF(pStrExtendMDBWS, sDXFpath, sDatasetPathName, lbMainMessage, ProgressBar1, lbLayerMessage, ProgressBar2)
+                        bIsOK = writeDXF(pStrExtendMDBWS, sDXFpath, sDatasetPathName, lbMainMessage, ProgressBar1, lbLayerMessage, ProgressBar2)
                         ' The scratch workspace is released immediately instead of waiting for
                         ' garbage collection.
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(pStrExtendMDBWS)
@@ -1283,7 +1283,7 @@ Public Class frmDrawObjectClip
                         Call pWriteDXF.Write2DXFEx(m_pFeatureLayerCollection, pClipPolygon, m_pSpatialReference, pstr, lstReport, Me.lbLayerMessage, Me.lbMainMessage, ProgressBar1, ProgressBar2)
 
                         mpCDistConvert.StrMDB = pstr
-                        mpCDistConvert.StrFile = Me.TextBox1.Text
+                        mpCDistConvert.StrFile = sDatasetPathName
                         bIsOK = mpCDistConvert.ConvertMdb2Dwg(Me.lbMainMessage, Me.ProgressBar2)
                         Me.ProgressBar1.Value = Me.ProgressBar1.Maximum
                         If Not bIsOK Then
@@ -1308,7 +1308,7 @@ Public Class frmDrawObjectClip
                         pWriteDXF.sScale = sScale
                         pWriteDXF.sCodeName = sCode
                         Me.ProgressBar1.Maximum = Me.ProgressBar1.Maximum + 1
-                        Call writeDXF(pStrExtendMDBWS, sDXFpath, sDatasetPathName, lbMainMessage, ProgressBar1, lbLayerMessage, ProgressBar2)
+                        bIsOK = writeDXF(pStrExtendMDBWS, sDXFpath, sDatasetPathName, lbMainMessage, ProgressBar1, lbLayerMessage, ProgressBar2)
                         System.Runtime.InteropServices.Marshal.ReleaseComObject(pStrExtendMDBWS)
                         pStrExtendMDBWS = Nothing
                         If Not bIsOK Then

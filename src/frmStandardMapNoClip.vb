@@ -1096,7 +1096,7 @@ Public Class frmStandardMapNoClip
                         pClipDXF.sCodeName = sCode
                         pClipDXF.Write2DXF(Me.m_pFeatureLayerCollection, pClipPolygon, Me.m_pSpatialReference, strMDBPath, lstReport, lbLayerMessage, lbMainMessage, ProgressBar1, ProgressBar2, pScratchWorkspace)
 
-                        Call Utilities.writeDXF(pScratchWorkspace, sDXFpath, sDatasetPathName, lbMainMessage, ProgressBar1, lbLayerMessage, ProgressBar2)
+                        bSucced = Utilities.writeDXF(pScratchWorkspace, sDXFpath, sDatasetPathName, lbMainMessage, ProgressBar1, lbLayerMessage, ProgressBar2)
                         If Not bSucced Then
                             PickupByOneClipGeometry = False
                         End If

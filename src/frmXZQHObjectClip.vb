@@ -883,11 +883,11 @@ Public Class frmXZQHObjectClip
                         Me.lbMainMessage.Refresh()
                         For iSelectCount = 1 To m_ClipgeometryCollection.Count
                             pTopologicalOperator = m_ClipgeometryCollection.Item(iSelectCount)
-                            ' Each region is buffered by txtScale before the union, whether or not
-                            ' chkScale is checked. With the default "0" the outlines are not
-                            ' widened. A non-numeric value makes CDbl throw, and the outer Catch
-                            ' reports it.
-                            buffer = pTopologicalOperator.Buffer(CDbl(Me.txtScale.Text))
+                            ' Each region is buffered by txtScale before the union when chkScale is
+                            ' checked, else by 0, which leaves the outlines as they are. A
+                            ' non-numeric value with the box checked makes CDbl throw, and the outer
+                            ' Catch reports it.
+                            buffer = pTopologicalOperator.Buffer(If(m_bScale, CDbl(Me.txtScale.Text), 0))
                             If Not (pClipGeometry Is Nothing) Then
                                 pTopologicalOperator = pClipGeometry
                                 pClipGeometry = pTopologicalOperator.Union(buffer)
@@ -919,7 +919,7 @@ Public Class frmXZQHObjectClip
                             lbMainMessage.Refresh()
                             pGeometry = m_ClipgeometryCollection.Item(iSelectCount)
                             pTopologicalOperator = pGeometry
-                            pClipGeometry = pTopologicalOperator.Buffer(CDbl(Me.txtScale.Text))
+                            pClipGeometry = pTopologicalOperator.Buffer(If(m_bScale, CDbl(Me.txtScale.Text), 0))
 
                             If optSHP.Checked Then
                                 ' In per-region mode TextBox1 holds a folder, and each region gets
@@ -1180,7 +1180,7 @@ Public Class frmXZQHObjectClip
 
                         ' Writes the final DXF from the scratch workspace, using the template path
                         ' chosen in FrmStrikeCondition.
-                        Call Utilities.writeDXF(Wks1, sDXFpath, sDatasetPathName, lbMainMessage, ProgressBar1, lbLayerMessage, ProgressBar2)
+                        ret = Utilities.writeDXF(Wks1, sDXFpath, sDatasetPathName, lbMainMessage, ProgressBar1, lbLayerMessage, ProgressBar2)
 
                         If Not (ret) Then
                             PickupByOneClipGeometry = False

@@ -60,11 +60,11 @@ Module mdlRasterPickup
 
         Else
             ' Other workspaces are searched by name, compared case-insensitively with the layer's
-            ' full name string; with no match the loop ends and the result stays Nothing.
+            ' dataset name; with no match the loop ends and the result stays Nothing.
             pEDN = pWS.DatasetNames(esriDatasetType.esriDTRasterDataset)
             pDSName = pEDN.Next
             Do Until pDSName Is Nothing
-                If UCase(pDSName.Name) = UCase(pDS.FullName.NameString) Then
+                If UCase(pDSName.Name) = UCase(pDS.Name) Then
                     pName = pDSName
                     pRasterDataset = pName.Open
                     pLayer = New RasterLayer

@@ -26,11 +26,12 @@ Public Class DxfTests
         Return shp
     End Function
 
-    ''' <summary>Runs a command from the host on parcels, roads, wells and labels, filling its wizard; the DXF
+    ''' <summary>Runs a command from the host on parcels, roads, wells and labels (and springs, if asked), filling its wizard; the DXF
     ''' dialogs get the shipped template, a conversion template with ExtendAttribute, 1:500 and the code
     ''' field, and the data loader the sheet index.</summary>
-    Private Function Run(ByVal command As String, ByVal fill As Action(Of Form), Optional ByVal rasters As String() = Nothing) As List(Of String)
-        Dim map = ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir), TestData.Labels(m_dir)}, If(rasters, {}))
+    Private Function Run(ByVal command As String, ByVal fill As Action(Of Form), Optional ByVal rasters As String() = Nothing, Optional ByVal springs As Boolean = False) As List(Of String)
+        Dim layers = {TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir), TestData.Labels(m_dir)}
+        Dim map = ArcMap.ArcMapHost.LoadMap(If(springs, layers.Concat({TestData.Springs(m_dir)}).ToArray(), layers), If(rasters, {}))
         Dim template = IO.Path.Combine(AppDomain.CurrentDomain.SetupInformation.ApplicationBase, "重庆模板2004.dxf")
         Dim conversion = ConversionTemplate("ExtendAttribute")
         Dim cmd = ArcMap.ArcMapHost.CreateCommand("DataPickup." & command, map)
@@ -129,11 +130,11 @@ Public Class DxfTests
                 frm.Button1.PerformClick()
                 frm.ComboBox2.SelectedItem = "NAME"
                 DxfOutput(frm, frm.optOut, images:=True)
-            End Sub, {TestData.Image(m_dir)})
+            End Sub, {TestData.Image(m_dir)}, springs:=True)
         Assert.StartsWith("数据转换完成", msgs.Single())
         Assert.True(IO.File.Exists(IO.Path.Combine(m_dir, "dem_H1.tif")) AndAlso IO.File.Exists(IO.Path.Combine(m_dir, "dem_H2.tif")))
-        Assert.Equal({"POINT wells 100,900", "POINT wells 700,100", "POLYLINE parcels 0,0 0,1000 1000,1000 1000,0", "POLYLINE roads 0,250 1300,250",
-                      "TEXT labels 1200,100 注记甲"}, Entities("H1.dxf"))
+        Assert.Equal({"POINT springs 600,400", "POINT wells 100,900", "POINT wells 700,100", "POLYLINE parcels 0,0 0,1000 1000,1000 1000,0",
+                      "POLYLINE roads 0,250 1300,250", "TEXT labels 1200,100 注记甲"}, Entities("H1.dxf"))
         Assert.Equal({"POLYLINE parcels 1500,0 1500,1000 2500,1000 2500,0", "POLYLINE roads 1400,250 2900,250"}, Entities("H2.dxf"))
     End Sub
 

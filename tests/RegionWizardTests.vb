@@ -28,13 +28,13 @@ Public Class RegionWizardTests
     End Function
 
     ''' <summary>Ticks regions, takes every layer, and writes the vectors (for update if a project is named, with a buffer if
-    ''' one is typed) and the image (at a typed cell size if one is given); the report is kept.</summary>
+    ''' one is typed, ticked unless told not) and the image (at a typed cell size if one is given); the report is kept.</summary>
     Private Function RunRegions(ByVal regions As String(), ByVal kind As String, ByVal target As String, Optional ByVal union As Boolean = False, Optional ByVal project As String = Nothing,
-                                Optional ByVal buffer As String = Nothing, Optional ByVal cellSize As String = Nothing) As List(Of String)
-        Return Run("ExportByXZQHCmd", Sub(f) FillRegions(CType(f, frmXZQHObjectClip), regions, kind, target, union, project, buffer, cellSize))
+                                Optional ByVal buffer As String = Nothing, Optional ByVal cellSize As String = Nothing, Optional ByVal ticked As Boolean = True) As List(Of String)
+        Return Run("ExportByXZQHCmd", Sub(f) FillRegions(CType(f, frmXZQHObjectClip), regions, kind, target, union, project, buffer, cellSize, ticked))
     End Function
 
-    Private Sub FillRegions(ByVal frm As frmXZQHObjectClip, ByVal regions As String(), ByVal kind As String, ByVal target As String, ByVal union As Boolean, ByVal project As String, ByVal buffer As String, ByVal cellSize As String)
+    Private Sub FillRegions(ByVal frm As frmXZQHObjectClip, ByVal regions As String(), ByVal kind As String, ByVal target As String, ByVal union As Boolean, ByVal project As String, ByVal buffer As String, ByVal cellSize As String, ByVal ticked As Boolean)
         Dim w = frm.WizardControl1
         For Each r In regions
             frm.CheckedListBox1.SetItemChecked(frm.CheckedListBox1.Items.IndexOf(r), True)
@@ -46,7 +46,7 @@ Public Class RegionWizardTests
         frm.chbFeatureUnion.Checked = union
         ' Typed before the box is ticked, the buffer is not checked until the run.
         If buffer IsNot Nothing Then frm.txtScale.Text = buffer
-        frm.chkScale.Checked = buffer IsNot Nothing
+        frm.chkScale.Checked = buffer IsNot Nothing AndAlso ticked
         FormDriver.PressNext(w)
         CType(frm.Controls.Find("opt" & kind, True)(0), RadioButton).PerformClick()
         frm.OptionUpdate.Checked = project IsNot Nothing
@@ -73,7 +73,8 @@ Public Class RegionWizardTests
     <InlineData("FileGDB", ".gdb")>
     Public Sub EachTickedRegionIsClippedToItsOwnOutput(ByVal kind As String, ByVal ext As String)
         Dim target = IO.Directory.CreateDirectory(IO.Path.Combine(m_dir, kind)).FullName
-        Assert.StartsWith("数据转换完成", RunRegions({"甲县", "乙县"}, kind, target).Last())
+        ' A buffer typed but not ticked leaves the regions as they are.
+        Assert.StartsWith("数据转换完成", RunRegions({"甲县", "乙县"}, kind, target, buffer:="600", ticked:=False).Last())
         Assert.Equal({"甲"}, Names(IO.Path.Combine(target, "甲县" & ext), "parcels"))
         Assert.Equal({"井一", "井二"}, Names(IO.Path.Combine(target, "甲县" & ext), "wells"))
         Assert.Equal({"乙"}, Names(IO.Path.Combine(target, "乙县" & ext), "parcels"))
@@ -93,7 +94,7 @@ Public Class RegionWizardTests
     <Fact>
     Public Sub UnitedRegionsGiveOneOutput()
         Dim target = IO.Path.Combine(m_dir, "union.gdb")
-        RunRegions({"甲县", "乙县"}, "FileGDB", target, union:=True)
+        RunRegions({"甲县", "乙县"}, "FileGDB", target, union:=True, buffer:="600", ticked:=False)
         Assert.Equal({"乙", "甲"}, Names(target, "parcels"))
         Assert.Equal({"东路"}, Names(target, "roads"))
     End Sub

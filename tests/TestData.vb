@@ -54,6 +54,11 @@ Public Module TestData
                                     Tuple.Create(CType(F.CreatePoint(New Coordinate(X0 + 100, Y0 + 900)), Geometry), 2, "井二")})
     End Function
 
+    ''' <summary>The multipoint 泉 (TYPE 1): one spring in parcel 甲 at (X0 + 600, Y0 + 400), one north of the parcels at (X0 + 600, Y0 + 2000).</summary>
+    Public Function Springs(ByVal dir As String) As String
+        Return Write(dir, "springs", {Tuple.Create(CType(F.CreateMultiPointFromCoords({New Coordinate(X0 + 600, Y0 + 400), New Coordinate(X0 + 600, Y0 + 2000)}), Geometry), 1, "泉")})
+    End Function
+
     ''' <summary>The annotation class labels of a personal geodatabase anno.mdb (reference scale 1000): 注记甲 in
     ''' parcel 甲's south half, 注记乙 north of the parcels, both at X0 + 1200. Its path is anno.mdb/labels.</summary>
     Public Function Labels(ByVal dir As String) As String

@@ -1,5 +1,5 @@
 ' The vector writers (clsPickupSHP/MDB/FGDB/SDE), driven as the clip forms call them, one
-' layer at a time, on a map of parcels, roads, wells and an annotation class.
+' layer at a time, on a map of parcels, roads, wells, an annotation class and a multipoint.
 Imports ESRI.ArcGIS.Carto
 Imports ESRI.ArcGIS.DataSourcesGDB
 Imports ESRI.ArcGIS.esriSystem
@@ -13,7 +13,7 @@ Public Class WriterTests
     Private ReadOnly m_dir As String = TestData.NewFolder()
 
     Private Function LoadMap() As Map
-        Return ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir), TestData.Labels(m_dir)}, {})
+        Return ArcMap.ArcMapHost.LoadMap({TestData.Polygons(m_dir), TestData.Lines(m_dir), TestData.Points(m_dir), TestData.Labels(m_dir), TestData.Springs(m_dir)}, {})
     End Function
 
     Private Shared Function Layer(ByVal map As IMap, ByVal name As String) As IFeatureLayer
@@ -112,11 +112,15 @@ Public Class WriterTests
         Assert.True(Clip(kind, map, "roads"))
         Assert.True(Clip(kind, map, "wells"))
         Assert.True(Clip(kind, map, "labels"))
+        Assert.True(Clip(kind, map, "springs"))
         Dim road = ReadBack(kind, "roads").Single()
         Assert.Equal("东路", road.Item2("NAME"))
         Assert.Equal(1500, road.Item1.Length, 3)
         Assert.Equal(TestData.X0 + 500, road.Item1.EnvelopeInternal.MinX, 3)
         Assert.Equal({"井一"}, Names(ReadBack(kind, "wells")))
+        Dim spring = ReadBack(kind, "springs").Single()
+        Assert.Equal("泉", spring.Item2("NAME"))
+        Assert.Equal(TestData.Y0 + 400, spring.Item1.Coordinates.Single().Y, 3)
         ' Annotation goes to a shapefile as the point at its middle.
         Dim label = ReadBack(kind, "labels").Single()
         Assert.Equal("注记甲", label.Item2("TextString"))
